@@ -1,0 +1,267 @@
+Imports System.Data.Common
+Imports CommonLibrary.ITAssetTool
+
+Partial Public Class Database
+
+    Public Function GetNote(Optional ByVal where As Object = Nothing, Optional ByVal GroupBY As Object = Nothing) As ITAssetTool.DataType.Note()
+        Dim sqlQuery As String = ur.ux.lf
+        If where <> Nothing AndAlso CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 Then
+            sqlQuery += ur.ux.Df() + ManagementDate.ParseSQLString(where, ur.ux.lG, False)
+        End If
+        If GroupBY <> Nothing AndAlso CallByName(CallByName(GroupBY, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 Then
+            sqlQuery = sqlQuery + ur.ux.lg & GroupBY
+        End If
+        sqlQuery += ur.ux.lH
+        Dim lista As New ArrayList()
+        Dim noteItem As ITAssetTool.DataType.Note
+        Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
+            Try
+                While MysqlReader.Read
+                    noteItem = New ITAssetTool.DataType.Note(MysqlReader(ur.ux.ek), MysqlReader(ur.ux.lh), MysqlReader(ur.ux.er), MysqlReader(ur.ux.r), MysqlReader(ur.ux.lI).ToString(), MysqlReader(ur.ux.li).ToString(), MysqlReader(ur.ux.EI))
+                    lista.Add(noteItem)
+                End While
+            Catch ex As Exception
+                MsgBox(ur.ux.lJ)
+            End Try
+        End Using
+        Return lista.ToArray(GetType(ITAssetTool.DataType.Note))
+    End Function
+    Public Function AddEvento(ByVal pcName As String, ByVal evento As CommonLibrary.ITAssetTool.DataType.Evento) As Boolean
+        Dim Parameters As New List(Of DbParameter)
+        AddParameters(Parameters, New Dictionary(Of String, Object) From {
+            {ur.ux.fL, pcName.ToString()},
+            {ur.ux.lj, evento.IdEvent},
+            {ur.ux.GY, evento.Type},
+            {ur.ux.hi, evento.Description},
+            {ur.ux.fl, evento.UserName},
+            {ur.ux.kf, evento.Domain},
+            {ur.ux.lK, evento.AuthProcess},
+            {ur.ux.lk, evento.Source},
+            {ur.ux.LS, evento.Message},
+            {ur.ux.fm, evento.Datepc},
+            {ur.ux.lL, DateTime.Parse(evento.DateT)}
+        })
+        Dim queryres As Object = Query(ur.ux.ll, Parameters.ToArray())
+        Logger.Log(Logger.ErrorLevel.LOG_DEBUG, String.Format(ur.ux.kX, DateTime.Now(), ur.ux.lM + pcName + ur.ux.DB() + Escape(evento.Description)), 0)
+        If (queryres Is Nothing) Then Return False
+        Return True
+    End Function
+    Public Function GetEvento(Optional ByVal where As Object = Nothing, Optional ByVal GroupBY As Object = Nothing, Optional ByVal LIMIT As Object = 0, Optional ByVal Start As Object = 0, Optional ByVal finish As Object = 100) As CommonLibrary.ITAssetTool.DataType.Evento()
+        Dim lista As New ArrayList()
+        Dim eventoItem As CommonLibrary.ITAssetTool.DataType.Evento
+        Dim TOP As String = ur.ux.A
+        Dim LIMITstr As String = ur.ux.A
+        Dim sqlQuery As String = ur.ux.lm
+        If LIMIT > 0 Then
+            If Is_MSSQL() Then TOP = ur.ux.jQ & LIMIT & ur.ux.gb
+            If Not Is_MSSQL() Then LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
+        End If
+        If where <> Nothing Then
+            If CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 And where <> ur.ux.lN Then
+                sqlQuery = sqlQuery + ur.ux.Df() & where
+            End If
+            If CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 And where = ur.ux.lN Then
+                sqlQuery = sqlQuery & where
+            End If
+        End If
+        If GroupBY <> Nothing AndAlso CallByName(CallByName(GroupBY, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 Then
+            sqlQuery = sqlQuery + ur.ux.lg & GroupBY
+        End If
+        If LIMIT > 0 Then
+            If Not Is_MSSQL() Then
+                LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
+                If GroupBY <> Nothing Then
+                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln & LIMITstr
+                Else
+                    sqlQuery = sqlQuery + ur.ux.lO + LIMITstr
+                End If
+            ElseIf Start <> 0 And finish <> 100 Then
+                sqlQuery = sqlQuery + ur.ux.lo & Start & ur.ux.lP
+            End If
+        End If
+
+        Dim q As String = ur.ux.A
+        If sqlQuery = ur.ux.jL + TOP + ur.ux.lp Then
+            q = ur.ux.jL + TOP + ur.ux.lQ
+        Else
+            q = ur.ux.lq + TOP + ur.ux.lR + sqlQuery + ur.ux.lr
+        End If
+        Using MysqlReader As DbDataReader = QueryReaderStart(q, Nothing)
+            Try
+                While MysqlReader.Read
+                    Dim t As Integer = MysqlReader.Item(ur.ux.Je)
+                    Dim pcname As String = ur.ux.A
+                    Dim idep As String = ur.ux.A
+                    Dim eventoid As String = ur.ux.A
+                    Dim tipo As String = ur.ux.A
+                    Dim descrizione As String = ur.ux.A
+                    Dim utente As String = ur.ux.A
+                    Dim dominio As String = ur.ux.A
+                    Dim processo As String = ur.ux.A
+                    Dim fonte As String = ur.ux.A
+                    Dim messaggio As String = ur.ux.A
+                    Dim datapc As String = ur.ux.A
+                    Try
+                        If MysqlReader(ur.ux.EI).ToString().EndsWith(ur.ux.lS) Then
+                            pcname = AES.AES_Decrypt(MysqlReader(ur.ux.ls), pippa)
+                            idep = AES.AES_Decrypt(MysqlReader(ur.ux.lT), pippa)
+                            eventoid = AES.AES_Decrypt(MysqlReader(ur.ux.er), pippa)
+                            tipo = AES.AES_Decrypt(MysqlReader(ur.ux.aQ), pippa)
+                            descrizione = AES.AES_Decrypt(MysqlReader(ur.ux.Ed), pippa)
+                            utente = AES.AES_Decrypt(MysqlReader(ur.ux.Ct), pippa)
+                            dominio = AES.AES_Decrypt(MysqlReader.Item(ur.ux.lt).ToString(), pippa)
+                            processo = AES.AES_Decrypt(MysqlReader(ur.ux.iw), pippa)
+                            datapc = AES.AES_Decrypt(MysqlReader(ur.ux.EI), pippa)
+                            messaggio = AES.AES_Decrypt(MysqlReader(ur.ux.r), pippa)
+                            fonte = MysqlReader.Item(ur.ux.lU).ToString()
+
+                        Else
+                            pcname = MysqlReader(ur.ux.ED)
+                            eventoid = MysqlReader(ur.ux.er)
+                            datapc = Int(MysqlReader(ur.ux.EI))
+                            messaggio = MysqlReader(ur.ux.r)
+                        End If
+                        eventoItem = New CommonLibrary.ITAssetTool.DataType.Evento(pcname.ToString().ToUpper, idep, eventoid, tipo, descrizione, utente, dominio, processo, messaggio, datapc, fonte, t)
+                        lista.Add(eventoItem)
+
+                    Catch ex As Exception
+                        Console.WriteLine(ur.ux.A)
+                    End Try
+                End While
+
+            Catch ex As Exception
+                MsgBox(ur.ux.lu)
+            End Try
+        End Using
+        Return lista.ToArray(GetType(CommonLibrary.ITAssetTool.DataType.Evento))
+    End Function
+
+    Public Function GetEventoUnencrypted(Optional ByVal where As Object = Nothing, Optional ByVal GroupBY As Object = Nothing, Optional ByVal LIMIT As Object = 0, Optional ByVal Start As Object = 0, Optional ByVal finish As Object = 100) As CommonLibrary.ITAssetTool.DataType.Evento()
+        Dim lista As New ArrayList()
+        Dim eventoItem As CommonLibrary.ITAssetTool.DataType.Evento
+        Dim TOP As String = ur.ux.A
+        Dim LIMITstr As String = ur.ux.A
+        Dim sqlQuery As String = ur.ux.lV
+        If LIMIT > 0 Then
+            If Is_MSSQL() Then TOP = ur.ux.jQ & LIMIT & ur.ux.gb
+            If Not Is_MSSQL() Then LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
+        End If
+        If where Is Nothing Or where = ur.ux.A Then
+            where = ur.ux.lv
+        End If
+        If where <> Nothing Then
+            If Not where.ToString().ToLower().Contains(ur.ux.lW) Then
+                If CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 And where <> ur.ux.lN Then
+                    sqlQuery += ur.ux.Df() + ManagementDate.ParseSQLString(where, Nothing, True)
+                End If
+                If CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 And where = ur.ux.lN Then
+                    sqlQuery += ManagementDate.ParseSQLString(where, Nothing, True)
+                End If
+            Else
+                If CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 And where <> ur.ux.lN Then
+                    sqlQuery = sqlQuery + ur.ux.Df() & where
+                End If
+                If CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 And where = ur.ux.lN Then
+                    sqlQuery = sqlQuery & where
+                End If
+            End If
+        End If
+        If GroupBY IsNot Nothing AndAlso CallByName(GroupBY, ur.ux.EO, CallType.Get) > 0 Then
+            sqlQuery = sqlQuery + ur.ux.lg & GroupBY
+        End If
+        If LIMIT > 0 Then
+            If Not Is_MSSQL() Then
+                LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
+                If GroupBY <> Nothing Then
+                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln & LIMITstr
+                Else
+                    sqlQuery = sqlQuery + ur.ux.lO + LIMITstr
+                End If
+            ElseIf Start <> 0 And finish <> 100 Then
+                sqlQuery = sqlQuery + ur.ux.lo & Start & ur.ux.lP
+            End If
+        End If
+        Dim q As String = ur.ux.A
+        If sqlQuery = ur.ux.jL + TOP + ur.ux.lp Then
+            q = ur.ux.jL + TOP + ur.ux.lQ
+        Else
+            q = ur.ux.lq + TOP + ur.ux.lR + sqlQuery + ur.ux.lw
+        End If
+        Using MysqlReader As DbDataReader = QueryReaderStart(q, Nothing)
+            Try
+                While MysqlReader.Read
+                    Dim t As Integer = MysqlReader.Item(ur.ux.Je)
+                    Dim pcname As String = ur.ux.A
+                    Dim idep As String = ur.ux.A
+                    Dim eventoid As String = ur.ux.A
+                    Dim tipo As String = ur.ux.A
+                    Dim descrizione As String = ur.ux.A
+                    Dim utente As String = ur.ux.A
+                    Dim dominio As String = ur.ux.A
+                    Dim processo As String = ur.ux.A
+                    Dim fonte As String = ur.ux.A
+                    Dim messaggio As String = ur.ux.A
+                    Dim datapc As DateTime
+                    Dim datapc2 As String = ur.ux.A
+                    Try
+                        idep = MysqlReader.Item(ur.ux.lT)
+                        processo = MysqlReader(ur.ux.iw)
+                        pcname = MysqlReader(ur.ux.ED)
+                        eventoid = MysqlReader(ur.ux.er)
+                        datapc2 = Int(MysqlReader(ur.ux.EI))
+                        messaggio = MysqlReader(ur.ux.r)
+                        dominio = MysqlReader(ur.ux.lt)
+                        utente = MysqlReader(ur.ux.Ct)
+                        descrizione = MysqlReader(ur.ux.Ed)
+                        tipo = MysqlReader(ur.ux.aQ)
+                        datapc = MysqlReader(ur.ux.lU)
+                        eventoItem = New CommonLibrary.ITAssetTool.DataType.Evento(pcname.ToString().ToUpper, idep, eventoid, tipo, descrizione, utente, dominio, processo, messaggio, datapc2, datapc, t)
+                        lista.Add(eventoItem)
+
+                    Catch ex As Exception
+                        Console.WriteLine(ur.ux.A)
+                    End Try
+                End While
+
+            Catch ex As Exception
+                MsgBox(ur.ux.lu)
+            End Try
+        End Using
+        Return lista.ToArray(GetType(CommonLibrary.ITAssetTool.DataType.Evento))
+    End Function
+
+
+    Public Function GetTarget(ByVal id_sam As Object, ByVal [type] As Object) As List(Of String)
+        Dim sqlQuery As String = ur.ux.lX & id_sam & ur.ux.lx & [type] & ur.ux.aT
+        Dim lista As New List(Of String)
+        Dim id_software As String
+        Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
+            Try
+                While MysqlReader.Read
+                    id_software = MysqlReader(ur.ux.lY)
+                    lista.Add(id_software)
+                End While
+            Catch ex As Exception
+                MsgBox(ur.ux.ly)
+            End Try
+        End Using
+        Return lista
+    End Function
+
+    Public Function GetTargetStrict(ByVal id_sam As Object, ByVal id_software As Object, ByVal [type] As Object) As List(Of String)
+        Dim sqlQuery As String = ur.ux.lX & id_sam & ur.ux.lx & [type] & ur.ux.lZ & id_software & ur.ux.aT
+        Dim lista As New List(Of String)
+        Dim id_detector As String
+        Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
+            Try
+                While MysqlReader.Read
+                    id_detector = MysqlReader(ur.ux.lY)
+                    lista.Add(id_detector)
+                End While
+            Catch ex As Exception
+                MsgBox(ur.ux.ly)
+            End Try
+        End Using
+        Return lista
+    End Function
+End Class
