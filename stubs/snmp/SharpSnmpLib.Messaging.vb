@@ -199,6 +199,11 @@ Namespace Lextm.SharpSnmpLib.Messaging
                     engineId = rEngine
                     Continue For
                 End If
+                ' any other report means the request was refused (unknown user, wrong digest, decryption error...)
+                If pdu.Tag = &HA8 Then
+                    Throw New InvalidOperationException(String.Format("The agent sent a report: {0} = {1}.",
+                        If(pdu.Oids.Count > 0, pdu.Oids(0), ""), If(pdu.Values.Count > 0, SnmpValue.FromBer(pdu.Values(0)).ToString(), "")))
+                End If
                 Return New ReceivedMessage(pdu)
             Next
             Return Nothing
