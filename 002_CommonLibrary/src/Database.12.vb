@@ -15,10 +15,10 @@ Imports System.Data.SQLite
 Imports System.Runtime.InteropServices
 
 Partial Public Class Database
-  Private AES As AES_Encryptor
-  Private passwordLogin As String
+  'Private AES As AES_Encryptor
+  'Private passwordLogin As String
 
-  Public pippa As String
+  'Public pippa As String
 
   ''' <summary>
   ''' Ritorna la lista User

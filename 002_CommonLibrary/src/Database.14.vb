@@ -373,7 +373,7 @@ Partial Public Class Database
 
         If Not Is_MSSQL() Then
             If cn Is Nothing Then
-                cn = New SQLiteConnection(GetConnectionString(Nothing, Nothing, False))
+                cn = New SQLiteConnection(CStr(GetConnectionString(Nothing, Nothing, False)))
             End If
         Else
             cn = New SqlConnection(GetConnectionString(Nothing, MSSQL_parameters, True))
@@ -547,7 +547,7 @@ Partial Public Class Database
 
         If Not Is_MSSQL() Then
             If cn Is Nothing Then
-                cn = New SQLiteConnection(GetConnectionString(Nothing, Nothing, False))
+                cn = New SQLiteConnection(CStr(GetConnectionString(Nothing, Nothing, False)))
             End If
         Else
             cn = New SqlConnection(GetConnectionString(Nothing, MSSQL_parameters, True))

@@ -15,7 +15,7 @@ Partial Public Class Database
     ''' holds a Dictionary(Of String, Integer).
     ''' </summary>
     Public Function CheckIfSoftwareIsInstalled() As Object
-        Dim dict_res As New Generic.Dictionary(Of String, Integer)
+        Dim dict_res As New System.Collections.Generic.Dictionary(Of String, Integer)
         Dim sql As New System.Text.StringBuilder
         Dim _computerId As Integer = 0
         Dim _softwareId As Integer = 0
@@ -97,7 +97,7 @@ Partial Public Class Database
     ''' </summary>
     Public Function CheckStatusSoftware(cn As Object, Optional id_softwareDaVerificare As Integer = 0, Optional detailed As Boolean = True) As Object
         ' versione un po' diversa di quella riportata nella gestione stati software
-        Dim dict_res As New Generic.Dictionary(Of String, String)
+        Dim dict_res As New System.Collections.Generic.Dictionary(Of String, String)
         Dim sqlben As New System.Text.StringBuilder
         ' The detailed flag is consulted only when Is_MSSQL is true. The SQLite text and the
         ' detailed SQL Server text are identical, and the non-detailed text only adds the

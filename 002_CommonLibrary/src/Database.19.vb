@@ -9,7 +9,7 @@ Partial Public Class Database
     Public Function SetCredential(username, Passwd, Tpy, Enable, Optional description = "") As Boolean
         Dim res
         Dim resex As Integer
-        Dim tb = Database.TableList.Login
+        Dim tb = TableList.Login
         Dim identifiers As String = dictss_lib.CredentialKeyUser & username & dictss_lib.CredentialKeyType & Tpy & dictss_lib.CredentialKeyEnable & Enable & dictss_lib.CredentialKeyDescription & description & dictss_lib.CredentialKeyEnd
         Dim values As New Dictionary(Of String, Object) From {{dictss_lib.ColumnUsername, username}, {dictss_lib.ColumnPassword, Passwd}, {dictss_lib.ColumnType, Tpy}, {dictss_lib.ColumnEnable, Enable}, {dictss_lib.ColumnDescription, description}}
         resex = AlreadyExist(tb, identifiers, values, Nothing)

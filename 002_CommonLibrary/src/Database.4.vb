@@ -327,7 +327,7 @@ Partial Public Class Database
         license_string &= lastvalue
         Dim params As New List(Of DbParameter)
         AddParameter(params, qcg("LUNOQUdee"), license_string)
-        If Query(qcg("s\I[N[K\O[[U_\K"), params.ToArray) Is Nothing Then
+        If CObj(Query(qcg("s\I[N[K\O[[U_\K"), params.ToArray)) Is Nothing Then
             Return False
         End If
         Return True
@@ -359,7 +359,7 @@ Partial Public Class Database
     Public Function SetStatusPC(id_Pc As Integer, status As String) As Boolean
         Dim query_string As String
         query_string = qcg("I\Q\O[LN@`\_\K\O[[K\Sa``N\NK_\aS\I")
-        Return Query(query_string, status, id_Pc) <> 0
+        Return Query(query_string, New Object() {status, id_Pc}) <> 0
     End Function
 
     Public Function GetIfCompletlyApproved(Pc As ITAssetTool.DataType.Computer) As Boolean

@@ -29,7 +29,7 @@ Partial Public Class Database
         })
         Dim obj = Query(ur.SQL_INSERT_COMPUTER_DEVICE_PRINTER, _dbparams.ToArray)
         Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.QUERY_DEVICE_PRINTER & Id_Computer & ur.SEP_2 & Name, 0)
-        If obj Is Nothing Then
+        If CObj(obj) Is Nothing Then
             Return False
         Else
             Return True
@@ -260,7 +260,7 @@ Partial Public Class Database
         Using reader As DbDataReader = QueryReaderStart(strSQL, Nothing)
             Try
                 While reader.Read
-                    Dim service As Service = New Service(reader.Item(ur.COL_SERVICE_NAME), reader.Item(ur.COL_ID_COMPUTER).ToString, reader.Item(ur.COL_NAME).ToString, reader.Item(ur.KEY_state).ToString, reader.Item(ur.KEY_stateId).ToString, reader.Item(ur.KEY_START_MODE).ToString, reader.Item(ur.COL_DATEPC))
+                    Dim service As Service = New Service(reader.Item(ur.COL_ID_COMPUTER).ToString, reader.Item(ur.COL_SERVICE_NAME), reader.Item(ur.COL_NAME).ToString, reader.Item(ur.KEY_START_MODE).ToString, reader.Item(ur.KEY_state).ToString, reader.Item(ur.KEY_stateId).ToString, reader.Item(ur.COL_DATEPC))
                     list.Add(service)
                 End While
             Catch ex As Exception

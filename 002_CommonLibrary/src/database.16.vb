@@ -118,7 +118,7 @@ Partial Public Class Database
         End If
         Dim approvalSw = GetTabVar(TAB_VAR_SERV, APPROVE_SW_ANN, Nothing, Nothing, THREAD_0)
         Dim countedC = 0
-        If AlreadyExist(TableList.Tab_Var, PROGRESS_INDEX_APP_SW) = 0 Then
+        If AlreadyExist(TableList.Tab_Var, PROGRESS_INDEX_APP_SW, Nothing) = 0 Then
             AddTabVar(TAB_VAR_SERV, PROGRESS_INDEX_APP_SW, 0)
         End If
 

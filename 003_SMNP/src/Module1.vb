@@ -605,7 +605,7 @@ Module Module1
         Next
 
 
-        Return New IATOperatingSystem(0, os_caption, os_csdversion, StringTable.GetString0(), StringTable.GetString0(), os_architecture, thetime, -1)
+        Return New IATOperatingSystem(0, os_caption, os_csdversion, StringTable.GetString0(), os_architecture, StringTable.GetString0(), thetime, -1)
     End Function
 
     Private Function ParselshwBios(stringa As String, user As String)
@@ -2420,7 +2420,7 @@ GetOutVi:
 
             End If
 
-            Dim alreadyExists As Integer = ActiveDatabase.AlreadyExist(TableList.SNMP, StringTable.GetString289() & Escape(Description) & StringTable.GetString290() & Escape(NamingSnmp) & StringTable.GetString158())
+            Dim alreadyExists As Integer = ActiveDatabase.AlreadyExist(TableList.Smnp, StringTable.GetString289() & Escape(Description) & StringTable.GetString290() & Escape(NamingSnmp) & StringTable.GetString158(), Nothing)
 
         Else
             Console.WriteLine(Now & StringTable.GetString234())
