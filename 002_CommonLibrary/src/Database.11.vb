@@ -6,7 +6,7 @@ Partial Public Class Database
     Public Function GetNote(Optional ByVal where As Object = Nothing, Optional ByVal GroupBY As Object = Nothing) As ITAssetTool.DataType.Note()
         Dim sqlQuery As String = ur.ux.lf
         If where <> Nothing AndAlso CallByName(CallByName(where, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 Then
-            sqlQuery += ur.ux.Df() + ManagementDate.ParseSQLString(where, ur.ux.lG, False)
+            sqlQuery += ur.ux.Df() + ManagementDate.ParseSQLString(where, ur.ux.lG_1, False)
         End If
         If GroupBY <> Nothing AndAlso CallByName(CallByName(GroupBY, ur.ux.En, CallType.Get), ur.ux.EO, CallType.Get) > 0 Then
             sqlQuery = sqlQuery + ur.ux.lg & GroupBY
@@ -17,7 +17,7 @@ Partial Public Class Database
         Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
             Try
                 While MysqlReader.Read
-                    noteItem = New ITAssetTool.DataType.Note(MysqlReader(ur.ux.ek), MysqlReader(ur.ux.lh), MysqlReader(ur.ux.er), MysqlReader(ur.ux.r), MysqlReader(ur.ux.lI).ToString(), MysqlReader(ur.ux.li).ToString(), MysqlReader(ur.ux.EI))
+                    noteItem = New ITAssetTool.DataType.Note(MysqlReader(ur.ux.ek), MysqlReader(ur.ux.lh_2), MysqlReader(ur.ux.er), MysqlReader(ur.ux.r), MysqlReader(ur.ux.lI).ToString(), MysqlReader(ur.ux.li_2).ToString(), MysqlReader(ur.ux.EI))
                     lista.Add(noteItem)
                 End While
             Catch ex As Exception
@@ -30,19 +30,19 @@ Partial Public Class Database
         Dim Parameters As New List(Of DbParameter)
         AddParameters(Parameters, New Dictionary(Of String, Object) From {
             {ur.ux.fL, pcName.ToString()},
-            {ur.ux.lj, evento.IdEvent},
+            {ur.ux.lj_2, evento.IdEvent},
             {ur.ux.GY, evento.Type},
             {ur.ux.hi, evento.Description},
-            {ur.ux.fl, evento.UserName},
-            {ur.ux.kf, evento.Domain},
+            {ur.ux.fl_2, evento.UserName},
+            {ur.ux.kf_3, evento.Domain},
             {ur.ux.lK, evento.AuthProcess},
-            {ur.ux.lk, evento.Source},
+            {ur.ux.lk_2, evento.Source},
             {ur.ux.LS, evento.Message},
             {ur.ux.fm, evento.Datepc},
             {ur.ux.lL, DateTime.Parse(evento.DateT)}
         })
-        Dim queryres As Object = Query(ur.ux.ll, Parameters.ToArray())
-        Logger.Log(Logger.ErrorLevel.LOG_DEBUG, String.Format(ur.ux.kX, DateTime.Now(), ur.ux.lM + pcName + ur.ux.DB() + Escape(evento.Description)), 0)
+        Dim queryres As Object = Query(ur.ux.ll_2, Parameters.ToArray())
+        Logger.Log(Logger.ErrorLevel.LOG_DEBUG, String.Format(ur.ux.kX_3, DateTime.Now(), ur.ux.lM + pcName + ur.ux.DB() + Escape(evento.Description)), 0)
         If (queryres Is Nothing) Then Return False
         Return True
     End Function
@@ -51,7 +51,7 @@ Partial Public Class Database
         Dim eventoItem As CommonLibrary.ITAssetTool.DataType.Evento
         Dim TOP As String = ur.ux.A
         Dim LIMITstr As String = ur.ux.A
-        Dim sqlQuery As String = ur.ux.lm
+        Dim sqlQuery As String = ur.ux.lm_2
         If LIMIT > 0 Then
             If Is_MSSQL() Then TOP = ur.ux.jQ & LIMIT & ur.ux.gb
             If Not Is_MSSQL() Then LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
@@ -71,20 +71,20 @@ Partial Public Class Database
             If Not Is_MSSQL() Then
                 LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
                 If GroupBY <> Nothing Then
-                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln & LIMITstr
+                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln_2 & LIMITstr
                 Else
                     sqlQuery = sqlQuery + ur.ux.lO + LIMITstr
                 End If
             ElseIf Start <> 0 And finish <> 100 Then
-                sqlQuery = sqlQuery + ur.ux.lo & Start & ur.ux.lP
+                sqlQuery = sqlQuery + ur.ux.lo_2 & Start & ur.ux.lP
             End If
         End If
 
         Dim q As String = ur.ux.A
-        If sqlQuery = ur.ux.jL + TOP + ur.ux.lp Then
+        If sqlQuery = ur.ux.jL + TOP + ur.ux.lp_2 Then
             q = ur.ux.jL + TOP + ur.ux.lQ
         Else
-            q = ur.ux.lq + TOP + ur.ux.lR + sqlQuery + ur.ux.lr
+            q = ur.ux.lq_2 + TOP + ur.ux.lR + sqlQuery + ur.ux.lr_2
         End If
         Using MysqlReader As DbDataReader = QueryReaderStart(q, Nothing)
             Try
@@ -102,15 +102,15 @@ Partial Public Class Database
                     Dim messaggio As String = ur.ux.A
                     Dim datapc As String = ur.ux.A
                     Try
-                        If MysqlReader(ur.ux.EI).ToString().EndsWith(ur.ux.lS) Then
-                            pcname = AES.AES_Decrypt(MysqlReader(ur.ux.ls), pippa)
+                        If MysqlReader(ur.ux.EI).ToString().EndsWith(ur.ux.lS_2) Then
+                            pcname = AES.AES_Decrypt(MysqlReader(ur.ux.ls_3), pippa)
                             idep = AES.AES_Decrypt(MysqlReader(ur.ux.lT), pippa)
                             eventoid = AES.AES_Decrypt(MysqlReader(ur.ux.er), pippa)
                             tipo = AES.AES_Decrypt(MysqlReader(ur.ux.aQ), pippa)
-                            descrizione = AES.AES_Decrypt(MysqlReader(ur.ux.Ed), pippa)
+                            descrizione = AES.AES_Decrypt(MysqlReader(ur.ux.Ed_2), pippa)
                             utente = AES.AES_Decrypt(MysqlReader(ur.ux.Ct), pippa)
-                            dominio = AES.AES_Decrypt(MysqlReader.Item(ur.ux.lt).ToString(), pippa)
-                            processo = AES.AES_Decrypt(MysqlReader(ur.ux.iw), pippa)
+                            dominio = AES.AES_Decrypt(MysqlReader.Item(ur.ux.lt_2).ToString(), pippa)
+                            processo = AES.AES_Decrypt(MysqlReader(ur.ux.iw_2), pippa)
                             datapc = AES.AES_Decrypt(MysqlReader(ur.ux.EI), pippa)
                             messaggio = AES.AES_Decrypt(MysqlReader(ur.ux.r), pippa)
                             fonte = MysqlReader.Item(ur.ux.lU).ToString()
@@ -130,7 +130,7 @@ Partial Public Class Database
                 End While
 
             Catch ex As Exception
-                MsgBox(ur.ux.lu)
+                MsgBox(ur.ux.lu_2)
             End Try
         End Using
         Return lista.ToArray(GetType(CommonLibrary.ITAssetTool.DataType.Evento))
@@ -147,7 +147,7 @@ Partial Public Class Database
             If Not Is_MSSQL() Then LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
         End If
         If where Is Nothing Or where = ur.ux.A Then
-            where = ur.ux.lv
+            where = ur.ux.lv_2
         End If
         If where <> Nothing Then
             If Not where.ToString().ToLower().Contains(ur.ux.lW) Then
@@ -173,19 +173,19 @@ Partial Public Class Database
             If Not Is_MSSQL() Then
                 LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
                 If GroupBY <> Nothing Then
-                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln & LIMITstr
+                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln_2 & LIMITstr
                 Else
                     sqlQuery = sqlQuery + ur.ux.lO + LIMITstr
                 End If
             ElseIf Start <> 0 And finish <> 100 Then
-                sqlQuery = sqlQuery + ur.ux.lo & Start & ur.ux.lP
+                sqlQuery = sqlQuery + ur.ux.lo_2 & Start & ur.ux.lP
             End If
         End If
         Dim q As String = ur.ux.A
-        If sqlQuery = ur.ux.jL + TOP + ur.ux.lp Then
+        If sqlQuery = ur.ux.jL + TOP + ur.ux.lp_2 Then
             q = ur.ux.jL + TOP + ur.ux.lQ
         Else
-            q = ur.ux.lq + TOP + ur.ux.lR + sqlQuery + ur.ux.lw
+            q = ur.ux.lq_2 + TOP + ur.ux.lR + sqlQuery + ur.ux.lw_2
         End If
         Using MysqlReader As DbDataReader = QueryReaderStart(q, Nothing)
             Try
@@ -205,14 +205,14 @@ Partial Public Class Database
                     Dim datapc2 As String = ur.ux.A
                     Try
                         idep = MysqlReader.Item(ur.ux.lT)
-                        processo = MysqlReader(ur.ux.iw)
+                        processo = MysqlReader(ur.ux.iw_2)
                         pcname = MysqlReader(ur.ux.ED)
                         eventoid = MysqlReader(ur.ux.er)
                         datapc2 = Int(MysqlReader(ur.ux.EI))
                         messaggio = MysqlReader(ur.ux.r)
-                        dominio = MysqlReader(ur.ux.lt)
+                        dominio = MysqlReader(ur.ux.lt_2)
                         utente = MysqlReader(ur.ux.Ct)
-                        descrizione = MysqlReader(ur.ux.Ed)
+                        descrizione = MysqlReader(ur.ux.Ed_2)
                         tipo = MysqlReader(ur.ux.aQ)
                         datapc = MysqlReader(ur.ux.lU)
                         eventoItem = New CommonLibrary.ITAssetTool.DataType.Evento(pcname.ToString().ToUpper, idep, eventoid, tipo, descrizione, utente, dominio, processo, messaggio, datapc2, datapc, t)
@@ -224,7 +224,7 @@ Partial Public Class Database
                 End While
 
             Catch ex As Exception
-                MsgBox(ur.ux.lu)
+                MsgBox(ur.ux.lu_2)
             End Try
         End Using
         Return lista.ToArray(GetType(CommonLibrary.ITAssetTool.DataType.Evento))
@@ -232,7 +232,7 @@ Partial Public Class Database
 
 
     Public Function GetTarget(ByVal id_sam As Object, ByVal [type] As Object) As List(Of String)
-        Dim sqlQuery As String = ur.ux.lX & id_sam & ur.ux.lx & [type] & ur.ux.aT
+        Dim sqlQuery As String = ur.ux.lX_1 & id_sam & ur.ux.lx & [type] & ur.ux.aT
         Dim lista As New List(Of String)
         Dim id_software As String
         Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
@@ -242,14 +242,14 @@ Partial Public Class Database
                     lista.Add(id_software)
                 End While
             Catch ex As Exception
-                MsgBox(ur.ux.ly)
+                MsgBox(ur.ux.ly_2)
             End Try
         End Using
         Return lista
     End Function
 
     Public Function GetTargetStrict(ByVal id_sam As Object, ByVal id_software As Object, ByVal [type] As Object) As List(Of String)
-        Dim sqlQuery As String = ur.ux.lX & id_sam & ur.ux.lx & [type] & ur.ux.lZ & id_software & ur.ux.aT
+        Dim sqlQuery As String = ur.ux.lX_1 & id_sam & ur.ux.lx & [type] & ur.ux.lZ & id_software & ur.ux.aT
         Dim lista As New List(Of String)
         Dim id_detector As String
         Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
@@ -259,7 +259,7 @@ Partial Public Class Database
                     lista.Add(id_detector)
                 End While
             Catch ex As Exception
-                MsgBox(ur.ux.ly)
+                MsgBox(ur.ux.ly_2)
             End Try
         End Using
         Return lista

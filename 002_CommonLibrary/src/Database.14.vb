@@ -18,45 +18,45 @@ Partial Public Class Database
 
         If Is_MSSQL() Then
             Query(ur.ux.NE)
-            Query(ur.ux.Ne)
+            Query(ur.ux.Ne_2)
             Query(ur.ux.NF)
-            Query(ur.ux.Nf)
+            Query(ur.ux.Nf_2)
             Query(ur.ux.NG)
-            Query(ur.ux.Ng)
+            Query(ur.ux.Ng_2)
             Query(ur.ux.NH)
-            Query(ur.ux.Nh)
+            Query(ur.ux.Nh_2)
             Query(ur.ux.NI)
-            Query(ur.ux.Ni)
+            Query(ur.ux.Ni_2)
             Query(ur.ux.NJ)
-            Query(ur.ux.Nj)
+            Query(ur.ux.Nj_2)
             Query(ur.ux.NK)
-            Query(ur.ux.Nk)
+            Query(ur.ux.Nk_2)
             Query(ur.ux.NL)
-            Query(ur.ux.Nl)
-            Query(ur.ux.NM)
+            Query(ur.ux.Nl_2)
+            Query(ur.ux.NM_1)
             Query(ur.ux.Nm)
             Query(ur.ux.NN)
-            Query(ur.ux.Nn)
+            Query(ur.ux.Nn_2)
             Query(ur.ux.NO)
-            Query(ur.ux.No)
+            Query(ur.ux.No_2)
             Query(ur.ux.NP)
-            Query(ur.ux.Np)
+            Query(ur.ux.Np_2)
             Query(ur.ux.NQ)
-            Query(ur.ux.Nq)
+            Query(ur.ux.Nq_2)
             Query(ur.ux.NR)
-            Query(ur.ux.Nr)
+            Query(ur.ux.Nr_2)
             Query(ur.ux.NS)
-            Query(ur.ux.Ns)
+            Query(ur.ux.Ns_2)
             Query(ur.ux.NT)
-            Query(ur.ux.Nt)
+            Query(ur.ux.Nt_2)
             Query(ur.ux.NU)
-            Query(ur.ux.Nu)
+            Query(ur.ux.Nu_2)
             Query(ur.ux.NV)
-            Query(ur.ux.Nv)
+            Query(ur.ux.Nv_2)
             Query(ur.ux.NW)
-            Query(ur.ux.Nw)
+            Query(ur.ux.Nw_2)
             Query(ur.ux.NX)
-            Query(ur.ux.Nx)
+            Query(ur.ux.Nx_2)
 
             Using sr As New StreamReader(ur.ux.NY)
                 Dim line As String = ur.ux.A
@@ -66,7 +66,7 @@ Partial Public Class Database
                 Do
                     line = sr.ReadLine()
                     If line IsNot Nothing Then
-                        batch += ur.ux.Ny & Escape(i) & ur.ux.de & Escape(line) & ur.ux.NZ
+                        batch += ur.ux.Ny_2 & Escape(i) & ur.ux.de & Escape(line) & ur.ux.NZ
                     End If
                     i += 1
                     If batch.ToString.Length > 1 Then
@@ -85,60 +85,60 @@ Partial Public Class Database
                 sr.Close()
             End Using
 
-            Query(ur.ux.Nz)
-            Query(ur.ux.nA)
-            Query(ur.ux.na)
+            Query(ur.ux.Nz_2)
+            Query(ur.ux.nA_3)
+            Query(ur.ux.na_4)
             Query(ur.ux.nB)
-            Query(ur.ux.nb)
+            Query(ur.ux.nb_2)
             Query(ur.ux.nC)
-            Query(ur.ux.nc)
+            Query(ur.ux.nc_2)
             Query(ur.ux.nD)
-            Query(ur.ux.nd)
+            Query(ur.ux.nd_2)
         Else
-            Query(ur.ux.nE)
-            Query(ur.ux.ne)
-            Query(ur.ux.nF)
-            Query(ur.ux.nf)
-            Query(ur.ux.nG)
-            Query(ur.ux.ng)
-            Query(ur.ux.nH)
-            Query(ur.ux.nh)
-            Query(ur.ux.nI)
-            Query(ur.ux.ni)
-            Query(ur.ux.nJ)
-            Query(ur.ux.nj)
+            Query(ur.ux.nE_3)
+            Query(ur.ux.ne_4)
+            Query(ur.ux.nF_3)
+            Query(ur.ux.nf_4)
+            Query(ur.ux.nG_3)
+            Query(ur.ux.ng_4)
+            Query(ur.ux.nH_3)
+            Query(ur.ux.nh_4)
+            Query(ur.ux.nI_3)
+            Query(ur.ux.ni_4)
+            Query(ur.ux.nJ_3)
+            Query(ur.ux.nj_4)
 
-            Query(ur.ux.nK)
-            Query(ur.ux.nk)
-            Query(ur.ux.nL)
-            Query(ur.ux.nl)
-            Query(ur.ux.nM)
+            Query(ur.ux.nK_3)
+            Query(ur.ux.nk_4)
+            Query(ur.ux.nL_3)
+            Query(ur.ux.nl_4)
+            Query(ur.ux.nM_3)
             Query(ur.ux.Nm)
             Query(ur.ux.NN)
-            Query(ur.ux.Nn)
+            Query(ur.ux.Nn_2)
 
-            Query(ur.ux.nm)
+            Query(ur.ux.nm_4)
 
-            Query(ur.ux.nN)
-            Query(ur.ux.nn)
-            Query(ur.ux.nO)
+            Query(ur.ux.nN_3)
+            Query(ur.ux.nn_4)
+            Query(ur.ux.nO_3)
             Query(ur.ux.Jr)
 
-            Query(ur.ux.no)
-            Query(ur.ux.nP)
-            Query(ur.ux.np)
-            Query(ur.ux.nQ)
-            Query(ur.ux.nq)
-            Query(ur.ux.nR)
-            Query(ur.ux.nr)
-            Query(ur.ux.nS)
-            Query(ur.ux.ns)
+            Query(ur.ux.no_4)
+            Query(ur.ux.nP_3)
+            Query(ur.ux.np_4)
+            Query(ur.ux.nQ_3)
+            Query(ur.ux.nq_4)
+            Query(ur.ux.nR_3)
+            Query(ur.ux.nr_4)
+            Query(ur.ux.nS_3)
+            Query(ur.ux.ns_4)
 
             Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.my, 0)
 
             Dim Versione As String
             Versione = Guid.NewGuid.ToString.Replace(ur.ux.Ck, ur.ux.A).ToUpper
-            SetConfig(ur.ux.mZ, ur.ux.mz, ur.ux.CF, ur.ux.A, 25, ur.ux.A, ur.ux.A, ur.ux.NA, ur.ux.CF, ur.ux.A, ur.ux.CF, Versione, ur.ux.A, ur.ux.A, ur.ux.A, ur.ux.A, ur.ux.CF, ur.ux.A, ur.ux.A, ur.ux.A, ur.ux.BE, ur.ux.A, ur.ux.Na)
+            SetConfig(ur.ux.mZ, ur.ux.mz_2, ur.ux.CF, ur.ux.A, 25, ur.ux.A, ur.ux.A, ur.ux.NA, ur.ux.CF, ur.ux.A, ur.ux.CF, Versione, ur.ux.A, ur.ux.A, ur.ux.A, ur.ux.A, ur.ux.CF, ur.ux.A, ur.ux.A, ur.ux.A, ur.ux.BE, ur.ux.A, ur.ux.Na_2)
 
             Connessione_.Close()
 
@@ -151,7 +151,7 @@ Partial Public Class Database
 
     Public Function Get_Last_Id_ComputerName(ComputerName) As Long
 
-        Dim strSQL = ur.ux.nT & Trim(Escape(ComputerName)) & ur.ux.aT
+        Dim strSQL = ur.ux.nT_3 & Trim(Escape(ComputerName)) & ur.ux.aT
 
         Dim Ret As Long = 0
         Using reader2 As DbDataReader = QueryReaderStart(strSQL, Nothing)
@@ -187,7 +187,7 @@ Partial Public Class Database
                 End If
 
                 Dim Command As SQLiteCommand = cn.CreateCommand()
-                Command.CommandText = ur.ux.nt
+                Command.CommandText = ur.ux.nt_4
                 Command.ExecuteNonQuery()
                 Command.Dispose()
 
@@ -206,9 +206,9 @@ Partial Public Class Database
         Dim strSQL As String
 
         If Is_MSSQL() Then
-            strSQL = ur.ux.nU
+            strSQL = ur.ux.nU_3
         Else
-            strSQL = ur.ux.nu
+            strSQL = ur.ux.nu_4
         End If
 
         Dim Ret As String = ur.ux.A
@@ -217,7 +217,7 @@ Partial Public Class Database
         }
         Using reader2 As DbDataReader = QueryReaderStart(strSQL, Parameters)
             If reader2.Read Then
-                Ret = reader2.Item(ur.ux.fM).ToString.Trim
+                Ret = reader2.Item(ur.ux.fM_1).ToString.Trim
             End If
         End Using
         If Ret = ur.ux.A Then
@@ -238,54 +238,54 @@ Partial Public Class Database
 
         Select Case table
             Case TableList.Computer
-                strFrom = ur.ux.nV
+                strFrom = ur.ux.nV_3
             Case TableList.Config
-                strFrom = ur.ux.nv
+                strFrom = ur.ux.nv_4
             Case TableList.Connected
-                strFrom = ur.ux.nW
+                strFrom = ur.ux.nW_3
             Case TableList.Dashboard
-                strFrom = ur.ux.nw
+                strFrom = ur.ux.nw_4
             Case TableList.OperatingSystem
-                strFrom = ur.ux.nX
+                strFrom = ur.ux.nX_3
             Case TableList.Report
-                strFrom = ur.ux.nx
+                strFrom = ur.ux.nx_4
             Case TableList.Security
-                strFrom = ur.ux.nY
+                strFrom = ur.ux.nY_3
             Case TableList.Software
                 strFrom = ur.ux.io
             Case TableList.SoftwarePc
-                strFrom = ur.ux.ny
+                strFrom = ur.ux.ny_4
             Case TableList.Exclusion
-                strFrom = ur.ux.nZ
+                strFrom = ur.ux.nZ_3
             Case TableList.SAM_TARGET
-                strFrom = ur.ux.nz
+                strFrom = ur.ux.nz_4
             Case TableList.SAM
                 strFrom = ur.ux.HU
             Case TableList.Reference
                 strFrom = ur.ux.OA
             Case TableList.Note
-                strFrom = ur.ux.Oa
+                strFrom = ur.ux.Oa_2
             Case TableList.Login
                 strFrom = ur.ux.OB
             Case TableList.Tab_Var
-                strFrom = ur.ux.Ob
+                strFrom = ur.ux.Ob_2
             Case TableList.Syslog
                 strFrom = ur.ux.OC
             Case TableList.SyslogConfig
-                strFrom = ur.ux.Oc
+                strFrom = ur.ux.Oc_2
             Case TableList.Smnp
                 strFrom = ur.ux.OD
             Case TableList.Share
-                strFrom = ur.ux.Od
+                strFrom = ur.ux.Od_2
             Case TableList.SoftwarePcT
                 strFrom = ur.ux.OE
         End Select
 
         If top IsNot Nothing Then
-            strFrom = ur.ux.Oe + top + ur.ux.[OF]
+            strFrom = ur.ux.Oe_2 + top + ur.ux.[OF]
         End If
 
-        strSQL = ur.ux.[Of] + strFrom + ur.ux.gb
+        strSQL = ur.ux.Of_2 + strFrom + ur.ux.gb
         If where <> Nothing Then
             If where.Trim.Length > 0 Then
                 strSQL &= ur.ux.Df + where
@@ -297,13 +297,13 @@ Partial Public Class Database
             If reader IsNot Nothing Then
                 Try
                     While reader.Read
-                        temp = reader.Item(ur.ux.Ei).ToString
+                        temp = reader.Item(ur.ux.Ei_2).ToString
                     End While
 
                 Catch ex As Exception
                     Console.WriteLine(Now & ur.ux.DB & ex.ToString)
                     Logger.Log(Logger.ErrorLevel.LOG_ERR, ur.ux.OG & ex.Message, 5688)
-                    temp = ur.ux.Og
+                    temp = ur.ux.Og_2
                 End Try
 
             Else
@@ -318,7 +318,7 @@ Partial Public Class Database
 
     Public Function GetSNMPAuth(ByVal user As String)
 
-        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oh, Nothing, Nothing, ur.ux.A)
+        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oh_2, Nothing, Nothing, ur.ux.A)
 
         For Each riga In dbg
             Dim value As String = AES.AES_Decrypt(riga.Value, pippa)
@@ -331,7 +331,7 @@ Partial Public Class Database
 
     Public Function GetSNMPPriv(ByVal user As String)
 
-        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oi, Nothing, Nothing, ur.ux.A)
+        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oi_2, Nothing, Nothing, ur.ux.A)
 
         For Each riga In dbg
             Dim value As String = AES.AES_Decrypt(riga.Value, pippa)
@@ -346,10 +346,10 @@ Partial Public Class Database
 
         Dim currentConnctionString As String = GetConnectionString(Nothing, Nothing, False)
 
-        Dim sqlite_conn As New SQLiteConnection(ur.ux.Oj)
+        Dim sqlite_conn As New SQLiteConnection(ur.ux.Oj_2)
         sqlite_conn.Open()
 
-        Dim fileConnection As New SQLiteConnection(ur.ux.Dr & System.AppDomain.CurrentDomain.BaseDirectory & ur.ux.OK)
+        Dim fileConnection As New SQLiteConnection(ur.ux.Dr & System.AppDomain.CurrentDomain.BaseDirectory & ur.ux.OK_1)
 
         fileConnection.Open()
         fileConnection.BackupDatabase(sqlite_conn, ur.ux.Ok, ur.ux.Ok, -1, Nothing, -1)
@@ -409,7 +409,7 @@ Partial Public Class Database
 
             where_sel_for_select = ur.ux.A
             If Not Is_MSSQL() Then
-                where_sel_for_select = select_software + ur.ux.Om
+                where_sel_for_select = select_software + ur.ux.Om_2
             Else
                 where_sel_for_select = select_software + ur.ux.[ON]
             End If
@@ -427,14 +427,14 @@ Partial Public Class Database
 
             where_sel_for_select = ur.ux.A
             If Not Is_MSSQL() Then
-                where_sel_for_select = select_software + ur.ux.[On]
+                where_sel_for_select = select_software + ur.ux.On_2
 
             Else
                 where_sel_for_select = select_software + ur.ux.OO
             End If
 
             If where_select.Length > 0 Then
-                str = ur.ux.Oo + where_select + ur.ux.OP + where_sel_for_select
+                str = ur.ux.Oo_2 + where_select + ur.ux.OP + where_sel_for_select
             Else
                 str = ur.ux.jM + where_sel_for_select
             End If
@@ -444,9 +444,9 @@ Partial Public Class Database
         Dim strSQL As String
 
         If Not Is_MSSQL() Then
-            strSQL = ur.ux.Op + str
+            strSQL = ur.ux.Op_2 + str
         Else
-            strSQL = ur.ux.OQ + str
+            strSQL = ur.ux.OQ_1 + str
         End If
 
 
@@ -459,7 +459,7 @@ Partial Public Class Database
                                                  , Trim(reader.Item(ur.ux.jP)) _
                                                  , Trim(reader.Item(ur.ux.CH)))
 
-                    id_software = CType(reader.Item(ur.ux.Ei), Integer)
+                    id_software = CType(reader.Item(ur.ux.Ei_2), Integer)
 
                     CS.SetIdSoftware(id_software)
 
@@ -491,7 +491,7 @@ Partial Public Class Database
                             End Try
 
                             Try
-                                If listStatus(id_software & ur.ux.I & pc.Id & ur.ux.[Or]) = ur.ux.kO Then
+                                If listStatus(id_software & ur.ux.I & pc.Id & ur.ux.Or_2) = ur.ux.kO Then
                                     CS.RemovedAddPC(pc)
                                     UpdateNotApproved(pc.Serial, tot + 1)
                                 End If
@@ -512,7 +512,7 @@ Partial Public Class Database
                                 CS.CurrentlyInstallAddPC(pc)
                             End If
 
-                            chiave = id_software & ur.ux.I & pc.Id & ur.ux.[Or]
+                            chiave = id_software & ur.ux.I & pc.Id & ur.ux.Or_2
                             If listStatus.ContainsKey(chiave) AndAlso listStatus(chiave) = ur.ux.kO Then
                                 CS.RemovedAddPC(pc)
                                 UpdateNotApproved(pc.Serial, tot + 1)
@@ -530,11 +530,11 @@ Partial Public Class Database
         End Using
 
         For Each CS In ComputerSoftware
-            str = ur.ux.Os + Escape(CS.NomeSoftware) + ur.ux.OT + Escape(CS.VersioneSoftware) + ur.ux.Ot + Escape(CS.Vendor) + ur.ux.aT
+            str = ur.ux.Os_2 + Escape(CS.NomeSoftware) + ur.ux.OT + Escape(CS.VersioneSoftware) + ur.ux.Ot_2 + Escape(CS.Vendor) + ur.ux.aT
             strSQL = ur.ux.OU + str
             Using reader2 As DbDataReader = QueryReaderStart(strSQL, Nothing)
                 While reader2.Read
-                    CS.SetIdSoftware(reader2.Item(ur.ux.Ei))
+                    CS.SetIdSoftware(reader2.Item(ur.ux.Ei_2))
                 End While
             End Using
 
@@ -576,7 +576,7 @@ Partial Public Class Database
         Dim str As String = Nothing
         Dim str2 As String = Nothing
         Dim select_software As String = Nothing
-        If Not String.IsNullOrEmpty(softwareNameX) Then select_software = ur.ux.Ou & Escape(softwareNameX) & ur.ux.Ez
+        If Not String.IsNullOrEmpty(softwareNameX) Then select_software = ur.ux.Ou_2 & Escape(softwareNameX) & ur.ux.Ez
 
         Dim where_sel_for_select As String = ur.ux.A
 
@@ -585,14 +585,14 @@ Partial Public Class Database
             If Not Is_MSSQL() Then
                 where_sel_for_select = select_software + ur.ux.OV
             Else
-                where_sel_for_select = select_software + ur.ux.Ov
+                where_sel_for_select = select_software + ur.ux.Ov_2
             End If
         Else
             If Not Is_MSSQL() Then
                 where_sel_for_select = select_software + ur.ux.OW
 
             Else
-                where_sel_for_select = select_software + ur.ux.Ow
+                where_sel_for_select = select_software + ur.ux.Ow_2
 
             End If
         End If
@@ -610,7 +610,7 @@ Partial Public Class Database
         If Not Is_MSSQL() Then
             strSQL = ur.ux.OX + str
         Else
-            strSQL = ur.ux.Ox + str + ur.ux.OY
+            strSQL = ur.ux.Ox_2 + str + ur.ux.OY
         End If
 
         Dim ComputerSoftware As List(Of ReportSoftware) = New List(Of ReportSoftware)
@@ -654,7 +654,7 @@ Partial Public Class Database
                             End Try
 
                             Try
-                                If listStatus(strSoft & ur.ux.I & pc.Id & ur.ux.[Or]) = ur.ux.kO Then
+                                If listStatus(strSoft & ur.ux.I & pc.Id & ur.ux.Or_2) = ur.ux.kO Then
                                     CS.RemovedAddPC(pc)
                                     UpdateNotApproved(pc.Serial, 1)
                                 End If
@@ -673,7 +673,7 @@ Partial Public Class Database
                                 CS.CurrentlyInstallAddPC(pc)
                             End If
 
-                            chiave = strSoft & ur.ux.I & pc.Id & ur.ux.[Or]
+                            chiave = strSoft & ur.ux.I & pc.Id & ur.ux.Or_2
                             If listStatus.ContainsKey(chiave) AndAlso listStatus(chiave) = ur.ux.kO Then
                                 CS.RemovedAddPC(pc)
                                 UpdateNotApproved(pc.Serial, 1)
@@ -685,7 +685,7 @@ Partial Public Class Database
 
             Catch ex As Exception
                 Console.WriteLine(ex)
-                Logger.Log(Logger.ErrorLevel.LOG_ERR, ur.ux.Oy & strSQL & ur.ux.DB & ex.Message, 0)
+                Logger.Log(Logger.ErrorLevel.LOG_ERR, ur.ux.Oy_2 & strSQL & ur.ux.DB & ex.Message, 0)
 
             End Try
         End Using

@@ -22,19 +22,19 @@ Partial Public Class Database
     End If
 
     If where Is Nothing OrElse Not where.ToString.Contains(ux.ED) Then
-      sql = ux.jL & limit_sql & ux.jq
+      sql = ux.jL & limit_sql & ux.jq_2
     Else
       If Is_MSSQL Then
-        sql = ux.jL & limit_sql & If(where IsNot Nothing AndAlso CBool(CallByName(where, ux.jR, CallType.Get, ux.ED)), ux.jS, ux.jr)
+        sql = ux.jL & limit_sql & If(where IsNot Nothing AndAlso CBool(CallByName(where, ux.jR_2, CallType.Get, ux.ED)), ux.jS, ux.jr_3)
       Else
-        sql = ux.jL & limit_sql & ux.js
+        sql = ux.jL & limit_sql & ux.js_2
       End If
     End If
 
     If where <> Nothing Then
       If QueryByName = True Then
         If CallByName(CallByName(where, ux.En, CallType.Get), ux.EO, CallType.Get) > 0 Then
-          sql = ux.jT & ManagementDate.vk(where, Nothing, False) & ux.jt
+          sql = ux.jT & ManagementDate.vk(where, Nothing, False) & ux.jt_2
         End If
       ElseIf CallByName(CallByName(where, ux.En, CallType.Get), ux.EO, CallType.Get) > 0 Then
         sql = sql & ux.Df & ManagementDate.vk(where, Nothing, False)
@@ -56,9 +56,9 @@ Partial Public Class Database
       Try
         While reader.Read
           If where IsNot Nothing AndAlso where.ToString.Contains(ux.ED) Then
-            res = New Software(reader.Item(ux.ju), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp), reader(ux.EI))
+            res = New Software(reader.Item(ux.ju_2), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp_2), reader(ux.EI))
           Else
-            res = New Software(reader.Item(ux.Ei), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp), reader(ux.EI))
+            res = New Software(reader.Item(ux.Ei_2), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp_2), reader(ux.EI))
           End If
           If Not idsoft.Contains(res.Id_Software) Then
             idsoft.Add(res.Id)
@@ -83,7 +83,7 @@ Partial Public Class Database
     If where Is Nothing OrElse Not where.ToString.Contains(ux.ED) Then
       sql = ux.jV
     Else
-      sql = ux.jv
+      sql = ux.jv_2
     End If
     If where <> Nothing AndAlso where.Trim.Length > 0 Then
       sql = sql & ux.Df & ManagementDate.vk(where, Nothing, False)
@@ -99,16 +99,16 @@ Partial Public Class Database
       Try
         While reader.Read
           If where IsNot Nothing AndAlso where.ToString.Contains(ux.ED) Then
-            res = New Software(reader.Item(ux.ju), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp), reader(ux.EI))
+            res = New Software(reader.Item(ux.ju_2), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp_2), reader(ux.EI))
           Else
-            res = New Software(reader.Item(ux.Ei), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp), reader(ux.EI))
+            res = New Software(reader.Item(ux.Ei_2), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp_2), reader(ux.EI))
           End If
           listRes.Add(res)
         End While
         softwareRes = listRes.ToArray(GetType(Software))
       Catch ex As Exception
         MsgBox(ux.jW, MsgBoxStyle.OkOnly)
-        Logger.Log(Logger.ErrorLevel.LOG_ERR, ux.jw & sql & ux.DB & ex.Message, 0)
+        Logger.Log(Logger.ErrorLevel.LOG_ERR, ux.jw_2 & sql & ux.DB & ex.Message, 0)
         Return False
       End Try
     End Using
@@ -121,7 +121,7 @@ Partial Public Class Database
     If where Is Nothing OrElse Not where.ToString.Contains(ux.ED) Then
       sql = ux.jV
     Else
-      sql = ux.jX
+      sql = ux.jX_2
     End If
 
     If where <> Nothing AndAlso CallByName(CallByName(where, ux.En, CallType.Get), ux.EO, CallType.Get) > 0 Then
@@ -138,14 +138,14 @@ Partial Public Class Database
       Try
         While reader.Read
           If where IsNot Nothing AndAlso where.ToString.Contains(ux.ED) Then
-            res = New Software(reader.Item(ux.ju), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp), reader(ux.EI))
+            res = New Software(reader.Item(ux.ju_2), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp_2), reader(ux.EI))
           Else
-            res = New Software(reader.Item(ux.Ei), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp), reader(ux.EI))
+            res = New Software(reader.Item(ux.Ei_2), reader(ux.jo), reader(ux.jP), reader(ux.CH), reader(ux.jp_2), reader(ux.EI))
           End If
           listRes.Add(res)
         End While
       Catch ex As Exception
-        MsgBox(ux.jx, MsgBoxStyle.OkOnly)
+        MsgBox(ux.jx_3, MsgBoxStyle.OkOnly)
         Logger.Log(Logger.ErrorLevel.LOG_ERR, ux.jY & sql & ux.DB & ex.Message, 0)
       End Try
     End Using
@@ -175,18 +175,18 @@ Partial Public Class Database
     Dim params As List(Of DbParameter) = New List(Of DbParameter)
     AddParameters(params, New Dictionary(Of String, Object) From {
                       {ux.Gp, Id_Computer},
-                      {ux.jy, DeviceID},
+                      {ux.jy_2, DeviceID},
                       {ux.jZ, Availability},
-                      {ux.jz, Architecture},
+                      {ux.jz_2, Architecture},
                       {ux.KA, CpuStatus},
-                      {ux.Ka, CurrentClockSpeed},
+                      {ux.Ka_2, CurrentClockSpeed},
                       {ux.KB, MaxClockSpeed},
-                      {ux.Kb, L2CacheSize},
+                      {ux.Kb_2, L2CacheSize},
                       {ux.GQ, Name.ToString.Replace(ux.KC, ux.A).Replace(ux.KC, ux.A)},
                       {ux.fm, DatePC}
                     })
 
-    Dim myre As Object = Query(ux.Kc, params.ToArray)
+    Dim myre As Object = Query(ux.Kc_2, params.ToArray)
     Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.KD & Id_Computer & ux.DB & Escape(Name), 0)
     If myre Is Nothing Then
       Return False
@@ -207,13 +207,13 @@ Partial Public Class Database
     Dim params As List(Of DbParameter) = New List(Of DbParameter)
     AddParameters(params, New Dictionary(Of String, Object) From {
                       {ux.Gp, Id_Computer},
-                      {ux.Kd, Label},
+                      {ux.Kd_2, Label},
                       {ux.hH, Size},
                       {ux.KE, Free},
                       {ux.fm, DatePC}
                     })
 
-    Dim myre As Object = Query(ux.Ke, params.ToArray)
+    Dim myre As Object = Query(ux.Ke_2, params.ToArray)
     Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.KF & Id_Computer & ux.DB & Escape(Label), 0)
     If myre Is Nothing Then
       Return False
@@ -234,11 +234,11 @@ Partial Public Class Database
     Dim params As List(Of DbParameter) = New List(Of DbParameter)
     AddParameters(params, New Dictionary(Of String, Object) From {
                   {ux.Gp, Id_Computer},
-                  {ux.Kf, DeviceId},
+                  {ux.Kf_2, DeviceId},
                   {ux.KG, FriendlyName},
-                  {ux.Kg, MediaType},
+                  {ux.Kg_2, MediaType},
                   {ux.KH, SerialNumber},
-                  {ux.Kh, FirmwareVersion},
+                  {ux.Kh_2, FirmwareVersion},
                   {ux.hH, Size},
                   {ux.fm, DatePC}
                 })
@@ -265,16 +265,16 @@ Partial Public Class Database
     AddParameters(params, New Dictionary(Of String, Object) From {
                   {ux.Gp, Id_Computer},
                   {ux.GQ, Name},
-                  {ux.Ki, Caption},
+                  {ux.Ki_2, Caption},
                   {ux.hi, Description},
                   {ux.KJ, Command},
                   {ux.hJ, Location},
-                  {ux.Kj, UserST},
+                  {ux.Kj_2, UserST},
                   {ux.fm, DatePC}
                 })
 
     Dim myre As Object = Query(ux.KK, params.ToArray)
-    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kk & Id_Computer & ux.DB & Escape(Name), 0)
+    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kk_2 & Id_Computer & ux.DB & Escape(Name), 0)
     If myre Is Nothing Then
       Return False
     Else
@@ -308,16 +308,16 @@ Partial Public Class Database
     AddParameters(params, New Dictionary(Of String, Object) From {
                   {ux.KL, ObjectTM},
                   {ux.GQ, Name},
-                  {ux.Kl, Query},
+                  {ux.Kl_2, Query},
                   {ux.KM, Email},
-                  {ux.Km, Concatenation},
+                  {ux.Km_2, Concatenation},
                   {ux.GT, Enabled},
                   {ux.KN, Recurrence},
-                  {ux.Kn, Reset},
-                  {ux.KO, Recover}
+                  {ux.Kn_2, Reset},
+                  {ux.KO_1, Recover}
                 })
 
-    Dim myre As Object = Me.Query(ux.Ko, params.ToArray)
+    Dim myre As Object = Me.Query(ux.Ko_2, params.ToArray)
     Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.KP & ObjectTM & ux.DB & Escape(Name), 0)
     If myre Is Nothing Then
       Return False
@@ -347,9 +347,9 @@ Partial Public Class Database
     ByVal Recover As Object,
     ByVal old_query As Object) As Boolean
 
-    Dim myre As Object = Me.Query(ux.Kp & Escape(Query) & ux.KQ & Concatenation & ux.Kq & Enabled & ux.KR & Recurrence & ux.Kr & Reset & ux.KS & Recover & ux.Ks & Escape(old_query) & ux.KT & ObjectTM & ux.hz & Escape(Name) & ux.aT
+    Dim myre As Object = Me.Query(ux.Kp_2 & Escape(Query) & ux.KQ & Concatenation & ux.Kq_2 & Enabled & ux.KR & Recurrence & ux.Kr_2 & Reset & ux.KS & Recover & ux.Ks_2 & Escape(old_query) & ux.KT & ObjectTM & ux.hz & Escape(Name) & ux.aT
                                )
-    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kt & ObjectTM & ux.DB & Escape(Name), 0)
+    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kt_2 & ObjectTM & ux.DB & Escape(Name), 0)
     If myre Is Nothing Then
       Return False
     Else
@@ -364,13 +364,13 @@ Partial Public Class Database
     Dim params As List(Of DbParameter) = New List(Of DbParameter)
     AddParameters(params, New Dictionary(Of String, Object) From {
                       {ux.KU, Code},
-                      {ux.Ku, Field},
+                      {ux.Ku_2, Field},
                       {ux.KV, Value}
                     })
 
-    Dim myre As Object = Query(ux.Kv, params.ToArray)
+    Dim myre As Object = Query(ux.Kv_2, params.ToArray)
     If Code <> ux.KW Then
-      Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kw & Code & ux.DB & Escape(Field), 0)
+      Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kw_2 & Code & ux.DB & Escape(Field), 0)
     End If
 
     If myre Is Nothing Then
@@ -390,10 +390,10 @@ Partial Public Class Database
     End If
     Dim myre As Object = Nothing
 
-    Dim myComputer As Computer() = GetComputer(ux.Kx & Escape(Field) & ux.aT, False)
+    Dim myComputer As Computer() = GetComputer(ux.Kx_2 & Escape(Field) & ux.aT, False)
 
     If myComputer.Count > 0 Then
-      myre = Me.Query(ux.KY & myComputer(0).ComputerName & ux.Ky & Escape(Value) & ux.aT
+      myre = Me.Query(ux.KY & myComputer(0).ComputerName & ux.Ky_2 & Escape(Value) & ux.aT
                    )
     End If
     If myre Is Nothing Then

@@ -17,9 +17,9 @@ Partial Public Class Database
     Private queueList As Queue = New Queue()
     Private DBType As DBTypes = DBTypes.SQLite
     Private connessione As DbConnection
-    Private tocco As String = ur.ux.Dg()
+    Private tocco As String = ur.ux.Dg_2()
     Public pippa As String = ur.ux.A()
-    Public ReadOnly DatabaseFilename As String = ur.ux.DH()
+    Public ReadOnly DatabaseFilename As String = ur.ux.DH_1()
     Private Name_ As String
     Private Enabled_ As Boolean
     Private DHCPEnabled_ As String
@@ -42,7 +42,7 @@ Partial Public Class Database
     End Sub
 
     Public Function TEST_GetPC(where As String) As Computer()
-        Dim query_select = ur.ux.DF()
+        Dim query_select = ur.ux.DF_1()
         If Not String.IsNullOrEmpty(where) Then
             query_select += ur.ux.Df() & where
         End If
@@ -90,28 +90,28 @@ Partial Public Class Database
             Me.MSSQL_parameters = MSSQL_parameters
             DBType = DBTypes.MSSQL
         End If
-        Dim segment As String = cerchio(ur.ux.Dh(), 1)
+        Dim segment As String = cerchio(ur.ux.Dh_2(), 1)
         Dim quoted As String = ur.ux.DI() & segment & ur.ux.DI()
-        Dim prefix As String = rombo(linea(ur.ux.Di(), quoted, ur.ux.DJ()))
-        segment = cerchio(ur.ux.Dj(), 9)
+        Dim prefix As String = rombo(linea(ur.ux.Di_2(), quoted, ur.ux.DJ()))
+        segment = cerchio(ur.ux.Dj_2(), 9)
         Dim combined As String = prefix & segment & ur.ux.DI()
         pippa = decypher(combined & tocco)
         Try
             CreateDbIfNotExists(MSSQL_parameters)
         Catch ex As Exception
             If Environment.UserInteractive Then
-                MsgBox(ur.ux.DK() & ex.Message, MsgBoxStyle.Critical, ur.ux.an())
+                MsgBox(ur.ux.DK_1() & ex.Message, MsgBoxStyle.Critical, ur.ux.an())
             Else
-                Logger.Log(Logger.ErrorLevel.LOG_CRIT, ur.ux.Dk() & ex.ToString(), 0)
+                Logger.Log(Logger.ErrorLevel.LOG_CRIT, ur.ux.Dk_2() & ex.ToString(), 0)
             End If
         End Try
     End Sub
 
     Public Function rombo(var As Object) As String
         If var.ToString().Contains(ur.ux.DL()) Then
-            var = var.ToString().Replace(ur.ux.DL(), ur.ux.Dl())
+            var = var.ToString().Replace(ur.ux.DL(), ur.ux.Dl_2())
         Else
-            var = var.ToString().Replace(ur.ux.Dl(), ur.ux.DL())
+            var = var.ToString().Replace(ur.ux.Dl_2(), ur.ux.DL())
         End If
         Return CStr(var)
     End Function
@@ -128,7 +128,7 @@ Partial Public Class Database
             result = result & ur.ux.DM() & var2
         End If
         If var2 = var1 And var1 = var2 Then
-            result &= ur.ux.Dm()
+            result &= ur.ux.Dm_2()
         Else
             result = result & ur.ux.DM() & var3
         End If
@@ -141,7 +141,7 @@ Partial Public Class Database
         For i As Integer = 1 To Len(to_cypher)
             If Int(i / 2) = i / 2 Then
                 If Asc(Mid(to_cypher, i, 1)) - 1 = 47 Then
-                    result &= ur.ux.Dl()
+                    result &= ur.ux.Dl_2()
                 Else
                     result &= Chr(Asc(Mid(to_cypher, i, 1)) - 1)
                 End If
@@ -189,10 +189,10 @@ Partial Public Class Database
                 instanceMSSql_ = New Database(Is_MSSQLParam, MSSQL_parameters)
                 Dim instanceParts As String() = MSSQL_parameters.MSSqlIstance.Split("\"c)
                 If instanceParts.Length = 0 Then
-                    Throw New ArgumentException(ur.ux.Dn(), ur.ux.[DO]())
+                    Throw New ArgumentException(ur.ux.Dn_2(), ur.ux.[DO]())
                 End If
                 If Not WaitForSQLService(instanceParts(0), CInt(MSSQL_parameters.SQLPort), 3, 10000) Then
-                    Dim message As String = String.Format(ur.ux.[Do](), MSSQL_parameters.SQLPort)
+                    Dim message As String = String.Format(ur.ux.Do_2(), MSSQL_parameters.SQLPort)
                     Console.WriteLine(String.Format(ur.ux.DP(), Now, message))
                     Logger.Log(Logger.ErrorLevel.LOG_CRIT, message, 0)
                 End If
@@ -224,7 +224,7 @@ Partial Public Class Database
         If str Is Nothing Then
             Return str
         Else
-            str = str.Replace(ur.ux.aT(), ur.ux.Dp())
+            str = str.Replace(ur.ux.aT(), ur.ux.Dp_2())
             Return str.Trim()
         End If
     End Function
@@ -282,8 +282,8 @@ Partial Public Class Database
             End Using
             Return affectedRows
         Catch ex As Exception
-            If Not ex.ToString().Contains(ur.ux.Dq()) Then
-                Console.WriteLine(String.Format(ur.ux.DR(), Now, ex.Message))
+            If Not ex.ToString().Contains(ur.ux.Dq_2()) Then
+                Console.WriteLine(String.Format(ur.ux.DR_1(), Now, ex.Message))
             End If
             Return -1
         Finally
@@ -299,9 +299,9 @@ Partial Public Class Database
             Dim extraOptions As String = ur.ux.A()
             Try
                 If MSSQL_parameters.SQLUser = ur.ux.Ck() Then
-                    extraOptions = ur.ux.Ds()
+                    extraOptions = ur.ux.Ds_2()
                 End If
-                connectionString = ur.ux.DT() & MSSQL_parameters.MSSqlIstance & ur.ux.Dt() & MSSQL_parameters.SQLPort & ur.ux.DU() & MSSQL_parameters.SQLUser & ur.ux.Du() & MSSQL_parameters.SQLPassword & ur.ux.DV() & extraOptions
+                connectionString = ur.ux.DT() & MSSQL_parameters.MSSqlIstance & ur.ux.Dt_2() & MSSQL_parameters.SQLPort & ur.ux.DU() & MSSQL_parameters.SQLUser & ur.ux.Du_2() & MSSQL_parameters.SQLPassword & ur.ux.DV() & extraOptions
             Catch ex As Exception
                 Console.WriteLine(ex.ToString())
             End Try
@@ -315,7 +315,7 @@ Partial Public Class Database
     End Sub
 
     Public Function RESET_MSSQL() As Object
-        Query(ur.ux.Dv())
+        Query(ur.ux.Dv_2())
         Return 0
     End Function
 
@@ -335,7 +335,7 @@ Partial Public Class Database
                     Throw New Exception(ur.ux.DW())
                 End If
                 If GetIsMSSQL() AndAlso Not WaitForSQLService(connessione.DataSource.Split(","c)(0), CInt(MSSQL_parameters.SQLPort), 3, 10000) Then
-                    Logger.Log(Logger.ErrorLevel.LOG_CRIT, String.Format(ur.ux.Dw(), Now, MSSQL_parameters.SQLPort), 0)
+                    Logger.Log(Logger.ErrorLevel.LOG_CRIT, String.Format(ur.ux.Dw_2(), Now, MSSQL_parameters.SQLPort), 0)
                     SQLServerDown = True
                     Return Nothing
                 End If
@@ -352,7 +352,7 @@ Partial Public Class Database
                 If attempt < maxRetries Then
                     Thread.Sleep(retryDelay)
                 Else
-                    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.ux.Dx() & ex.ToString(), 0)
+                    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.ux.Dx_2() & ex.ToString(), 0)
                 End If
             End Try
         Next
@@ -366,7 +366,7 @@ Partial Public Class Database
     Public Sub DeleteConnected(ComputerNames As IEnumerable(Of String))
         Dim sql As String = ur.ux.A()
         For Each computerName As String In ComputerNames
-            sql = sql & ur.ux.DY() & Escape(computerName) & ur.ux.Dy()
+            sql = sql & ur.ux.DY_1() & Escape(computerName) & ur.ux.Dy()
         Next
         Try
             If sql.ToString().Length > 0 Then
@@ -383,7 +383,7 @@ Partial Public Class Database
                 FastWrite(query)
             End If
         Catch ex As Exception
-            Console.WriteLine(CStr(Now) & ur.ux.Dz() & query)
+            Console.WriteLine(CStr(Now) & ur.ux.Dz_2() & query)
         End Try
     End Sub
 
@@ -392,23 +392,23 @@ Partial Public Class Database
         Try
             Query(sql)
         Catch ex As Exception
-            Console.WriteLine(CStr(Now) & ur.ux.da() & sql)
+            Console.WriteLine(CStr(Now) & ur.ux.da_2() & sql)
         End Try
     End Sub
 
     Public Sub DeleteTargetSAM(id_sam As Integer)
-        Dim sql As String = ur.ux.dB() & Escape(CStr(id_sam)) & ur.ux.Dy()
+        Dim sql As String = ur.ux.dB_2() & Escape(CStr(id_sam)) & ur.ux.Dy()
         Try
             Query(sql)
         Catch ex As Exception
-            Console.WriteLine(CStr(Now) & ur.ux.db() & sql)
+            Console.WriteLine(CStr(Now) & ur.ux.db_3() & sql)
         End Try
     End Sub
 
     Public Sub AddTargetIfNotExists(ID_sam As Object, ID_software As Object, type As Object, lista_target As Object, OS As Object)
         Dim sql As String = ur.ux.A()
-        sql = sql & ur.ux.dC() & Escape(CStr(ID_sam)) & ur.ux.dc()
-        If CallByName(lista_target, ur.ux.ck(), CallType.Get) > 0 Then
+        sql = sql & ur.ux.dC_1() & Escape(CStr(ID_sam)) & ur.ux.dc()
+        If CallByName(lista_target, ur.ux.ck_3(), CallType.Get) > 0 Then
             For Each target As KeyValuePair(Of Integer, List(Of String)) In lista_target
                 Dim softwareId As String = ur.ux.A()
                 Try
@@ -419,13 +419,13 @@ Partial Public Class Database
                         If OS = True Then
                             softwareId = ur.ux.aT() & CallByName(ID_software(0), ur.ux.dD(), CallType.Get) & ur.ux.aT()
                         Else
-                            softwareId = ur.ux.aT() & CallByName(ID_software(0), ur.ux.dd(), CallType.Get) & ur.ux.aT()
+                            softwareId = ur.ux.aT() & CallByName(ID_software(0), ur.ux.dd_2(), CallType.Get) & ur.ux.aT()
                         End If
-                        sql = sql & ur.ux.dE() & Escape(CStr(ID_sam)) & ur.ux.I() & Escape(softwareId) & ur.ux.de() & Escape(CStr(type)) & ur.ux.dF() & Escape(targetValue) & ur.ux.df()
+                        sql = sql & ur.ux.dE_1() & Escape(CStr(ID_sam)) & ur.ux.I() & Escape(softwareId) & ur.ux.de() & Escape(CStr(type)) & ur.ux.dF_3() & Escape(targetValue) & ur.ux.df_4()
                     Next
                 Catch ex As Exception
-                    Logger.Log(Logger.ErrorLevel.LOG_ERR, String.Format(ur.ux.dG(), Environment.NewLine, DateTime.Now, ur.ux.dg() & sql, ex.Message), 0)
-                    Console.WriteLine(CStr(Now) & ur.ux.dH() & sql & ur.ux.DB() & ex.Message)
+                    Logger.Log(Logger.ErrorLevel.LOG_ERR, String.Format(ur.ux.dG_3(), Environment.NewLine, DateTime.Now, ur.ux.dg_4() & sql, ex.Message), 0)
+                    Console.WriteLine(CStr(Now) & ur.ux.dH_3() & sql & ur.ux.DB() & ex.Message)
                 End Try
             Next
         End If
@@ -435,7 +435,7 @@ Partial Public Class Database
     End Sub
 
     Public Sub RemoveAllTarget(ID_sam As Object, ID_software As Object)
-        Dim sql As String = ur.ux.dC() & Escape(CStr(ID_sam)) & ur.ux.dc()
+        Dim sql As String = ur.ux.dC_1() & Escape(CStr(ID_sam)) & ur.ux.dc()
         Query(sql)
     End Sub
 
@@ -445,24 +445,24 @@ Partial Public Class Database
     End Sub
 
     Public Sub RemoveSyslogConfig_DescGroup(Description As String, idGroup As String)
-        Dim sql As String = ur.ux.dh() & Escape(Description) & ur.ux.dI() & Escape(idGroup) & ur.ux.Dy()
+        Dim sql As String = ur.ux.dh() & Escape(Description) & ur.ux.dI_3() & Escape(idGroup) & ur.ux.Dy()
         Query(sql)
     End Sub
 
     Public Sub RemoveSyslogConfigTempalte()
-        Dim sql As String = ur.ux.di()
+        Dim sql As String = ur.ux.di_4()
         Query(sql)
     End Sub
 
     Public Sub RemoveSyslogConfigByIdGroup(idGroup As String)
-        Dim sql As String = ur.ux.dJ() & Escape(idGroup) & ur.ux.dc()
+        Dim sql As String = ur.ux.dJ_3() & Escape(idGroup) & ur.ux.dc()
         Query(sql)
     End Sub
 
     Public Sub AddServices(id_computer As Integer, ServicesList As IEnumerable(Of Service), DatePC As Integer)
         Dim sql As String = ur.ux.A()
         For Each serviceItem As Service In ServicesList
-            sql = sql & ur.ux.dj() & Escape(serviceItem.Name) & ur.ux.dK() & Escape(CStr(id_computer)) & ur.ux.dK() & Escape(serviceItem.Description) & ur.ux.dK() & Escape(serviceItem.Started) & ur.ux.dK() & Escape(serviceItem.StartMode) & ur.ux.dK() & Escape(serviceItem.Caption) & ur.ux.dF() & CStr(DatePC) & ur.ux.df()
+            sql = sql & ur.ux.dj_4() & Escape(serviceItem.Name) & ur.ux.dK() & Escape(CStr(id_computer)) & ur.ux.dK() & Escape(serviceItem.Description) & ur.ux.dK() & Escape(serviceItem.Started) & ur.ux.dK() & Escape(serviceItem.StartMode) & ur.ux.dK() & Escape(serviceItem.Caption) & ur.ux.dF_3() & CStr(DatePC) & ur.ux.df_4()
         Next
         If sql.ToString().Length > 1 Then
             FastWrite(sql)

@@ -41,7 +41,7 @@ Partial Public Class Searcher
                 Dim udescription As String
                 udescription = CallByName(objItem, ur.ux.Cg(), CallType.Get).ToString()
                 Dim uversion As String
-                uversion = CallByName(objItem, ur.ux.be(), CallType.Get).ToString()
+                uversion = CallByName(objItem, ur.ux.be_3(), CallType.Get).ToString()
                 Dim ueliminar As String
                 ueliminar = CallByName(objItem, ur.ux.CH(), CallType.Get).ToString()
                 Dim uvalor1 As String
@@ -92,7 +92,7 @@ Partial Public Class Searcher
 
         ' Only an exact match enters the 64-bit LocalMachine pass, the ur.ux.CL() pass and the
         ' first CurrentUser pass.
-        If productID = ur.ux.Ch() Then
+        If productID = ur.ux.Ch_2() Then
             registro = ur.ux.CI()
             Dim Regkey2 As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
             Dim Regkey As RegistryKey
@@ -108,7 +108,7 @@ Partial Public Class Searcher
                             Dim nombre As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
                             Dim version As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
                             Dim fechainstall As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                            Dim eliminar As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK())
+                            Dim eliminar As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
                             nombre = TrimNulls(nombre)
                             version = TrimNulls(version)
@@ -149,7 +149,7 @@ Partial Public Class Searcher
                             Dim nombre As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
                             Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
                             Dim fechainstall As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                            Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK())
+                            Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
                             nombre = TrimNulls(nombre)
                             version = TrimNulls(version)
                             fechainstall = TrimNulls(fechainstall)
@@ -182,7 +182,7 @@ Partial Public Class Searcher
                             Dim nombre As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
                             Dim version As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
                             Dim fechainstall As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                            Dim eliminar As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK())
+                            Dim eliminar As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
                             nombre = TrimNulls(nombre)
                             version = TrimNulls(version)
@@ -217,7 +217,7 @@ Partial Public Class Searcher
                     Dim nombre As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
                     Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
                     Dim fechainstall As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                    Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK())
+                    Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
                     nombre = TrimNulls(nombre)
                     version = TrimNulls(version)
@@ -248,7 +248,7 @@ Partial Public Class Searcher
                         Dim nombre As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
                         Dim version As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
                         Dim fechainstall As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                        Dim eliminar As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK())
+                        Dim eliminar As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
                         nombre = TrimNulls(nombre)
                         version = TrimNulls(version)

@@ -61,7 +61,7 @@ Partial Public Class Searcher
 
         ' Only a match with ux.Ch enables the 64-bit HKLM and HKCU scans. The 32-bit scan after
         ' this If runs in every case.
-        If Oper = ux.Ch Then
+        If Oper = ux.Ch_2 Then
             ' Each Using block impersonates for its own duration and reverts when it ends, so
             ' every OpenRemoteBaseKey and value read inside runs under the logon token.
             Using (impersonatedUser.Impersonate)
@@ -95,7 +95,7 @@ Partial Public Class Searcher
                                     Dim tmpUninstall As String = ux.A
                                     If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
                                     Dim tmpPublisher As String = ux.A
-                                    If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK)
+                                    If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1)
                                     tmpName = TrimNulls(tmpName)
                                     tmpVersion = TrimNulls(tmpVersion)
                                     tmpUninstall = TrimNulls(tmpUninstall)
@@ -161,7 +161,7 @@ Partial Public Class Searcher
                                 If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
 
                                 Dim tmpPublisher As String = ux.A
-                                If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK)
+                                If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1)
                                 tmpName = TrimNulls(tmpName)
                                 tmpVersion = TrimNulls(tmpVersion)
                                 tmpUninstall = TrimNulls(tmpUninstall)
@@ -217,7 +217,7 @@ Partial Public Class Searcher
                                 Dim tmpUninstall As String = ux.A
                                 If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
                                 Dim tmpPublisher As String = ux.A
-                                If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK)
+                                If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1)
                                 tmpName = TrimNulls(tmpName)
                                 tmpVersion = TrimNulls(tmpVersion)
                                 tmpUninstall = TrimNulls(tmpUninstall)
@@ -269,7 +269,7 @@ Partial Public Class Searcher
                         Dim tmpUninstall As String = ux.A
                         If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
                         Dim tmpPublisher As String = ux.A
-                        If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK)
+                        If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1)
                         tmpName = TrimNulls(tmpName)
                         tmpVersion = TrimNulls(tmpVersion)
                         tmpUninstall = TrimNulls(tmpUninstall)
@@ -529,7 +529,7 @@ Partial Public Class Searcher
 
 
             If principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator) Then
-                Return ux.Cp
+                Return ux.Cp_2
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.User) Then
                 Return ux.bZ
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Guest) Then
@@ -549,7 +549,7 @@ Partial Public Class Searcher
 
         End Try
 
-        Return ux.CT
+        Return ux.CT_1
 
     End Function
 

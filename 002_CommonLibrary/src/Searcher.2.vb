@@ -56,7 +56,7 @@ Partial Public Class Searcher
     Dim timelastdate As String = ur.ux.A()
 
     ' With no usable lastdate, the window starts two days before the current local time.
-    If lastdate = ur.ux.A() Or lastdate = ur.ux.i() Then
+    If lastdate = ur.ux.A() Or lastdate = ur.ux.i_2() Then
       Dim date1 As DateTime = Now
       Dim date2 As DateTime = date1.AddDays(-2)
       timelastdate = date2.ToString(ur.ux.J()) & ur.ux.j()
@@ -125,7 +125,7 @@ Partial Public Class Searcher
       Dim timegenerated = CallByName(objitem, ur.ux.Q(), CallType.Get).ToString.Split("."c)
       ' A fixed culture keeps the parse independent of the machine's regional settings; the result
       ' is then converted to local time.
-      Dim day As DateTime = DateTime.ParseExact(timegenerated(0), ur.ux.R(), New Globalization.CultureInfo(ur.ux.q()))
+      Dim day As DateTime = DateTime.ParseExact(timegenerated(0), ur.ux.R_1(), New Globalization.CultureInfo(ur.ux.q()))
       day = day.ToLocalTime
       ' vec is read by fixed positions, such as 6, 8, 14, 19 and 27. A record with fewer entries
       ' throws IndexOutOfRange, which the surrounding Try swallows.
@@ -134,7 +134,7 @@ Partial Public Class Searcher
         Try
           ' nn holds the index as a String. When the marker is not found it holds -1, and the
           ' comparison with 0 converts it back to a number, so -1 and 0 both skip the field.
-          Dim nn As String = vec(6).LastIndexOf(ur.ux.t())
+          Dim nn As String = vec(6).LastIndexOf(ur.ux.t_2())
           If nn > 0 Then
             ' Takes the text after the last marker, removes ur.ux.U(), and keeps only what comes
             ' before the first carriage return.
@@ -161,7 +161,7 @@ Partial Public Class Searcher
       ' already built from earlier ones.
       Try
         Dim timegenerated = CallByName(objitem, ur.ux.Q(), CallType.Get).ToString.Split("."c)
-        Dim day As DateTime = DateTime.ParseExact(timegenerated(0), ur.ux.R(), New Globalization.CultureInfo(ur.ux.q()))
+        Dim day As DateTime = DateTime.ParseExact(timegenerated(0), ur.ux.R_1(), New Globalization.CultureInfo(ur.ux.q()))
         day = day.ToLocalTime
         Dim vec As String() = CallByName(CallByName(objitem, ur.ux.r(), CallType.Get), ur.ux.S(), CallType.Method, ur.ux.s())
         ' Logon type. It stays 0 unless one of the probes below finds a numeric value, and 0 never
@@ -187,7 +187,7 @@ Partial Public Class Searcher
           ' that carries the ur.ux.y() text.
           If CallByName(objitem, ur.ux.T(), CallType.Get) = 4648 Then
             Try
-              Dim nn As String = vec(19).LastIndexOf(ur.ux.t())
+              Dim nn As String = vec(19).LastIndexOf(ur.ux.t_2())
               If nn > 0 Then
                 Dim u = vec(19).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
                 If u(0).Trim.StartsWith(ur.ux.u()) Then
@@ -203,7 +203,7 @@ Partial Public Class Searcher
           ' for ur.ux.u() at a different position (6, 14, 16). Example: if both 6 and 14 contain
           ' it, userb ends as ur.ux.x().
           Try
-            Dim nn As String = vec(8).LastIndexOf(ur.ux.t())
+            Dim nn As String = vec(8).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(8).Substring(nn + 1).Trim
               ' Comparison binds tighter than Not, so this reads Not (IsNumeric(origen) = False),
@@ -218,7 +218,7 @@ Partial Public Class Searcher
 
 
           Try
-            Dim nn As String = vec(8).LastIndexOf(ur.ux.t())
+            Dim nn As String = vec(8).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(8).Substring(nn + 1).Trim
               If Not IsNumeric(origen) = False And vec(14).ToString.Contains(ur.ux.u()) Then
@@ -230,7 +230,7 @@ Partial Public Class Searcher
           End Try
 
           Try
-            Dim nn As String = vec(8).LastIndexOf(ur.ux.t())
+            Dim nn As String = vec(8).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(8).Substring(nn + 1).Trim
               If Not IsNumeric(origen) = False And vec(16).ToString.Contains(ur.ux.u()) Then
@@ -244,7 +244,7 @@ Partial Public Class Searcher
           ' The fourth probe reads the logon type from position 9 and checks the whole record text
           ' instead of one entry.
           Try
-            Dim nn As String = vec(9).LastIndexOf(ur.ux.t())
+            Dim nn As String = vec(9).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(9).Substring(nn + 1).Trim
               If Not IsNumeric(origen) = False And CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.y()) Then
@@ -264,10 +264,10 @@ Partial Public Class Searcher
             ' adds without checking sec for a same-second duplicate.
             If userb = ur.ux.X() Then
               Try
-                Dim nn As String = vec(14).LastIndexOf(ur.ux.t())
+                Dim nn As String = vec(14).LastIndexOf(ur.ux.t_2())
                 If nn > 0 Then
                   computer = vec(14).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)(0).Trim
-                  nn = vec(6).LastIndexOf(ur.ux.t())
+                  nn = vec(6).LastIndexOf(ur.ux.t_2())
                   Dim usuario = vec(6).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
                   UsuariosDentro.Add(usuario(0).Trim)
 
@@ -287,13 +287,13 @@ Partial Public Class Searcher
             ' computer from position 22.
             If userb = ur.ux.x() Then
               Try
-                Dim nn As String = vec(14).LastIndexOf(ur.ux.t())
+                Dim nn As String = vec(14).LastIndexOf(ur.ux.t_2())
                 If (nn > 0) Then
                   Dim usuario = vec(14).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
                   If usuario(0).Trim.StartsWith(ur.ux.u()) Then
 
 
-                    nn = vec(22).LastIndexOf(ur.ux.t())
+                    nn = vec(22).LastIndexOf(ur.ux.t_2())
                     computer = vec(22).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)(0).Trim
 
                     ' The first sign-in in a given second is added and the second is marked in
@@ -345,13 +345,13 @@ Partial Public Class Searcher
             ' removal targets the first entry whose message lacks ur.ux.aA().
             If userb = ur.ux.Y() Then
               Try
-                Dim nn As String = vec(16).LastIndexOf(ur.ux.t())
+                Dim nn As String = vec(16).LastIndexOf(ur.ux.t_2())
                 If (nn > 0) Then
                   Dim usuario = vec(16).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
                   If usuario(0).Trim.StartsWith(ur.ux.u()) Then
 
 
-                    nn = vec(24).LastIndexOf(ur.ux.t())
+                    nn = vec(24).LastIndexOf(ur.ux.t_2())
                     computer = vec(24).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)(0).Trim
 
                     If Not sec.Contains(ManagementDate.DateTimeToEpoch(day).ToString) Then
@@ -397,16 +397,16 @@ Partial Public Class Searcher
             ' with ur.ux.aa() removed.
             If userb = ur.ux.Z() And CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.y()) Then
               Try
-                Dim nn As String = vec(27).LastIndexOf(ur.ux.t())
+                Dim nn As String = vec(27).LastIndexOf(ur.ux.t_2())
                 If (nn > 0) Then
                   Dim userlista = vec(27).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
-                  nn = vec(20).LastIndexOf(ur.ux.t())
+                  nn = vec(20).LastIndexOf(ur.ux.t_2())
                   Dim usuario = vec(20).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
-                  nn = vec(21).LastIndexOf(ur.ux.t())
+                  nn = vec(21).LastIndexOf(ur.ux.t_2())
                   Dim domain = vec(21).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
 
                   If usuario(0).Trim.StartsWith(ur.ux.u()) Then
-                    nn = vec(4).LastIndexOf(ur.ux.t())
+                    nn = vec(4).LastIndexOf(ur.ux.t_2())
                     computer = vec(4).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)(0).Trim.Replace(ur.ux.aa(), ur.ux.A())
 
                     If userb = ur.ux.Z() Then
@@ -458,7 +458,7 @@ Partial Public Class Searcher
   Not CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.w()) Then
 
           Try
-            Dim nn As String = vec(6).LastIndexOf(ur.ux.t())
+            Dim nn As String = vec(6).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
 
               Dim dd = vec(6).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
@@ -539,7 +539,7 @@ Partial Public Class Searcher
       CallByName(objitem, ur.ux.T(), CallType.Get) = 4767) Then
 
           Try
-            Dim nn As String = vec(6).LastIndexOf(ur.ux.t())
+            Dim nn As String = vec(6).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               Dim usercierre As Evento = Nothing
 

@@ -76,7 +76,7 @@ Partial Public Class Searcher
             Dim myProvider As New System.Globalization.CultureInfo(ur.ux.q())
             ' ParseExact throws if the text does not fit the ur.ux.R() format. Nothing here
             ' catches it, so one bad item fails the whole call.
-            Dim d As Date = Date.ParseExact(time(0), ur.ux.R(), myProvider)
+            Dim d As Date = Date.ParseExact(time(0), ur.ux.R_1(), myProvider)
             tmp = New CommonLibrary.ITAssetTool.DataType.Video(0, CallByName(Report, ur.ux.ap(), CallType.Get), CallByName(Report, ur.ux.ax(), CallType.Get), CallByName(Report, ur.ux.aY(), CallType.Get), d, System.DateTime.Now)
             lista.Add(tmp)
         Next
@@ -100,7 +100,7 @@ Partial Public Class Searcher
                 Dim myProvider As New System.Globalization.CultureInfo(ur.ux.q())
                 ' Returns on the first instance that parses, so any later instances are never
                 ' read.
-                Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb(), CallType.Get), Date.ParseExact(time(0), ur.ux.R(), myProvider))
+                Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb(), CallType.Get), Date.ParseExact(time(0), ur.ux.R_1(), myProvider))
             Catch ex As Exception
             End Try
         Next
@@ -131,7 +131,7 @@ Partial Public Class Searcher
             ' falling through to the next one.
             Dim time() As String = CallByName(Report, ur.ux.Ba(), CallType.Get).ToString.Split(".")
             Dim myProvider As New System.Globalization.CultureInfo(ur.ux.q())
-            Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb(), CallType.Get), Date.ParseExact(time(0), ur.ux.R(), myProvider))
+            Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb(), CallType.Get), Date.ParseExact(time(0), ur.ux.R_1(), myProvider))
         Next
         Return Nothing
     End Function
@@ -161,7 +161,7 @@ Partial Public Class Searcher
                     Dim hexv As String = Hex(CallByName(report, ur.ux.Bd(), CallType.Get))
                     ' Characters 2 and 3 set the enabled flag. If they match none of the four
                     ' values, av_enable stays False.
-                    If Mid(hexv, 2, 2) = ur.ux.BE() Or Mid(hexv, 2, 2) = ur.ux.Be() Then
+                    If Mid(hexv, 2, 2) = ur.ux.BE() Or Mid(hexv, 2, 2) = ur.ux.Be_2() Then
                         av_enable = True
                     ElseIf Mid(hexv, 2, 2) = ur.ux.BF() Or Mid(hexv, 2, 2) = ur.ux.Bf() Then
                         av_enable = False

@@ -59,7 +59,7 @@ Partial Public Class Searcher
     Public Shared Function GetSerialNumberBios() As String
         Try
             Dim res As Object
-            Dim query As SelectQuery = New SelectQuery(ur.ux.b)
+            Dim query As SelectQuery = New SelectQuery(ur.ux.b_2)
             Dim search As New ManagementObjectSearcher(query)
             For Each info As ManagementObject In search.Get()
 
@@ -88,7 +88,7 @@ Partial Public Class Searcher
     Public Shared Function GetSerialNumberBios_new(Host As String, user As String, password As String, dominio As String)
         Dim objwmi As Object
 
-        objwmi = CreateObject(ur.ux.be, ur.ux.A)
+        objwmi = CreateObject(ur.ux.D, ur.ux.A)
         Dim colitems As Object
         ' WMI does not accept explicit credentials on a local connection, so for the local host
         ' name (compared without regard to case) they are cleared and the plain ConnectServer
