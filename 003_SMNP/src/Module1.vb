@@ -2420,7 +2420,7 @@ GetOutVi:
 
             End If
 
-            Dim alreadyExists As Integer = ActiveDatabase.AlreadyExist(TableList.SNMP, StringTable.GetString289() & Escape(Description) & StringTable.GetString290() & Escape(NamingSnmp) & StringTable.GetString158())
+            Dim alreadyExists As Integer = ActiveDatabase.AlreadyExist(TableList.Smnp, StringTable.GetString289() & Escape(Description) & StringTable.GetString290() & Escape(NamingSnmp) & StringTable.GetString158(), Nothing)
 
         Else
             Console.WriteLine(Now & StringTable.GetString234())
