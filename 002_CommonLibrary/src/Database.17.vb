@@ -22,16 +22,16 @@ Partial Public Class Database
         Where = ur.ux.A()
 
         If options.Approved = True Then
-            Where = ur.ux.Qe()
+            Where = ur.ux.Qe_2()
         ElseIf options.Approved = False Then
-            Where = ur.ux.QF()
+            Where = ur.ux.QF_1()
         End If
 
         If options.ProcessDate <> Nothing Then
             If Where.Length > 0 Then
                 Where &= ur.ux.OM()
             End If
-            Where &= Fields + ur.ux.Qf() + options.ProcessDate + ur.ux.aT()
+            Where &= Fields + ur.ux.Qf_2() + options.ProcessDate + ur.ux.aT()
         End If
 
         If Where <> Nothing Then
@@ -48,13 +48,13 @@ Partial Public Class Database
         If Is_MSSQL = True Then
 
             Dim head As String = ur.ux.QG()
-            heads = ur.ux.Qg() + Fields + ur.ux.QH() + head + ur.ux.Qh()
-            tails = ur.ux.QI() + Fields + ur.ux.Qi()
+            heads = ur.ux.Qg_2() + Fields + ur.ux.QH_1() + head + ur.ux.Qh_2()
+            tails = ur.ux.QI_1() + Fields + ur.ux.Qi_2()
 
         Else
             Dim head As String = ur.ux.QJ()
-            heads = ur.ux.Qj() + Fields + ur.ux.QH() + head + ur.ux.QK()
-            tails = ur.ux.QI() + Fields + ur.ux.Qk()
+            heads = ur.ux.Qj_2() + Fields + ur.ux.QH_1() + head + ur.ux.QK_1()
+            tails = ur.ux.QI_1() + Fields + ur.ux.Qk_2()
         End If
 
 
@@ -80,7 +80,7 @@ Partial Public Class Database
                             Approved = ur.ux.kO()
                         End If
 
-                        Dim rProcess As New ReportProcess(CStr(reader.Item(ur.ux.ap())), CLng(reader.Item(ur.ux.JX())), CInt(reader.Item(ur.ux.EI())), CStr(reader.Item(ur.ux.Ql())), CBool(Approved))
+                        Dim rProcess As New ReportProcess(CStr(reader.Item(ur.ux.ap())), CLng(reader.Item(ur.ux.JX())), CInt(reader.Item(ur.ux.EI())), CStr(reader.Item(ur.ux.Ql_2())), CBool(Approved))
                         Dim Add As Boolean = True
                         For Each process As ReportProcess In ListProcess
                             If process.NameProcess = reader.Item(ur.ux.ap()) Then
@@ -113,7 +113,7 @@ Partial Public Class Database
             Dim newwhere As String = where
             head = ur.ux.QM()
             where = newwhere.ToString.Replace(ur.ux.ec(), head)
-            Sql = ur.ux.Qm() + head + ur.ux.QN() & where & ur.ux.Qn() & head & ur.ux.QO()
+            Sql = ur.ux.Qm_2() + head + ur.ux.QN_1() & where & ur.ux.Qn_2() & head & ur.ux.QO_1()
 
         Else
             head = ur.ux.Qd()
@@ -123,7 +123,7 @@ Partial Public Class Database
                     Sql &= ur.ux.Df() + ManagementDate.vk(where, Nothing, False)
                 End If
             End If
-            Sql &= ur.ux.QP()
+            Sql &= ur.ux.QP_1()
 
         End If
 
@@ -175,30 +175,30 @@ Partial Public Class Database
         End If
         If Is_MSSQL = False Then
             If Table.ToString.ToUpper = ur.ux.Qp() Then
-                PurgeDb = Query(ur.ux.QQ() & Table & ur.ux.Qq() & ProcessToKeep & ur.ux.QR())
+                PurgeDb = Query(ur.ux.QQ() & Table & ur.ux.Qq_2() & ProcessToKeep & ur.ux.QR_1())
             Else
                 If Table.ToString.ToUpper = ur.ux.Qr() Then
-                    PurgeDb = Query(ur.ux.QS() & Table & ur.ux.Qs() & Table & ur.ux.QT() & ProcessToKeep & ur.ux.Qt())
+                    PurgeDb = Query(ur.ux.QS_1() & Table & ur.ux.Qs_2() & Table & ur.ux.QT_1() & ProcessToKeep & ur.ux.Qt_2())
                 Else
-                    PurgeDb = Query(ur.ux.QQ() & Table & ur.ux.QU() & ProcessToKeep & ur.ux.QR())
+                    PurgeDb = Query(ur.ux.QQ() & Table & ur.ux.QU_1() & ProcessToKeep & ur.ux.QR_1())
                 End If
 
             End If
 
         Else
             If Table.ToString.ToUpper = ur.ux.Qu() Then
-                PurgeDb = Query(ur.ux.QV() & Table & ur.ux.Qv() & -ProcessToKeep)
+                PurgeDb = Query(ur.ux.QV_1() & Table & ur.ux.Qv_2() & -ProcessToKeep)
             End If
             If Table.ToString.ToUpper = ur.ux.Qr() Then
-                PurgeDb = Query(ur.ux.QW() & Table & ur.ux.Qw() & Table & ur.ux.QX() & ProcessToKeep & ur.ux.Qx() & Table & ur.ux.QY())
+                PurgeDb = Query(ur.ux.QW_1() & Table & ur.ux.Qw_2() & Table & ur.ux.QX_1() & ProcessToKeep & ur.ux.Qx_2() & Table & ur.ux.QY_1())
             End If
             If Table.ToString.ToUpper = ur.ux.Qy() Then
-                PurgeDb = Query(ur.ux.QZ() & Table & ur.ux.Qz() & -ProcessToKeep & ur.ux.qA())
+                PurgeDb = Query(ur.ux.QZ() & Table & ur.ux.Qz_2() & -ProcessToKeep & ur.ux.qA_1())
             End If
             If Table.ToString.ToUpper = ur.ux.qa() Then
                 Dim DELETEALLFILECREDENTIALrecord As String = ur.ux.qB()
                 Query(DELETEALLFILECREDENTIALrecord)
-                PurgeDb = Query(ur.ux.qb())
+                PurgeDb = Query(ur.ux.qb_2())
             End If
             If Table.ToString.ToUpper = ur.ux.Qp() Then
 
@@ -206,7 +206,7 @@ Partial Public Class Database
                 PurgeDb = Query(DELETEALLCREDENTIALrecord)
             End If
             If Table.ToString.ToUpper = ur.ux.eQ() Then
-                PurgeDb = Query(ur.ux.qc() & -ProcessToKeep & ur.ux.qD())
+                PurgeDb = Query(ur.ux.qc_2() & -ProcessToKeep & ur.ux.qD_2())
             End If
             If Table.ToString.ToUpper <> ur.ux.Qu() Then
                 If Table.ToString.ToUpper <> ur.ux.Qr() Then
@@ -214,7 +214,7 @@ Partial Public Class Database
                         If Table.ToString.ToUpper <> ur.ux.qa() Then
                             If Table.ToString.ToUpper <> ur.ux.Qp() Then
                                 If Table.ToString.ToUpper <> ur.ux.eQ() Then
-                                    PurgeDb = Query(ur.ux.QZ() & Table & ur.ux.qd() & -ProcessToKeep & ur.ux.qA())
+                                    PurgeDb = Query(ur.ux.QZ() & Table & ur.ux.qd_3() & -ProcessToKeep & ur.ux.qA_1())
                                 End If
                             End If
                         End If
@@ -227,7 +227,7 @@ Partial Public Class Database
         If dbConnection.State = ConnectionState.Open Then
             dbConnection.Close()
         End If
-        Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qE() & Table, 0)
+        Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qE_3() & Table, 0)
         Return PurgeDb
     End Function
 
@@ -245,7 +245,7 @@ Partial Public Class Database
             System.Threading.Thread.Sleep(10000)
         End If
         If Is_MSSQL = True Then
-            PurgeSOFTWARE = Query(ur.ux.qe())
+            PurgeSOFTWARE = Query(ur.ux.qe_4())
 
         End If
 
@@ -261,15 +261,15 @@ Partial Public Class Database
         PurgeArchive = Nothing
         Dim MonthKeep As Integer = 0
         Try
-            MonthKeep = GetTabVar(ur.ux.qf(), ur.ux.qG(), Nothing, Nothing, ur.ux.A())(0).Value
+            MonthKeep = GetTabVar(ur.ux.qf_4(), ur.ux.qG_3(), Nothing, Nothing, ur.ux.A())(0).Value
         Catch ex As Exception
             MonthKeep = 12
         End Try
         Dim year As Integer
         Dim month As Integer
         Dim day As Integer
-        Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qg(), 0)
-        For Each File As String In My.Computer.FileSystem.GetFiles(My.Application.Info.DirectoryPath + ur.ux.qH(), FileIO.SearchOption.SearchTopLevelOnly, ur.ux.qh())
+        Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qg_4(), 0)
+        For Each File As String In My.Computer.FileSystem.GetFiles(My.Application.Info.DirectoryPath + ur.ux.qH(), FileIO.SearchOption.SearchTopLevelOnly, ur.ux.qh_4())
             If File.Length - (My.Application.Info.DirectoryPath + ur.ux.qH()).Length = 22 Then
                 year = File.Substring(14 + (My.Application.Info.DirectoryPath + ur.ux.qH()).Length, 4)
                 month = File.Substring(12 + (My.Application.Info.DirectoryPath + ur.ux.qH()).Length, 2)
@@ -342,7 +342,7 @@ Partial Public Class Database
         Dim ConditionType As String
         ConditionType = ur.ux.A()
         If Type.ToString.Length > 0 Then
-            ConditionType = ur.ux.qi() & Type.ToString & ur.ux.qJ()
+            ConditionType = ur.ux.qi_4() & Type.ToString & ur.ux.qJ_3()
         End If
 
 
@@ -351,7 +351,7 @@ Partial Public Class Database
         End If
         If Is_MSSQL = True Then
 
-            PurgeSyslogPIUrecenti = Query(ur.ux.qj() & ProcessToKeep & ConditionType)
+            PurgeSyslogPIUrecenti = Query(ur.ux.qj_4() & ProcessToKeep & ConditionType)
         End If
 
         If dbConnection.State = ConnectionState.Open Then
@@ -383,7 +383,7 @@ Partial Public Class Database
         End If
         If Is_MSSQL = True Then
 
-            PurgeSyslog = Query(ur.ux.qk() & ProcessToKeep & ConditionType)
+            PurgeSyslog = Query(ur.ux.qk_4() & ProcessToKeep & ConditionType)
         End If
 
 
@@ -401,7 +401,7 @@ Partial Public Class Database
         dbConnection = GetConnessione()
 
 
-        Dim grid As Computer() = GetComputer(ur.ux.qL() & ComputerName + ur.ux.aT(), False)
+        Dim grid As Computer() = GetComputer(ur.ux.qL_3() & ComputerName + ur.ux.aT(), False)
 
         If dbConnection.State <> ConnectionState.Open Then
             dbConnection.Close()
@@ -411,28 +411,28 @@ Partial Public Class Database
             System.Threading.Thread.Sleep(10000)
         End If
 
-        Query(ur.ux.ql() & CStr(grid(0).Id))
+        Query(ur.ux.ql_4() & CStr(grid(0).Id))
 
-        Query(ur.ux.qM() & CStr(grid(0).Id))
+        Query(ur.ux.qM_3() & CStr(grid(0).Id))
 
-        Query(ur.ux.qm() & CStr(grid(0).Id))
+        Query(ur.ux.qm_4() & CStr(grid(0).Id))
 
         Query(ur.ux.qN() & CStr(grid(0).Id))
 
-        Query(ur.ux.qn() & CStr(grid(0).Id))
+        Query(ur.ux.qn_4() & CStr(grid(0).Id))
 
-        Query(ur.ux.qO() & CStr(grid(0).Id))
+        Query(ur.ux.qO_3() & CStr(grid(0).Id))
 
-        Query(ur.ux.qo() & CStr(grid(0).Id))
+        Query(ur.ux.qo_4() & CStr(grid(0).Id))
 
-        Query(ur.ux.qP() & CStr(grid(0).Id))
-        EresePC = Query(ur.ux.qp() & CStr(grid(0).Id))
+        Query(ur.ux.qP_3() & CStr(grid(0).Id))
+        EresePC = Query(ur.ux.qp_4() & CStr(grid(0).Id))
 
         If dbConnection.State = ConnectionState.Open Then
             dbConnection.Close()
         End If
 
-        Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qQ() & ComputerName, 0)
+        Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qQ_3() & ComputerName, 0)
         Return EresePC
     End Function
 

@@ -19,33 +19,33 @@ Partial Public Class Database
         Dim str_Key As String = KEY
         Dim paramconfig As New List(Of DbParameter)
         AddParameters(paramconfig, New Dictionary(Of String, Object) From {
-            {ur.ux.qq, ServerPort},
-            {ur.ux.qR, MaxDayToKeep},
-            {ur.ux.qr, CaptureException},
+            {ur.ux.qq_4, ServerPort},
+            {ur.ux.qR_3, MaxDayToKeep},
+            {ur.ux.qr_4, CaptureException},
             {ur.ux.qS, SmtpServer},
-            {ur.ux.qs, SmtpPort},
+            {ur.ux.qs_4, SmtpPort},
             {ur.ux.qT, SmtpUser},
-            {ur.ux.qt, SmtpPassword},
-            {ur.ux.qU, ErrorLevel},
-            {ur.ux.qu, RegistryLog},
+            {ur.ux.qt_4, SmtpPassword},
+            {ur.ux.qU_3, ErrorLevel},
+            {ur.ux.qu_4, RegistryLog},
             {ur.ux.qV, MailFrom},
-            {ur.ux.qv, SSLTSL.ToString},
+            {ur.ux.qv_4, SSLTSL.ToString},
             {ur.ux.qW, MSSqlIstance.ToString},
-            {ur.ux.qw, SQLUser.ToString},
+            {ur.ux.qw_4, SQLUser.ToString},
             {ur.ux.qX, SQLPassword.ToString},
-            {ur.ux.qx, str_Key.ToString},
-            {ur.ux.qY, Guid.ToString},
-            {ur.ux.qy, Persistence.ToString},
-            {ur.ux.qZ, domain_AD.ToString},
-            {ur.ux.qz, Admin_AD.ToString},
+            {ur.ux.qx_4, str_Key.ToString},
+            {ur.ux.qY_3, Guid.ToString},
+            {ur.ux.qy_4, Persistence.ToString},
+            {ur.ux.qZ_3, domain_AD.ToString},
+            {ur.ux.qz_4, Admin_AD.ToString},
             {ur.ux.RA, Password_AD.ToString},
-            {ur.ux.Ra, Polling_minutes.ToString},
+            {ur.ux.Ra_2, Polling_minutes.ToString},
             {ur.ux.fU, Antivirus.ToString},
             {ur.ux.RB, SQLPort.ToString}
         })
         Dim config_data_already_present As Integer
 
-        config_data_already_present = AlreadyExist(TableList.Config, ur.ux.Rb, New Dictionary(Of String, Object), Nothing)
+        config_data_already_present = AlreadyExist(TableList.Config, ur.ux.Rb_2, New Dictionary(Of String, Object), Nothing)
         If config_data_already_present <= 0 Then
 
             If Is_MSSQL = True Then
@@ -55,7 +55,7 @@ Partial Public Class Database
 
             QRE = Query(ur.ux.RC, paramconfig.ToArray)
         Else
-            QRE = Query(ur.ux.Rc & EscapeValue(ServerPort) & ur.ux.RD & EscapeValue(MaxDayToKeep) & ur.ux.Rd & EscapeValue(CaptureException) & ur.ux.RE & EscapeValue(SmtpServer) & ur.ux.Re & EscapeValue(SmtpPort) & ur.ux.RF & EscapeValue(SmtpUser) & ur.ux.Rf & EscapeValue(SmtpPassword) & ur.ux.RG & EscapeValue(ErrorLevel) & ur.ux.Rg & Escape(RegistryLog.ToString) & ur.ux.RH & EscapeValue(MailFrom) & ur.ux.Rh & Escape(SSLTSL.ToString) & ur.ux.RI & Escape(Guid.ToString) & ur.ux.Ri & Escape(MSSqlIstance.ToString) & ur.ux.RJ & Escape(SQLUser.ToString) & ur.ux.Rj & Escape(SQLPassword.ToString) & ur.ux.RK & Escape(KEY.ToString) & ur.ux.Rk & Escape(Persistence.ToString) & ur.ux.RL & Escape(domain_AD.ToString) & ur.ux.Rl & Escape(Admin_AD.ToString) & ur.ux.RM & Escape(Password_AD.ToString) & ur.ux.Rm & Escape(Polling_minutes.ToString) & ur.ux.RN & Escape(Antivirus.ToString) & ur.ux.Rn & Escape(SQLPort.ToString) & ur.ux.aT)
+            QRE = Query(ur.ux.Rc_2 & EscapeValue(ServerPort) & ur.ux.RD_1 & EscapeValue(MaxDayToKeep) & ur.ux.Rd_2 & EscapeValue(CaptureException) & ur.ux.RE_1 & EscapeValue(SmtpServer) & ur.ux.Re_2 & EscapeValue(SmtpPort) & ur.ux.RF_1 & EscapeValue(SmtpUser) & ur.ux.Rf_2 & EscapeValue(SmtpPassword) & ur.ux.RG_1 & EscapeValue(ErrorLevel) & ur.ux.Rg_2 & Escape(RegistryLog.ToString) & ur.ux.RH_1 & EscapeValue(MailFrom) & ur.ux.Rh_2 & Escape(SSLTSL.ToString) & ur.ux.RI_1 & Escape(Guid.ToString) & ur.ux.Ri_2 & Escape(MSSqlIstance.ToString) & ur.ux.RJ_1 & Escape(SQLUser.ToString) & ur.ux.Rj_2 & Escape(SQLPassword.ToString) & ur.ux.RK & Escape(KEY.ToString) & ur.ux.Rk_2 & Escape(Persistence.ToString) & ur.ux.RL_1 & Escape(domain_AD.ToString) & ur.ux.Rl_2 & Escape(Admin_AD.ToString) & ur.ux.RM_1 & Escape(Password_AD.ToString) & ur.ux.Rm_2 & Escape(Polling_minutes.ToString) & ur.ux.RN_1 & Escape(Antivirus.ToString) & ur.ux.Rn_2 & Escape(SQLPort.ToString) & ur.ux.aT)
         End If
 
         Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.RO, 0)
@@ -79,7 +79,7 @@ Partial Public Class Database
     Public Function GetConfig(Optional original As Boolean = False) As ITAssetTool.DataType.IATConfig
         Dim conna As DbConnection = GetConnessione()
 
-        Dim C As String = ur.ux.Ro
+        Dim C As String = ur.ux.Ro_2
         Dim iat_config As ITAssetTool.DataType.IATConfig = Nothing
 
         For tentativi As Integer = 0 To 10
@@ -117,7 +117,7 @@ Partial Public Class Database
             Try
                 While sqlreader.Read
 
-                    Dim pw As String = AES.AES_Decrypt(sqlreader(ur.ux.Rp), pippa)
+                    Dim pw As String = AES.AES_Decrypt(sqlreader(ur.ux.Rp_2), pippa)
 
                     Dim res = CStr(sqlreader(ur.ux.DO).ToString)
                     If original = False Then
@@ -136,11 +136,11 @@ Partial Public Class Database
                         End Try
 
                     End If
-                    iat_config = New ITAssetTool.DataType.IATConfig(sqlreader(ur.ux.Rq), sqlreader(ur.ux.RR).ToString, True, sqlreader(ur.ux.Rr).ToString, sqlreader(ur.ux.RS), sqlreader(ur.ux.Rs).ToString, sqlreader(ur.ux.RT).ToString, sqlreader(ur.ux.Rt), sqlreader(ur.ux.RU), sqlreader(ur.ux.Ru).ToString, sqlreader(ur.ux.RV), res, sqlreader(ur.ux.Rv).ToString, pw.ToString, sqlreader(ur.ux.RW).ToString, sqlreader(ur.ux.Rw).ToString, Trim(sqlreader(ur.ux.RX).ToString), Trim(sqlreader(ur.ux.Rx).ToString), Trim(sqlreader(ur.ux.RY).ToString), sqlreader(ur.ux.Ry).ToString, Trim(sqlreader(ur.ux.RZ).ToString), Trim(sqlreader(ur.ux.Ef).ToString), Trim(sqlreader(ur.ux.Rz).ToString))
+                    iat_config = New ITAssetTool.DataType.IATConfig(sqlreader(ur.ux.Rq_2), sqlreader(ur.ux.RR).ToString, True, sqlreader(ur.ux.Rr_2).ToString, sqlreader(ur.ux.RS), sqlreader(ur.ux.Rs_2).ToString, sqlreader(ur.ux.RT_1).ToString, sqlreader(ur.ux.Rt_2), sqlreader(ur.ux.RU), sqlreader(ur.ux.Ru_2).ToString, sqlreader(ur.ux.RV), res, sqlreader(ur.ux.Rv_2).ToString, pw.ToString, sqlreader(ur.ux.RW).ToString, sqlreader(ur.ux.Rw_2).ToString, Trim(sqlreader(ur.ux.RX).ToString), Trim(sqlreader(ur.ux.Rx_2).ToString), Trim(sqlreader(ur.ux.RY).ToString), sqlreader(ur.ux.Ry_2).ToString, Trim(sqlreader(ur.ux.RZ).ToString), Trim(sqlreader(ur.ux.Ef).ToString), Trim(sqlreader(ur.ux.Rz_2).ToString))
                 End While
             Catch ex As Exception
-                Console.WriteLine(Now & ur.ux.rA & ex.ToString)
-                Logger.Log(Logger.ErrorLevel.LOG_WARNING, ur.ux.ra & CStr(conna.State) & ur.ux.rB & Environment.StackTrace, 0)
+                Console.WriteLine(Now & ur.ux.rA_3 & ex.ToString)
+                Logger.Log(Logger.ErrorLevel.LOG_WARNING, ur.ux.ra_4 & CStr(conna.State) & ur.ux.rB_3 & Environment.StackTrace, 0)
             End Try
             Return iat_config
         End Using
@@ -148,7 +148,7 @@ Partial Public Class Database
     End Function
     Public Function GetDBSize() As String
         Dim conna As DbConnection = GetConnessione()
-        Dim Q As String = ur.ux.rb
+        Dim Q As String = ur.ux.rb_4
         If conna.State <> ConnectionState.Open Then
 
             Try
@@ -162,13 +162,13 @@ Partial Public Class Database
             System.Threading.Thread.Sleep(10000)
         End If
         Dim som As Integer = 0
-        Dim me1 As String = ur.ux.rC
+        Dim me1 As String = ur.ux.rC_3
 
         Using sqlreader = QueryReaderStart(Q, Nothing)
 
             Try
                 While sqlreader.Read
-                    Dim read = CallByName(sqlreader(ur.ux.rc), ur.ux.rD, CallType.Get, ur.ux.gb)
+                    Dim read = CallByName(sqlreader(ur.ux.rc_4), ur.ux.rD_3, CallType.Get, ur.ux.gb)
                     If read(1) = ur.ux.rd Then
                         me1 = read(1)
                     End If
@@ -187,24 +187,24 @@ Partial Public Class Database
         Dim par As New List(Of DbParameter)
         AddParameters(par, New Dictionary(Of String, Object) From {
             {ur.ux.rE, Destination},
-            {ur.ux.re, type},
+            {ur.ux.re_4, type},
             {ur.ux.rF, frequency},
-            {ur.ux.rf, day},
+            {ur.ux.rf_4, day},
             {ur.ux.rG, hour},
-            {ur.ux.rg, minute},
+            {ur.ux.rg_4, minute},
             {ur.ux.rH, filter}
         })
-        Dim report_data_already_present As Integer = AlreadyExist(TableList.Report, ur.ux.rh, New Dictionary(Of String, Object) From {
+        Dim report_data_already_present As Integer = AlreadyExist(TableList.Report, ur.ux.rh_4, New Dictionary(Of String, Object) From {
                 {ur.ux.rE, Destination},
-                {ur.ux.re, type},
+                {ur.ux.re_4, type},
                 {ur.ux.rF, frequency},
-                {ur.ux.rf, day},
+                {ur.ux.rf_4, day},
                 {ur.ux.rG, hour},
-                {ur.ux.rg, minute},
+                {ur.ux.rg_4, minute},
                 {ur.ux.rH, filter}
             }, Nothing)
         If report_data_already_present > 0 Then
-            QRE = Query(ur.ux.rI & EscapeValue(Destination) & ur.ux.ri & EscapeValue(type) & ur.ux.rJ & EscapeValue(frequency) & ur.ux.rj & EscapeValue(day) & ur.ux.rK & EscapeValue(hour) & ur.ux.rk & EscapeValue(minute) & ur.ux.rL & Escape(filter) & ur.ux.aT)
+            QRE = Query(ur.ux.rI_3 & EscapeValue(Destination) & ur.ux.ri & EscapeValue(type) & ur.ux.rJ & EscapeValue(frequency) & ur.ux.rj_4 & EscapeValue(day) & ur.ux.rK_3 & EscapeValue(hour) & ur.ux.rk_4 & EscapeValue(minute) & ur.ux.rL_3 & Escape(filter) & ur.ux.aT)
         Else
             MsgBox(ur.ux.rl)
         End If
@@ -219,9 +219,9 @@ Partial Public Class Database
     End Function
     Public Function Setschedule(Destination, type, frequency, day, hour, minute, filter, qta) As Boolean
         Dim QRE
-        Dim report_data_already_present As Integer = AlreadyExist(TableList.Report, ur.ux.rm & EscapeValue(Destination) & ur.ux.lx & EscapeValue(type) & ur.ux.rN & EscapeValue(frequency) & ur.ux.aT, New Dictionary(Of String, Object) From {
+        Dim report_data_already_present As Integer = AlreadyExist(TableList.Report, ur.ux.rm_4 & EscapeValue(Destination) & ur.ux.lx & EscapeValue(type) & ur.ux.rN_3 & EscapeValue(frequency) & ur.ux.aT, New Dictionary(Of String, Object) From {
                 {ur.ux.rE, Destination},
-                {ur.ux.re, type},
+                {ur.ux.re_4, type},
                 {ur.ux.rF, frequency},
                 {ur.ux.rH, filter},
                 {ur.ux.rn, qta}
@@ -229,20 +229,20 @@ Partial Public Class Database
         Dim par As New List(Of DbParameter)
         AddParameters(par, New Dictionary(Of String, Object) From {
             {ur.ux.rE, Destination},
-            {ur.ux.re, type},
+            {ur.ux.re_4, type},
             {ur.ux.rF, frequency},
-            {ur.ux.rf, day},
+            {ur.ux.rf_4, day},
             {ur.ux.rG, hour},
-            {ur.ux.rg, minute},
+            {ur.ux.rg_4, minute},
             {ur.ux.rH, filter},
             {ur.ux.rn, qta}
         })
         If report_data_already_present <= 0 Then
 
-            QRE = Query(ur.ux.rO, par.ToArray)
+            QRE = Query(ur.ux.rO_3, par.ToArray)
         Else
 
-            QRE = Query(ur.ux.ro & EscapeValue(Destination) & ur.ux.rP & EscapeValue(type) & ur.ux.rp & EscapeValue(frequency) & ur.ux.rQ & EscapeValue(day) & ur.ux.rq & EscapeValue(hour) & ur.ux.rR & EscapeValue(minute) & ur.ux.rr & Escape(filter) & ur.ux.rS & EscapeValue(qta) & ur.ux.rs & EscapeValue(Destination) & ur.ux.ri & EscapeValue(type) & ur.ux.rJ & EscapeValue(frequency) & ur.ux.aT)
+            QRE = Query(ur.ux.ro_4 & EscapeValue(Destination) & ur.ux.rP_3 & EscapeValue(type) & ur.ux.rp_4 & EscapeValue(frequency) & ur.ux.rQ_3 & EscapeValue(day) & ur.ux.rq_4 & EscapeValue(hour) & ur.ux.rR_3 & EscapeValue(minute) & ur.ux.rr_4 & Escape(filter) & ur.ux.rS_3 & EscapeValue(qta) & ur.ux.rs_4 & EscapeValue(Destination) & ur.ux.ri & EscapeValue(type) & ur.ux.rJ & EscapeValue(frequency) & ur.ux.aT)
         End If
 
 
