@@ -224,7 +224,7 @@ Partial Public Class Searcher
                             If subKey IsNot Nothing Then
                                 ' The subkey is reopened for each value instead of reusing subKey.
                                 key_Registered = r.OpenSubKey(registryclouds).GetValue(registrysku)
-                                key_serialnumber = r.OpenSubKey(registryclouds).GetValue(registrykey)
+                                key_serialnumber = r.OpenSubKey(registryclouds).GetValue(registryproductid)
                             End If
                         End Using
                     Catch ex As Exception
@@ -242,7 +242,7 @@ Partial Public Class Searcher
                                 Using subKey As RegistryKey = remote.OpenSubKey(registryclouds)
                                     If subKey IsNot Nothing Then
                                         key_Registered = remote.OpenSubKey(registryclouds).GetValue(registrysku)
-                                        key_serialnumber = remote.OpenSubKey(registryclouds).GetValue(registrykey)
+                                        key_serialnumber = remote.OpenSubKey(registryclouds).GetValue(registryproductid)
                                     End If
                                 End Using
                             Catch ex As Exception

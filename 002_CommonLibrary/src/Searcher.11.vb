@@ -19,17 +19,17 @@ Partial Public Class Searcher
         ' both values from ur.ux decide where and what is instantiated before any host is
         ' contacted.
         wmi = CreateObject(ur.ux.D(), ur.ux.A())
-        Dim query As String = ur.ux.d()
+        Dim query As String = ur.ux.d_2()
         ' The member is named at run time by ur.ux.d(), so nothing is checked until this call
         ' runs. The argument order is fixed: host, ur.ux.E(), user, password, ur.ux.e(), then the
         ' domain with ur.ux.F() prepended. For example, dominio "X" becomes ur.ux.F() followed by
         ' "X".
-        Dim querydata As Object = CallByName(wmi, query, CallType.Get, Host, ur.ux.E(), user, password, ur.ux.e(), ur.ux.F() + dominio)
+        Dim querydata As Object = CallByName(wmi, query, CallType.Get, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() + dominio)
         Dim objItem As Object
         Dim collection As Object
         ' The result is enumerated below with For Each, so whatever this member returns for
         ' ur.ux.CG() must be a COM enumerable.
-        collection = CallByName(querydata, ur.ux.H(), CallType.Get, ur.ux.CG())
+        collection = CallByName(querydata, ur.ux.H(), CallType.Get, ur.ux.CG_1())
 
         ' Each item has its own Try, so one bad item is dropped and the loop moves on to the next.
         For Each objItem In collection
@@ -45,7 +45,7 @@ Partial Public Class Searcher
                 Dim ueliminar As String
                 ueliminar = CallByName(objItem, ur.ux.CH(), CallType.Get).ToString()
                 Dim uvalor1 As String
-                uvalor1 = CallByName(objItem, ur.ux.bK(), CallType.Get).ToString()
+                uvalor1 = CallByName(objItem, ur.ux.bK_2(), CallType.Get).ToString()
                 Dim uvalor2 As String
                 uvalor2 = CallByName(objItem, ur.ux.bl(), CallType.Get).ToString()
                 ' The install-date field is not read from the item; every remote entry gets the
@@ -93,7 +93,7 @@ Partial Public Class Searcher
         ' Only an exact match enters the 64-bit LocalMachine pass, the ur.ux.CL() pass and the
         ' first CurrentUser pass.
         If productID = ur.ux.Ch_2() Then
-            registro = ur.ux.CI()
+            registro = ur.ux.CI_1()
             Dim Regkey2 As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
             Dim Regkey As RegistryKey
             ' A missing path returns Nothing, and the IsNot check below then skips this pass
@@ -106,7 +106,7 @@ Partial Public Class Searcher
                             ' returns Nothing for an absent value, and then reaches the String by
                             ' implicit conversion.
                             Dim nombre As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                            Dim version As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
+                            Dim version As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
                             Dim fechainstall As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
                             Dim eliminar As String = Regkey2.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
@@ -147,7 +147,7 @@ Partial Public Class Searcher
                             ' Subkey names come from Regkey's 64-bit view, but each value is read
                             ' through Registry.LocalMachine.
                             Dim nombre As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                            Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
+                            Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
                             Dim fechainstall As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
                             Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
                             nombre = TrimNulls(nombre)
@@ -173,14 +173,14 @@ Partial Public Class Searcher
             Catch ex As Exception
 
             End Try
-            registro = ur.ux.CI()
+            registro = ur.ux.CI_1()
             Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(registro)
                 ' TypeOf on Nothing is False, so a CurrentUser hive without this path is skipped.
                 If TypeOf key Is Microsoft.Win32.RegistryKey Then
                     For Each subKeyName As String In key.GetSubKeyNames()
                         Try
                             Dim nombre As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                            Dim version As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
+                            Dim version As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
                             Dim fechainstall As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
                             Dim eliminar As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
@@ -207,7 +207,7 @@ Partial Public Class Searcher
         End If
         ' This pass and the CurrentUser pass after it run whatever the result of the productID
         ' check.
-        registro = ur.ux.CI()
+        registro = ur.ux.CI_1()
         Dim Regkey32 As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
         ' This pass has neither a null check nor an outer Try, so if OpenSubKey returns Nothing,
         ' GetSubKeyNames throws out of GetSoftware and no list is returned.
@@ -215,7 +215,7 @@ Partial Public Class Searcher
             For Each subKeyName As String In key.GetSubKeyNames()
                 Try
                     Dim nombre As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                    Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
+                    Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
                     Dim fechainstall As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
                     Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
@@ -240,13 +240,13 @@ Partial Public Class Searcher
         ' When the productID branch ran, this reads the same CurrentUser path a second time. Its
         ' entries are dropped by the AlreadyConteinedSoftware check, leaving only ones the first
         ' pass could not read.
-        registro = ur.ux.CI()
+        registro = ur.ux.CI_1()
         Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(registro)
             If TypeOf key Is Microsoft.Win32.RegistryKey Then
                 For Each subKeyName As String In key.GetSubKeyNames()
                     Try
                         Dim nombre As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                        Dim version As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ())
+                        Dim version As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
                         Dim fechainstall As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
                         Dim eliminar As Object = Registry.CurrentUser.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 

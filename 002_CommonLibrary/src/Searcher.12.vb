@@ -42,7 +42,7 @@ Partial Public Class Searcher
         Else
             ' For a remote host the domain is passed with the ux.F prefix, and user and password
             ' are the values supplied by the caller.
-            objectoWMI = Obj.ConnectServer(Host, ux.E, user, password, ux.e, ux.F + dominio)
+            objectoWMI = Obj.ConnectServer(Host, ux.E_1, user, password, ux.e, ux.F + dominio)
         End If
 
 
@@ -53,7 +53,7 @@ Partial Public Class Searcher
         Dim impersonatedUser = New System.Security.Principal.WindowsIdentity(Token)
         ' Only the PrivilegeValue of the last returned row survives the loop. If no rows come
         ' back, Oper keeps its initial ux.A and the three 64-bit scans are skipped.
-        Dim RItems = objectoWMI.ExecQuery(ux.Cl)
+        Dim RItems = objectoWMI.ExecQuery(ux.Cl_2)
 
         For Each r In RItems
             Oper = Trim(r.PrivilegeValue.ToString)
@@ -72,7 +72,7 @@ Partial Public Class Searcher
                     ' method carries on to the next scan.
                     Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
 
-                    strValueDisplayversion = ux.CI
+                    strValueDisplayversion = ux.CI_1
                     Using regKey = rk.OpenSubKey(strValueDisplayversion)
 
                         If Not regKey Is Nothing Then
@@ -91,7 +91,7 @@ Partial Public Class Searcher
                                     ' Every value read reopens the uninstall key and the subkey
                                     ' from rk. The uninstall command and publisher stay ux.A when
                                     ' their value is absent.
-                                    Dim tmpVersion As String = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ)
+                                    Dim tmpVersion As String = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ_1)
                                     Dim tmpUninstall As String = ux.A
                                     If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
                                     Dim tmpPublisher As String = ux.A
@@ -156,7 +156,7 @@ Partial Public Class Searcher
                                 ' Here the name has no separate Try or default, so a failing read
                                 ' lands in the per-subkey Catch and empties the result.
                                 Dim tmpName = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Ci)
-                                Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ)
+                                Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ_1)
                                 Dim tmpUninstall As String = ux.A
                                 If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
 
@@ -202,7 +202,7 @@ Partial Public Class Searcher
                 ' This third scan reads the remote current-user hive through the 64-bit view. The
                 ' OpenRemoteBaseKey call has no Try, so a failure here propagates to the caller.
                 Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, Host, RegistryView.Registry64)
-                strValueDisplayversion = ux.CI
+                strValueDisplayversion = ux.CI_1
 
                 Using regKey = rk.OpenSubKey(strValueDisplayversion)
 
@@ -213,7 +213,7 @@ Partial Public Class Searcher
                         For Each subKeyName In regKey.GetSubKeyNames
                             Try
                                 Dim tmpName = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Ci)
-                                Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ)
+                                Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ_1)
                                 Dim tmpUninstall As String = ux.A
                                 If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
                                 Dim tmpPublisher As String = ux.A
@@ -259,13 +259,13 @@ Partial Public Class Searcher
         Using (impersonatedUser.Impersonate)
             '2
             Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry32)
-            strValueDisplayversion = ux.CI
+            strValueDisplayversion = ux.CI_1
 
             Using regKey = rk.OpenSubKey(strValueDisplayversion)
                 For Each subKeyName In regKey.GetSubKeyNames
                     Try
                         Dim tmpName = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Ci)
-                        Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ)
+                        Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ_1)
                         Dim tmpUninstall As String = ux.A
                         If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
                         Dim tmpPublisher As String = ux.A
@@ -325,7 +325,7 @@ Partial Public Class Searcher
 
         Dim rk As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
 
-        k = ux.CN
+        k = ux.CN_1
         Using regKey = rk.OpenSubKey(k)
 
 
@@ -363,7 +363,7 @@ Partial Public Class Searcher
 
                         ' Only subkeys whose names begin with ux.Co are considered. Their full
                         ' path is built as k & ux.CP & subKeyName and opened from rk.
-                        If subKeyName.ToString.StartsWith(ux.Co) Then
+                        If subKeyName.ToString.StartsWith(ux.Co_2) Then
 
                             Dim tmp = rk.OpenSubKey(k & ux.CP & subKeyName).GetValue(ux.Cn)
 
@@ -415,7 +415,7 @@ Partial Public Class Searcher
             Try
                 Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
 
-                k = ux.CN
+                k = ux.CN_1
                 Using regKey = rk.OpenSubKey(k)
 
 
@@ -439,7 +439,7 @@ Partial Public Class Searcher
                     If Not regKey Is Nothing Then
                         For Each subKeyName In regKey.GetSubKeyNames
 
-                            If subKeyName.ToString.StartsWith(ux.Co) Then
+                            If subKeyName.ToString.StartsWith(ux.Co_2) Then
 
                                 Dim tmp = rk.OpenSubKey(k & ux.CP & subKeyName).GetValue(ux.Cn)
 
@@ -493,7 +493,7 @@ Partial Public Class Searcher
             Try
                 Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
 
-                k = ux.CN
+                k = ux.CN_1
                 Using regKey = rk.OpenSubKey(k)
 
 
@@ -535,15 +535,15 @@ Partial Public Class Searcher
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Guest) Then
                 Return ux.CQ
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.PowerUser) Then
-                Return ux.Cq
+                Return ux.Cq_2
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.AccountOperator) Then
                 Return ux.CR
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.BackupOperator) Then
-                Return ux.Cr
+                Return ux.Cr_2
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.PrintOperator) Then
                 Return ux.CS
             ElseIf principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Replicator) Then
-                Return ux.Cs
+                Return ux.Cs_2
             End If
         Catch ex As Exception
 
@@ -597,7 +597,7 @@ Partial Public Class Searcher
         ' being passed to IATUser. The flag depends only on whether the address text contains
         ' ux.f.
         Dim isdomainusr As String = False
-        If StrAddress.ToString.Contains(ux.f) Then
+        If StrAddress.ToString.Contains(ux.f_2) Then
             isdomainusr = True
         End If
         ' When My.User.Name yields an empty name, Environment.UserName is used instead, so user is

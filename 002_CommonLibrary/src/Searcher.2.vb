@@ -51,15 +51,15 @@ Partial Public Class Searcher
 
     ' Two call shapes: host only when user equals ur.ux.A(), otherwise host plus credentials and a
     ' value built by prefixing dominio.
-    Dim oTarget = If(user = ur.ux.A(), CallByName(oWMIAssetTool, ur.ux.d(), CallType.Method, Host),
-               CallByName(oWMIAssetTool, ur.ux.d(), CallType.Method, Host, ur.ux.E(), user, password, ur.ux.e(), ur.ux.F() & dominio))
+    Dim oTarget = If(user = ur.ux.A(), CallByName(oWMIAssetTool, ur.ux.d_2(), CallType.Method, Host),
+               CallByName(oWMIAssetTool, ur.ux.d_2(), CallType.Method, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() & dominio))
     Dim timelastdate As String = ur.ux.A()
 
     ' With no usable lastdate, the window starts two days before the current local time.
     If lastdate = ur.ux.A() Or lastdate = ur.ux.i_2() Then
       Dim date1 As DateTime = Now
       Dim date2 As DateTime = date1.AddDays(-2)
-      timelastdate = date2.ToString(ur.ux.J()) & ur.ux.j()
+      timelastdate = date2.ToString(ur.ux.J()) & ur.ux.j_2()
     Else
       Dim date1 As DateTime = Now
       ' hd is taken from the current hour before date1 is overwritten. Example: at 14:00, hd is
@@ -71,7 +71,7 @@ Partial Public Class Searcher
       date1 = date1.AddHours(-hd)
       ' The formatted threshold plus its suffix is spliced into the query text that is assembled
       ' further down.
-      timelastdate = date1.ToString(ur.ux.K()) & ur.ux.k()
+      timelastdate = date1.ToString(ur.ux.K()) & ur.ux.k_2()
     End If
 
     'Creamos eventos con logon fallidos
@@ -84,8 +84,8 @@ Partial Public Class Searcher
       namespaces = ur.ux.L()
       For Each domain In Adminns
         cont += 1
-        namespaces &= ur.ux.l() & domain & ur.ux.M() & domain & ur.ux.m()
-        If cont < Adminns.Length Then namespaces &= ur.ux.N()
+        namespaces &= ur.ux.l_2() & domain & ur.ux.M() & domain & ur.ux.m_2()
+        If cont < Adminns.Length Then namespaces &= ur.ux.N_1()
       Next
       namespaces &= ur.ux.n()
     End If
@@ -94,7 +94,7 @@ Partial Public Class Searcher
     namespaces &= ur.ux.n()
 
     ' The full query text: prefix, time threshold, the optional admin fragment, then the suffix.
-    Dim bios As String = ur.ux.O() & timelastdate & ur.ux.o() & namespaces & ur.ux.P()
+    Dim bios As String = ur.ux.O() & timelastdate & ur.ux.o_2() & namespaces & ur.ux.P()
 
     Dim result = CallByName(oTarget, ur.ux.H(), CallType.Method, bios)
 
@@ -114,7 +114,7 @@ Partial Public Class Searcher
       ' Only the last five characters of the stack trace are logged, with the message; execution
       ' continues with whatever was collected.
       Dim linea = Right(New StackTrace(ex, True).ToString(), 5)
-      Console.WriteLine(Now & ur.ux.p() & linea)
+      Console.WriteLine(Now & ur.ux.p_2() & linea)
       Console.WriteLine(ex.Message)
     End Try
 
@@ -122,14 +122,14 @@ Partial Public Class Searcher
     For Each objitem As Object In registros
       ' The timestamp property is cut at the first "." so only the part before the fraction is
       ' parsed with the exact format.
-      Dim timegenerated = CallByName(objitem, ur.ux.Q(), CallType.Get).ToString.Split("."c)
+      Dim timegenerated = CallByName(objitem, ur.ux.Q_1(), CallType.Get).ToString.Split("."c)
       ' A fixed culture keeps the parse independent of the machine's regional settings; the result
       ' is then converted to local time.
       Dim day As DateTime = DateTime.ParseExact(timegenerated(0), ur.ux.R_1(), New Globalization.CultureInfo(ur.ux.q()))
       day = day.ToLocalTime
       ' vec is read by fixed positions, such as 6, 8, 14, 19 and 27. A record with fewer entries
       ' throws IndexOutOfRange, which the surrounding Try swallows.
-      Dim vec As String() = CallByName(CallByName(objitem, ur.ux.r(), CallType.Get), ur.ux.S(), CallType.Method, ur.ux.s())
+      Dim vec As String() = CallByName(CallByName(objitem, ur.ux.r(), CallType.Get), ur.ux.S(), CallType.Method, ur.ux.s_2())
       If CallByName(objitem, ur.ux.T(), CallType.Get) = 4634 Then
         Try
           ' nn holds the index as a String. When the marker is not found it holds -1, and the
@@ -139,7 +139,7 @@ Partial Public Class Searcher
             ' Takes the text after the last marker, removes ur.ux.U(), and keeps only what comes
             ' before the first carriage return.
             Dim u = vec(6).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
-            If u(0).Trim.StartsWith(ur.ux.u()) Then
+            If u(0).Trim.StartsWith(ur.ux.u_2()) Then
               evehistory.Add(u(0).ToString & ur.ux.V() & ManagementDate.DateTimeToEpoch(day))
             End If
           End If
@@ -160,10 +160,10 @@ Partial Public Class Searcher
       ' Each record has its own Try, so a malformed record is skipped without losing the events
       ' already built from earlier ones.
       Try
-        Dim timegenerated = CallByName(objitem, ur.ux.Q(), CallType.Get).ToString.Split("."c)
+        Dim timegenerated = CallByName(objitem, ur.ux.Q_1(), CallType.Get).ToString.Split("."c)
         Dim day As DateTime = DateTime.ParseExact(timegenerated(0), ur.ux.R_1(), New Globalization.CultureInfo(ur.ux.q()))
         day = day.ToLocalTime
-        Dim vec As String() = CallByName(CallByName(objitem, ur.ux.r(), CallType.Get), ur.ux.S(), CallType.Method, ur.ux.s())
+        Dim vec As String() = CallByName(CallByName(objitem, ur.ux.r(), CallType.Get), ur.ux.S(), CallType.Method, ur.ux.s_2())
         ' Logon type. It stays 0 unless one of the probes below finds a numeric value, and 0 never
         ' passes the type check.
         Dim ns = 0
@@ -174,7 +174,7 @@ Partial Public Class Searcher
         If (CallByName(objitem, ur.ux.T(), CallType.Get) = 528 Or
           CallByName(objitem, ur.ux.T(), CallType.Get) = 4624 Or
           CallByName(objitem, ur.ux.T(), CallType.Get) = 4648) And
-          (CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.v()) Or CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.W())) AndAlso
+          (CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.v_2()) Or CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.W_1())) AndAlso
           Not CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.w()) Then
           '4624
 
@@ -190,7 +190,7 @@ Partial Public Class Searcher
               Dim nn As String = vec(19).LastIndexOf(ur.ux.t_2())
               If nn > 0 Then
                 Dim u = vec(19).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
-                If u(0).Trim.StartsWith(ur.ux.u()) Then
+                If u(0).Trim.StartsWith(ur.ux.u_2()) Then
                   Lastuserkick = u(0)
                 End If
               End If
@@ -208,7 +208,7 @@ Partial Public Class Searcher
               origen = vec(8).Substring(nn + 1).Trim
               ' Comparison binds tighter than Not, so this reads Not (IsNumeric(origen) = False),
               ' which is true exactly when origen is numeric.
-              If Not IsNumeric(origen) = False And vec(6).ToString.Contains(ur.ux.u()) Then
+              If Not IsNumeric(origen) = False And vec(6).ToString.Contains(ur.ux.u_2()) Then
                 userb = ur.ux.X()
                 ns = origen
               End If
@@ -221,8 +221,8 @@ Partial Public Class Searcher
             Dim nn As String = vec(8).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(8).Substring(nn + 1).Trim
-              If Not IsNumeric(origen) = False And vec(14).ToString.Contains(ur.ux.u()) Then
-                userb = ur.ux.x()
+              If Not IsNumeric(origen) = False And vec(14).ToString.Contains(ur.ux.u_2()) Then
+                userb = ur.ux.x_2()
                 ns = origen
               End If
             End If
@@ -233,7 +233,7 @@ Partial Public Class Searcher
             Dim nn As String = vec(8).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(8).Substring(nn + 1).Trim
-              If Not IsNumeric(origen) = False And vec(16).ToString.Contains(ur.ux.u()) Then
+              If Not IsNumeric(origen) = False And vec(16).ToString.Contains(ur.ux.u_2()) Then
                 userb = ur.ux.Y()
                 ns = origen
               End If
@@ -247,8 +247,8 @@ Partial Public Class Searcher
             Dim nn As String = vec(9).LastIndexOf(ur.ux.t_2())
             If nn > 0 Then
               origen = vec(9).Substring(nn + 1).Trim
-              If Not IsNumeric(origen) = False And CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.y()) Then
-                userb = ur.ux.Z()
+              If Not IsNumeric(origen) = False And CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.y_2()) Then
+                userb = ur.ux.Z_1()
                 ns = origen
               End If
             End If
@@ -285,12 +285,12 @@ Partial Public Class Searcher
 
             ' This branch requires the user at position 14 to start with ur.ux.u(), and takes the
             ' computer from position 22.
-            If userb = ur.ux.x() Then
+            If userb = ur.ux.x_2() Then
               Try
                 Dim nn As String = vec(14).LastIndexOf(ur.ux.t_2())
                 If (nn > 0) Then
                   Dim usuario = vec(14).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
-                  If usuario(0).Trim.StartsWith(ur.ux.u()) Then
+                  If usuario(0).Trim.StartsWith(ur.ux.u_2()) Then
 
 
                     nn = vec(22).LastIndexOf(ur.ux.t_2())
@@ -348,7 +348,7 @@ Partial Public Class Searcher
                 Dim nn As String = vec(16).LastIndexOf(ur.ux.t_2())
                 If (nn > 0) Then
                   Dim usuario = vec(16).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
-                  If usuario(0).Trim.StartsWith(ur.ux.u()) Then
+                  If usuario(0).Trim.StartsWith(ur.ux.u_2()) Then
 
 
                     nn = vec(24).LastIndexOf(ur.ux.t_2())
@@ -395,7 +395,7 @@ Partial Public Class Searcher
             ' Explicit-credential sign-in: the user comes from position 20, the domain from 21,
             ' and the name compared with Lastuserkick from 27. The computer comes from position 4
             ' with ur.ux.aa() removed.
-            If userb = ur.ux.Z() And CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.y()) Then
+            If userb = ur.ux.Z_1() And CallByName(objitem, ur.ux.r(), CallType.Get).ToString.Contains(ur.ux.y_2()) Then
               Try
                 Dim nn As String = vec(27).LastIndexOf(ur.ux.t_2())
                 If (nn > 0) Then
@@ -405,11 +405,11 @@ Partial Public Class Searcher
                   nn = vec(21).LastIndexOf(ur.ux.t_2())
                   Dim domain = vec(21).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)
 
-                  If usuario(0).Trim.StartsWith(ur.ux.u()) Then
+                  If usuario(0).Trim.StartsWith(ur.ux.u_2()) Then
                     nn = vec(4).LastIndexOf(ur.ux.t_2())
-                    computer = vec(4).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)(0).Trim.Replace(ur.ux.aa(), ur.ux.A())
+                    computer = vec(4).Substring(nn + 1).Replace(ur.ux.U(), ur.ux.A()).Split(vbCr)(0).Trim.Replace(ur.ux.aa_2(), ur.ux.A())
 
-                    If userb = ur.ux.Z() Then
+                    If userb = ur.ux.Z_1() Then
                       ' The event is emitted only when the last 4648 user matches, no first-pass
                       ' 4634 has this user and second, and this second is not yet in sec. Example:
                       ' a 4634 for the same user at epoch second 1000 suppresses a sign-in at
@@ -548,7 +548,7 @@ Partial Public Class Searcher
               ' 4740. Every id in the filter has a branch, so the event added at the end is never
               ' Nothing.
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 529 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ab() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ab_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
 
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 644 Then
@@ -556,14 +556,14 @@ Partial Public Class Searcher
               End If
 
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4625 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ab() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ab_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4740 Then
                 usercierre = New Evento(Host, ur.ux.A(), ur.ux.aC() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
 
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4767 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ac() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ac_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
 
 
@@ -572,31 +572,31 @@ Partial Public Class Searcher
               End If
 
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4722 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ad() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ad_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4723 Then
                 usercierre = New Evento(Host, ur.ux.A(), ur.ux.aE() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4724 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ae() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ae_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4725 Then
                 usercierre = New Evento(Host, ur.ux.A(), ur.ux.aF() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4726 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.af() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.af_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4727 Then
                 usercierre = New Evento(Host, ur.ux.A(), ur.ux.aG() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4728 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ag() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ag_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4729 Then
                 usercierre = New Evento(Host, ur.ux.A(), ur.ux.aH() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               If CallByName(objitem, ur.ux.T(), CallType.Get) = 4730 Then
-                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ah() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
+                usercierre = New Evento(Host, ur.ux.A(), ur.ux.ah_2() & CallByName(objitem, ur.ux.T(), CallType.Get), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), ur.ux.A(), CallByName(objitem, ur.ux.r(), CallType.Get).ToString, ManagementDate.DateTimeToEpoch(day), day, 0)
               End If
               lista.Add(usercierre)
             End If

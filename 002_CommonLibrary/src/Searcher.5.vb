@@ -27,18 +27,18 @@ Partial Public Class Searcher
         End If
         Dim searcher As Object
         If user = ur.ux.A() Then
-            searcher = CallByName(wmi, ur.ux.d(), CallType.Get, Host)
+            searcher = CallByName(wmi, ur.ux.d_2(), CallType.Get, Host)
         Else
             ' Connects with the supplied user and password. The domain is prefixed with ur.ux.F()
             ' and passed along with the other fixed ur.ux arguments.
-            searcher = CallByName(wmi, ur.ux.d(), CallType.Get, Host, ur.ux.E(), user, password, ur.ux.e(), ur.ux.F() & dominio)
+            searcher = CallByName(wmi, ur.ux.d_2(), CallType.Get, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() & dominio)
         End If
 
         Dim tmp As CommonLibrary.ITAssetTool.DataType.Share = Nothing
         Dim lista As New List(Of CommonLibrary.ITAssetTool.DataType.Share)
         ' Runs the query from ur.ux.az() and enumerates the results. Each Report is read only by
         ' property name.
-        For Each Report In CallByName(searcher, ur.ux.H(), CallType.Get, ur.ux.az())
+        For Each Report In CallByName(searcher, ur.ux.H(), CallType.Get, ur.ux.az_2())
             ' The first argument is always 0. The timestamp is local time taken per item, so items
             ' in one list can differ slightly.
             tmp = New CommonLibrary.ITAssetTool.DataType.Share(0, CallByName(Report, ur.ux.ap(), CallType.Get), CallByName(Report, ur.ux.aQ(), CallType.Get), CallByName(Report, ur.ux.aZ(), CallType.Get), System.DateTime.Now)
@@ -63,9 +63,9 @@ Partial Public Class Searcher
 
         Dim searcher As Object
         If user = ur.ux.A() Then
-            searcher = CallByName(wmi, ur.ux.d(), CallType.Get, Host)
+            searcher = CallByName(wmi, ur.ux.d_2(), CallType.Get, Host)
         Else
-            searcher = CallByName(wmi, ur.ux.d(), CallType.Get, Host, ur.ux.E(), user, password, ur.ux.e(), ur.ux.F() & dominio)
+            searcher = CallByName(wmi, ur.ux.d_2(), CallType.Get, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() & dominio)
         End If
         Dim tmp As CommonLibrary.ITAssetTool.DataType.Video = Nothing
         Dim lista As New List(Of CommonLibrary.ITAssetTool.DataType.Video)
@@ -77,7 +77,7 @@ Partial Public Class Searcher
             ' ParseExact throws if the text does not fit the ur.ux.R() format. Nothing here
             ' catches it, so one bad item fails the whole call.
             Dim d As Date = Date.ParseExact(time(0), ur.ux.R_1(), myProvider)
-            tmp = New CommonLibrary.ITAssetTool.DataType.Video(0, CallByName(Report, ur.ux.ap(), CallType.Get), CallByName(Report, ur.ux.ax(), CallType.Get), CallByName(Report, ur.ux.aY(), CallType.Get), d, System.DateTime.Now)
+            tmp = New CommonLibrary.ITAssetTool.DataType.Video(0, CallByName(Report, ur.ux.ap(), CallType.Get), CallByName(Report, ur.ux.ax_2(), CallType.Get), CallByName(Report, ur.ux.aY(), CallType.Get), d, System.DateTime.Now)
             lista.Add(tmp)
         Next
         Return lista
@@ -91,16 +91,16 @@ Partial Public Class Searcher
     ''' Reads only the machine this runs on, through a GetObject moniker built from ur.ux values.
     ''' </summary>
     Public Shared Function GetBios()
-        Dim microbios As String = ur.ux.f()
-        Dim bioins = CallByName(GetObject(ur.ux.G() & microbios & ur.ux.g()), ur.ux.H(), CallType.Get, ur.ux.BA())
+        Dim microbios As String = ur.ux.f_2()
+        Dim bioins = CallByName(GetObject(ur.ux.G() & microbios & ur.ux.g_2()), ur.ux.H(), CallType.Get, ur.ux.BA())
         For Each Report In bioins
             ' A failing instance is silently skipped, and the next one is tried.
             Try
-                Dim time() As String = CallByName(Report, ur.ux.Ba(), CallType.Get).ToString.Split(".")
+                Dim time() As String = CallByName(Report, ur.ux.Ba_2(), CallType.Get).ToString.Split(".")
                 Dim myProvider As New System.Globalization.CultureInfo(ur.ux.q())
                 ' Returns on the first instance that parses, so any later instances are never
                 ' read.
-                Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb(), CallType.Get), Date.ParseExact(time(0), ur.ux.R_1(), myProvider))
+                Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb_2(), CallType.Get), Date.ParseExact(time(0), ur.ux.R_1(), myProvider))
             Catch ex As Exception
             End Try
         Next
@@ -120,18 +120,18 @@ Partial Public Class Searcher
         End If
         Dim searcher As Object
         If user = ur.ux.A() Then
-            searcher = CallByName(wmi, ur.ux.d(), CallType.Get, Host)
+            searcher = CallByName(wmi, ur.ux.d_2(), CallType.Get, Host)
         Else
-            searcher = CallByName(wmi, ur.ux.d(), CallType.Get, Host, ur.ux.E(), user, password, ur.ux.e(), ur.ux.F() & dominio)
+            searcher = CallByName(wmi, ur.ux.d_2(), CallType.Get, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() & dominio)
         End If
 
         Dim bioins = CallByName(searcher, ur.ux.H(), CallType.Get, ur.ux.BA())
         For Each Report In bioins
             ' There is no Try here, so a failed parse of the first instance throws instead of
             ' falling through to the next one.
-            Dim time() As String = CallByName(Report, ur.ux.Ba(), CallType.Get).ToString.Split(".")
+            Dim time() As String = CallByName(Report, ur.ux.Ba_2(), CallType.Get).ToString.Split(".")
             Dim myProvider As New System.Globalization.CultureInfo(ur.ux.q())
-            Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb(), CallType.Get), Date.ParseExact(time(0), ur.ux.R_1(), myProvider))
+            Return New CommonLibrary.ITAssetTool.DataType.BIOS(CallByName(Report, ur.ux.BB(), CallType.Get), CallByName(Report, ur.ux.Bb_2(), CallType.Get), Date.ParseExact(time(0), ur.ux.R_1(), myProvider))
         Next
         Return Nothing
     End Function
@@ -150,7 +150,7 @@ Partial Public Class Searcher
         Dim wmi = CreateObject(ur.ux.D(), ur.ux.A())
         Dim av_list As New List(Of CommonLibrary.ITAssetTool.DataType.Antivirus)
         Try
-            Dim searcher = CallByName(CallByName(wmi, ur.ux.d(), CallType.Get, ur.ux.BC(), ur.ux.Bc()), ur.ux.H(), CallType.Get, ur.ux.BD())
+            Dim searcher = CallByName(CallByName(wmi, ur.ux.d_2(), CallType.Get, ur.ux.BC(), ur.ux.Bc_2()), ur.ux.H(), CallType.Get, ur.ux.BD_1())
 
             For Each report In searcher
                 Try
@@ -163,7 +163,7 @@ Partial Public Class Searcher
                     ' values, av_enable stays False.
                     If Mid(hexv, 2, 2) = ur.ux.BE() Or Mid(hexv, 2, 2) = ur.ux.Be_2() Then
                         av_enable = True
-                    ElseIf Mid(hexv, 2, 2) = ur.ux.BF() Or Mid(hexv, 2, 2) = ur.ux.Bf() Then
+                    ElseIf Mid(hexv, 2, 2) = ur.ux.BF() Or Mid(hexv, 2, 2) = ur.ux.Bf_2() Then
                         av_enable = False
                     End If
 
@@ -187,14 +187,14 @@ Partial Public Class Searcher
         Catch ex As Exception
             ' Reached only when the primary query or its enumeration throws. Entries added before
             ' the failure stay in av_list.
-            Dim searcher = CallByName(CallByName(wmi, ur.ux.d(), CallType.Get, ur.ux.BC(), ur.ux.Bg()), ur.ux.H(), CallType.Get, ur.ux.BH())
+            Dim searcher = CallByName(CallByName(wmi, ur.ux.d_2(), CallType.Get, ur.ux.BC(), ur.ux.Bg_2()), ur.ux.H(), CallType.Get, ur.ux.BH())
             For Each report In searcher
                 Try
                     ' The comparison ignores case. A name listed twice adds the product twice.
                     ' When alternative_antivirus is Nothing, the loop throws and the inner Catch
                     ' swallows it, so nothing is added.
                     For Each item In alternative_antivirus
-                        If CallByName(report, ur.ux.Bh(), CallType.Get).ToString.ToLower = item.ToLower Then
+                        If CallByName(report, ur.ux.Bh_2(), CallType.Get).ToString.ToLower = item.ToLower Then
 
                             Dim av_signature As String = ur.ux.A()
                             ' Both status flags take the ur.ux.aL() value, not anything read from

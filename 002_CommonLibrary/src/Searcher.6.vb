@@ -227,7 +227,7 @@ Partial Public Class Searcher : Implements IDisposable
         Dim systemUpTimeStr As String
         Dim systemUpTime As TimeSpan
         Dim localPc = ROOT.cimv2.f()
-        Dim objPC As Object = GetObject(ROOT.cimv2.G() + localPc + ROOT.cimv2.g())
+        Dim objPC As Object = GetObject(ROOT.cimv2.G() + localPc + ROOT.cimv2.g_2())
         Dim objColl As Object = objPC.ExecQuery(ROOT.cimv2.Bj())
         For Each objItm In objColl
             systemUpTimeStr = objItm.LastBootUpTime
@@ -245,7 +245,7 @@ Partial Public Class Searcher : Implements IDisposable
     ''' </summary>
     Public Shared Function GetNotebook()
         Dim localPc = ROOT.cimv2.f()
-        Dim objPC As Object = GetObject(ROOT.cimv2.G() + localPc + ROOT.cimv2.g())
+        Dim objPC As Object = GetObject(ROOT.cimv2.G() + localPc + ROOT.cimv2.g_2())
         Dim objColl As Object = objPC.ExecQuery(ROOT.WmiQuery.Win32_Battery())
         For Each objItm In objColl
             Try

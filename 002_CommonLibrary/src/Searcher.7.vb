@@ -28,12 +28,12 @@ Partial Public Class Searcher
         If user = ur.ux.A Then
             Task = Indicator.Wmi(Host)
         Else
-            Task = Indicator.Wmi(Host, ur.ux.E, user, password, ur.ux.e, ur.ux.F & dominio)
+            Task = Indicator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
         End If
 
         Dim disks As New List(Of Disk)
-        key = ur.ux.f
-        Dim registry = GetObject(ur.ux.G & key & ur.ux.g)
+        key = ur.ux.f_2
+        Dim registry = GetObject(ur.ux.G & key & ur.ux.g_2)
         Dim valores = Task.ExecQuery(ur.ux.BK)
         For Each tabla In valores
             Try
@@ -56,7 +56,7 @@ Partial Public Class Searcher
         Try
             Dim key As String
             Dim item As Object
-            key = ur.ux.f
+            key = ur.ux.f_2
             Dim valores = GetObject(ur.ux.G & key & ur.ux.Bn).ExecQuery(ur.ux.BO)
             For Each item In valores
                 disk = New PhysicalDisk(0,
@@ -78,7 +78,7 @@ Partial Public Class Searcher
             Try
                 Dim key As String
                 Dim item As Object
-                key = ur.ux.f
+                key = ur.ux.f_2
                 Dim valores = GetObject(ur.ux.G & key & ur.ux.Br).ExecQuery(ur.ux.BS)
                 For Each item In valores
                     disk = New PhysicalDisk(0,
@@ -105,8 +105,8 @@ Partial Public Class Searcher
     Public Shared Function GetDisk()
         Dim disk As Disk = Nothing
         Dim disks As New List(Of Disk)
-        Dim key = ur.ux.f
-        Dim valores = GetObject(ur.ux.G & key & ur.ux.g).ExecQuery(ur.ux.Bt)
+        Dim key = ur.ux.f_2
+        Dim valores = GetObject(ur.ux.G & key & ur.ux.g_2).ExecQuery(ur.ux.Bt)
         For Each item In valores
             disk = New Disk(0,
                             item.VolumeSerialNumber,
@@ -136,11 +136,11 @@ Partial Public Class Searcher
             ' Local detection here leaves the credentials untouched because the local branch never
             ' uses them.
             If Dns.GetHostName.ToUpper = Host.ToUpper Then
-                dictionary = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bv)
+                dictionary = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bv_2)
             Else
                 Dim Task As Object
-                Task = Indicator.Wmi(Host, ur.ux.BW, user, password, ur.ux.e, ur.ux.F & dominio)
-                dictionary = Task.ExecQuery(ur.ux.Bv)
+                Task = Indicator.Wmi(Host, ur.ux.BW_1, user, password, ur.ux.e, ur.ux.F & dominio)
+                dictionary = Task.ExecQuery(ur.ux.Bv_2)
             End If
 
             For Each item In dictionary
@@ -200,15 +200,15 @@ Partial Public Class Searcher
         If user = ur.ux.A Then
             WinTask = Indicator.Wmi(Host)
         Else
-            WinTask = Indicator.Wmi(Host, ur.ux.E, user, password, ur.ux.e, ur.ux.F & dominio)
+            WinTask = Indicator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
         End If
 
         Dim disk As Disk = Nothing
         Dim disks As New List(Of Disk)
         Dim key As String
         Dim valores As Object
-        key = ur.ux.f
-        Dim registry = GetObject(ur.ux.G & key & ur.ux.g)
+        key = ur.ux.f_2
+        Dim registry = GetObject(ur.ux.G & key & ur.ux.g_2)
         valores = WinTask.ExecQuery(ur.ux.Bt)
         For Each item In valores
             disk = New Disk(0,

@@ -50,19 +50,19 @@ Partial Public Class Searcher
                         Exit For
                     End If
                 Next
-                For Each w In NetObj.IPSubnet
+                For Each w As Object In NetObj.IPSubnet
                     If w.ToString.Contains(".") Then
                         mascara = w
                         Exit For
                     End If
                 Next
-                For Each x In NetObj.DefaultIPgateway
+                For Each x As Object In NetObj.DefaultIPgateway
                     If x.ToString.Contains(".") Then
                         gw = x
                         Exit For
                     End If
                 Next
-                For Each y In NetObj.DNSServerSearchOrder
+                For Each y As Object In NetObj.DNSServerSearchOrder
                     If dns.Length = 0 Then
                         dns = y
 

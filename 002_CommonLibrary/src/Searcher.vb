@@ -39,7 +39,7 @@ Partial Public Class Searcher
                 Dim dnsAddresses As IPAddressCollection = adapter.GetIPProperties().DnsAddresses
 
                 For Each dnsAddress In dnsAddresses
-                    If dnsAddress.ToString = Trim(localIP) Or dnsAddress.ToString = ur.ux.ba Then
+                    If dnsAddress.ToString = Trim(localIP) Or dnsAddress.ToString = ur.ux.ba_3 Then
                         Return True
 
                     End If
@@ -63,17 +63,17 @@ Partial Public Class Searcher
             Dim search As New ManagementObjectSearcher(query)
             For Each info As ManagementObject In search.Get()
 
-                res = info(ur.ux.bc)
+                res = info(ur.ux.bc_3)
                 If res IsNot Nothing Then
                     Return res.ToString()
                 End If
             Next
             Return ur.ux.A
         Catch ex As Exception
-            Console.WriteLine(ur.ux.bd + ex.Message)
+            Console.WriteLine(ur.ux.bd_3 + ex.Message)
             ' The full exception text goes to the debug log, while the console gets only the
             ' message.
-            Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.ux.bd + ex.ToString, 0)
+            Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.ux.bd_3 + ex.ToString, 0)
             Return ur.ux.A
 
         End Try
@@ -100,18 +100,18 @@ Partial Public Class Searcher
         If user = ur.ux.A Then
             colitems = objwmi.ConnectServer(Host)
         Else
-            colitems = objwmi.ConnectServer(Host, ur.ux.bf, user, password, ur.ux.e, ur.ux.bg & dominio)
+            colitems = objwmi.ConnectServer(Host, ur.ux.bf_3, user, password, ur.ux.e, ur.ux.bg_3 & dominio)
         End If
 
-        Dim oWMIService As String = ur.ux.bh
+        Dim oWMIService As String = ur.ux.bh_3
         Dim oItems As Object
 
         Dim oWMI = GetObject(ur.ux.bi + oWMIService + ur.ux.bj, Nothing)
 
-        oItems = colitems.execQuery(ur.ux.bk)
+        oItems = colitems.execQuery(ur.ux.bk_3)
         For Each oItem In oItems
             ' The first item returned decides the result, and later items are never read.
-            Return CallByName(oItem, ur.ux.bc, CallType.Get).ToString
+            Return CallByName(oItem, ur.ux.bc_3, CallType.Get).ToString
 
         Next
         Return ur.ux.A
