@@ -103,7 +103,8 @@ Namespace WmiStub
 
     ''' <summary>
     ''' One instance, read late-bound: every property of the instance is a member (obj.Name, obj.Name(),
-    ''' CallByName(obj, "Name", ...)); a property the instance lacks fails as on Windows. GetRelated(class)
+    ''' CallByName(obj, "Name", ...)); a NULL property reads as DBNull (as through COM); a property the
+    ''' instance lacks fails as on Windows. GetRelated(class)
     ''' follows the association instances (such as Win32_GroupUser) that point at this instance.
     ''' </summary>
     Public Class SWbemObject
@@ -116,7 +117,10 @@ Namespace WmiStub
         End Sub
 
         Public Overrides Function TryGetMember(binder As GetMemberBinder, ByRef result As Object) As Boolean
-            Return Instance.Properties.TryGetValue(binder.Name, result)
+            If Not Instance.Properties.TryGetValue(binder.Name, result) Then Return False
+            ' A NULL property reaches a late-bound caller through COM as DBNull, not Nothing.
+            If result Is Nothing Then result = DBNull.Value
+            Return True
         End Function
 
         Public Overrides Function TryInvokeMember(binder As InvokeMemberBinder, args() As Object, ByRef result As Object) As Boolean
@@ -124,7 +128,10 @@ Namespace WmiStub
                 result = GetRelated(If(args.Length > 0, CStr(args(0)), Nothing))
                 Return True
             End If
-            If args.Length = 0 AndAlso Instance.Properties.TryGetValue(binder.Name, result) Then Return True
+            If args.Length = 0 AndAlso Instance.Properties.TryGetValue(binder.Name, result) Then
+                If result Is Nothing Then result = DBNull.Value
+                Return True
+            End If
             Return False
         End Function
 
