@@ -720,7 +720,7 @@ Public Class Report
                 Dim nomevendor As String
                 Dim Version As String
                 Dim Monitor As List(Of ITAssetTool.DataType.Computer)
-                For Each reportSoftware In changesSoftware
+                For Each reportSoftware As ITAssetTool.DataType.ReportSoftware In changesSoftware
 
                     ' Nothing values become GetText0, and text is cut to 48, 22 and 15 characters.
                     ' For example, a 60-character name keeps its first 48 characters.
@@ -1326,7 +1326,7 @@ Public Class Report
                 precount = 0
                 premount = 0
                 Dim obj As Object = Nothing
-                For Each Software In mySoftware
+                For Each Software As ITAssetTool.DataType.Software In mySoftware
                     ' GetText143 mode counts computers. Other modes count users.
                     If sam.Mode = TextResources.GetText143() Then
 
