@@ -130,6 +130,11 @@ Namespace System.Management
         Public Function GetInstances() As ManagementObjectCollection
             Return New ManagementObjectCollection(WmiRepository.Default.InstancesOf(_ns, _class))
         End Function
+
+        ''' <summary>Methods of a WMI class run on a Windows host, which this stand-in has not.</summary>
+        Public Function InvokeMethod(methodName As String, args As Object()) As Object
+            Throw New PlatformNotSupportedException("WMI method " & _class & "." & methodName & " needs a Windows host")
+        End Function
     End Class
 
     ''' <summary>DMTF datetime text (yyyyMMddHHmmss.ffffff+UUU, offset in minutes) to and from local time.</summary>
