@@ -1,4 +1,10 @@
 #!/bin/bash
-# Starts the test peers that the tests and the start command use, all on 127.0.0.1 (state in /tmp/itat-peers).
-PEERS=/tmp/itat-peers
-mkdir -p $PEERS
+# Starts the local test peers (each stubs/*/start.sh), all on 127.0.0.1; their state and pid files
+# go to $PEERS (default /tmp/itat-peers). Ports: see README ("Test peers").
+export PEERS=${PEERS:-/tmp/itat-peers}
+mkdir -p "$PEERS"
+cd "$(dirname "$0")"
+for s in */start.sh; do
+    [ -f "$s" ] && bash "$s"
+done
+exit 0

@@ -1,5 +1,5 @@
 #!/bin/bash
 # Stops the test peers started by start-peers.sh.
-PEERS=/tmp/itat-peers
-for f in $PEERS/*.pid; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; rm -f "$f"; done
+PEERS=${PEERS:-/tmp/itat-peers}
+for f in "$PEERS"/*.pid; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; rm -f "$f"; done
 exit 0
