@@ -12,7 +12,7 @@ rc=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as E
 a = E.parse("results.xml").getroot().find("assembly")
-t, f, s = int(a.get("total")), int(a.get("failed")) + int(a.get("errors", 0)), int(a.get("skipped"))
+t, f, s = int(a.get("total") or 0), int(a.get("failed") or 0) + int(a.get("errors") or 0), int(a.get("skipped") or 0)
 print(f"{t - f - s} passed, {f} failed, {s} skipped")
 PY
 exit $rc
