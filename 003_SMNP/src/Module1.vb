@@ -2246,7 +2246,7 @@ GetOutVi:
         If Version = SnmpVersion.Ver1 Or Version = SnmpVersion.Ver2 Then
             dict = PullMibV2V1(requestOid, Version, host, comunity)
         Else
-            dict = PullMibV3(requestOid, Version, host, comunity, AuthPass, CryptoPass)
+            dict = PullMibV3(requestOid.Select(Function(o) o & ".0").ToArray(), Version, host, comunity, AuthPass, CryptoPass)
         End If
 
         Dim Name As String = StringTable.GetString55()
@@ -2416,7 +2416,7 @@ GetOutVi:
             End If
 
             If Description.Length > 0 Then
-                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, contact, location, uptime, Name, SeRussia, host)
+                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, SeRussia, host)
 
             End If
 
@@ -2767,7 +2767,7 @@ GetOutVi:
                 If Trim(Description).ToString.Length() = 0 Then
                     Description = IP
                 End If
-                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, contact, location, uptime, Name, SeRussia, host)
+                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, SeRussia, host)
 
             End If
 

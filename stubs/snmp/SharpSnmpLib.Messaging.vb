@@ -1,7 +1,8 @@
 ' Replacement for the members of Lextm.SharpSnmpLib.Messaging that 003_SMNP/src/Module1.vb calls:
 ' Messenger.GetNextDiscovery / NextMessageId / NextRequestId / MaxMessageSize, Discovery.GetResponse -> ReportMessage,
 ' GetRequestMessage (SNMPv3 USM, 8 arguments) and GetNextRequestMessage (v1/v2c) with GetResponse(timeout, endpoint),
-' ErrorException.Create. Messages go over UDP to the given endpoint.
+' ErrorException.Create. Messages go over UDP to the given endpoint (port 161 becomes SNMP_AGENT_PORT when set:
+' see Wire.vb).
 Imports System.Net
 Imports Lextm.SharpSnmpLib.Security
 Imports SnmpWire

@@ -1,6 +1,7 @@
 ' Replacement for the members of SnmpSharpNet that 003_SMNP/src/Module1.vb calls:
 ' SnmpVersion (Ver1/Ver2/Ver3), Oid(String) (dictionary key), AsnType.Type + ToString(), SnmpConstants.GetTypeName(Byte),
-' SimpleSnmp(host, community) with Valid and GetNext(version, oids) (v1/v2c GETNEXT over UDP port 161).
+' SimpleSnmp(host, community) with Valid and GetNext(version, oids) (v1/v2c GETNEXT over UDP port 161,
+' or the port in SNMP_AGENT_PORT: see Wire.vb).
 Imports System.Net
 Imports System.Text
 Imports SnmpWire

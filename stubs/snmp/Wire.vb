@@ -1,5 +1,8 @@
 ' Shared internals of the SNMP replacement library (stubs/snmp): BER encoding/decoding and the UDP exchange
 ' used by the replacements of Lextm.SharpSnmpLib and SnmpSharpNet. Nothing here is visible to callers.
+' Port override: when the environment variable SNMP_AGENT_PORT holds a port number, every request that the callers
+' address to UDP port 161 (the endpoints Module1 builds, and SimpleSnmp's default) goes to that port instead, e.g.
+' SNMP_AGENT_PORT=16161 for the test agent of stubs/snmp/start.sh, which needs no privileges.
 Imports System.Net
 Imports System.Net.Sockets
 
@@ -190,6 +193,10 @@ Namespace SnmpWire
         ' Sends one datagram and waits for a reply accepted by `accept` (tries 1 + retries times).
         Public Shared Function Exchange(request As Byte(), receiver As IPEndPoint, timeout As Integer, retries As Integer,
                                         accept As Func(Of Byte(), Boolean)) As Byte()
+            Dim port As Integer
+            If receiver.Port = 161 AndAlso Integer.TryParse(Environment.GetEnvironmentVariable("SNMP_AGENT_PORT"), port) Then
+                receiver = New IPEndPoint(receiver.Address, port)
+            End If
             Using udp As New UdpClient(receiver.AddressFamily)
                 For attempt = 0 To retries
                     udp.Send(request, request.Length, receiver)

@@ -1,0 +1,123 @@
+Imports Xunit
+Imports CommonLibrary
+Imports CommonLibrary.ITAssetTool.DataType
+Imports SnmpSharpNet
+
+' SNMP scan of SMNP (Module1.ScanHostSmnp, PullMib*) against the test agent of stubs/snmp/start.sh (Debian snmpd on
+' 127.0.0.1:16161; SNMP_AGENT_PORT sends Module1's port 161 there). Called behind the licence check, as the loop would.
+Public Class SnmpScanTests
+    Private Shared ReadOnly Module1 As Type = GetType(Localization.StringTable).Assembly.GetType("SMNP.Module1")
+    Private Const Agent As String = "127.0.0.1"
+    Private ReadOnly db As Database
+
+    Public Sub New()
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("SNMP_AGENT_PORT")) Then Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "snmpscan-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Database.TEST_SetDatabaseDirectory(dir)
+        Database.TEST_ResetInstances()
+        db = Database.GetInstance(False, Nothing)
+        Module1.GetField("ActiveDatabase").SetValue(Nothing, db)
+        Module1.GetField("ListOfMIB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New List(Of MIB))
+    End Sub
+
+    Private Function Scan(community As String, version As SnmpVersion) As Boolean
+        Return CBool(Module1.GetMethod("ScanHostSmnp").Invoke(Nothing, New Object() {Agent, community, version, New List(Of MIB)}))
+    End Function
+
+    ' The v3 credentials as the program keeps them: TabVar SNMPV3 rows <user>_AUTH / <user>_PRIV, values encrypted.
+    Private Sub StoreV3User(user As String, auth As String, priv As String, Optional authPassword As String = "authpass123")
+        Dim aes As New AES_Encryptor()
+        db.AddTabVar("SNMPV3", user & "_AUTH", aes.AES_Encrypt("AUTH|" & user & "|" & auth & "|authPriv|" & authPassword, db.pippa))
+        db.AddTabVar("SNMPV3", user & "_PRIV", aes.AES_Encrypt("PRIV|" & user & "|" & priv & "|authPriv|privpass123", db.pippa))
+    End Sub
+
+    Private Function Rows(sql As String) As List(Of Dictionary(Of String, String))
+        Dim result As New List(Of Dictionary(Of String, String))
+        Using r = db.QueryReaderStart(sql)
+            While r.Read()
+                Dim row As New Dictionary(Of String, String)
+                For i = 0 To r.FieldCount - 1
+                    row(r.GetName(i)) = r.GetValue(i).ToString()
+                Next
+                result.Add(row)
+            End While
+        End Using
+        Return result
+    End Function
+
+    Private Function Values() As Dictionary(Of String, String)
+        Dim result As New Dictionary(Of String, String)
+        For Each r In Rows("SELECT OID, Value FROM Smnp_OidValue WHERE IP = '" & Agent & "'")
+            result(r("OID")) = r("Value")
+        Next
+        Return result
+    End Function
+
+    ' The device row: the agent's system group (snmpd.conf.in), classified as a Linux host.
+    Private Sub AssertAgentDevice()
+        Dim devices = Rows("SELECT * FROM Smnp_Oid")
+        Assert.Single(devices)
+        Dim d = devices(0)
+        Assert.Equal("1.3.6.1.4.1.8072.3.2.10", d("Id_device"))
+        Assert.Equal("TESTAGENT", d("Name"))
+        Assert.Equal("8072", d("OID"))
+        Assert.StartsWith("Linux ", d("Description"))
+        Assert.Equal("admin@example.test", d("Contact"))
+        Assert.Equal("TestLab", d("Location"))
+        Dim up As TimeSpan
+        Assert.True(TimeSpan.TryParse(d("UpTime"), up), "UpTime: " & d("UpTime"))
+        Assert.Equal("Linux", d("Type"))
+        Assert.Equal("9", d("Ico"))
+        Assert.Equal(Agent, d("IP"))
+    End Sub
+
+    <Fact>
+    Public Sub V2cScanStoresDeviceAndValues()
+        Assert.True(Scan("public", SnmpVersion.Ver2))
+        AssertAgentDevice()
+        Dim v = Values()
+        ' memTotalReal (GETNEXT from 1.3.6.1.4.1.2021.4.5) is this machine's memory in kB
+        Dim memTotal = IO.File.ReadLines("/proc/meminfo").First(Function(l) l.StartsWith("MemTotal:")).Split(" "c).First(Function(p) IsNumeric(p))
+        Assert.Equal(memTotal, v("1.3.6.1.4.1.2021.4.5.0"))
+        ' interface names (ifDescr rows that GETNEXT reaches) are this machine's
+        Dim names = v.Where(Function(kv) kv.Key.StartsWith("1.3.6.1.2.1.2.2.1.2.")).Select(Function(kv) kv.Value).ToList()
+        Assert.NotEmpty(names)
+        Assert.All(names, Sub(n) Assert.True(IO.Directory.Exists("/sys/class/net/" & n), n))
+    End Sub
+
+    <Fact>
+    Public Sub V3ScanStoresDeviceAndValues()
+        StoreV3User("u_sha_aes", "SHA1", "AES")
+        Assert.True(Scan("u_sha_aes", SnmpVersion.Ver3))
+        AssertAgentDevice()
+        Dim v = Values()
+        Assert.Equal("lo", v("1.3.6.1.2.1.2.2.1.2.1"))
+        Assert.Equal("Physical memory", v("1.3.6.1.2.1.25.2.3.1.3.1"))
+        Assert.DoesNotContain(v.Values, Function(x) x.StartsWith("NoSuch"))
+    End Sub
+
+    ' PullMibV3 picks the authentication and privacy provider from the stored AUTH|/PRIV| values.
+    <Fact>
+    Public Sub V3UsesTheStoredAlgorithms()
+        Dim pull = Module1.GetMethod("PullMibV3", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        For Each u In {({"u_md5_des", "MD5", "DES"}), ({"u_sha256_aes256", "SHA256", "AES256"}), ({"u_sha384_aes256", "SHA384", "AES256"}),
+                       ({"u_sha512_aes", "SHA512", "AES"}), ({"u_md5_aes256", "MD5", "AES256"})}
+            StoreV3User(u(0), u(1), u(2))
+            Dim dict = CType(pull.Invoke(Nothing, New Object() {New String() {"1.3.6.1.2.1.1.5.0"}, SnmpVersion.Ver3, Agent, u(0),
+                                                                db.GetSNMPAuth(u(0)), db.GetSNMPPriv(u(0)), Nothing}), Dictionary(Of SnmpSharpNet.Oid, String))
+            Assert.Equal("testagent", dict(New SnmpSharpNet.Oid("1.3.6.1.2.1.1.5.0")))
+        Next
+    End Sub
+
+    ' A wrong v2c community (the agent stays silent until the code's 60 s timeout) or a wrong v3 authentication
+    ' password (the agent reports a wrong digest): no answer, nothing stored.
+    <Fact>
+    Public Sub WrongCredentialsStoreNothing()
+        Assert.False(Scan("not-public", SnmpVersion.Ver2))
+        StoreV3User("u_sha_aes", "SHA1", "AES", "wrongpass123")
+        Assert.False(Scan("u_sha_aes", SnmpVersion.Ver3))
+        Assert.Empty(Rows("SELECT * FROM Smnp_Oid"))
+        Assert.Empty(Rows("SELECT * FROM Smnp_OidValue"))
+    End Sub
+End Class
