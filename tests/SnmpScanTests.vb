@@ -6,19 +6,25 @@ Imports SnmpSharpNet
 ' SNMP scan of SMNP (Module1.ScanHostSmnp, PullMib*) against the test agent of stubs/snmp/start.sh (Debian snmpd on
 ' 127.0.0.1:16161; SNMP_AGENT_PORT sends Module1's port 161 there). Called behind the licence check, as the loop would.
 Public Class SnmpScanTests
+    Implements IDisposable
     Private Shared ReadOnly Module1 As Type = GetType(Localization.StringTable).Assembly.GetType("SMNP.Module1")
     Private Const Agent As String = "127.0.0.1"
     Private ReadOnly db As Database
+    Private ReadOnly dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "snmpscan-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("SNMP_AGENT_PORT")) Then Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
-        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "snmpscan-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
         Database.TEST_SetDatabaseDirectory(dir)
         Database.TEST_ResetInstances()
         db = Database.GetInstance(False, Nothing)
         Module1.GetField("ActiveDatabase").SetValue(Nothing, db)
         Module1.GetField("ListOfMIB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New List(Of MIB))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Database.TEST_ResetInstances()
+        IO.Directory.Delete(dir, True)
     End Sub
 
     Private Function Scan(community As String, version As SnmpVersion) As Boolean
