@@ -346,8 +346,9 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Printer
-
+        Public ReadOnly Property Status As Object
         Public Sub New(Id_Computer, Name, Available, Local, Status, Location, WorkMode, State, Owner, Comment, DatePC)
+            _Status = Status
         End Sub
     End Class
 

@@ -392,7 +392,7 @@ Partial Public Class Searcher
 
     ''' <summary>
     ''' If NULL_SPACE occurs at the very start, the result is "". If it occurs anywhere later, the
-    ''' last two characters are dropped whatever their position. Otherwise the string is returned as
+    ''' text before it is kept. Otherwise the string is returned as
     ''' given. The final assignment to strString does not reach the caller, because it is ByVal.
     ''' </summary>
     Public Shared Function TrimNulls(ByVal strString As String) As String
@@ -403,7 +403,7 @@ Partial Public Class Searcher
             Case 1
                 TrimNulls = ""
             Case Is > 0
-                TrimNulls = strString.Substring(0, strString.Length - 2)
+                TrimNulls = strString.Substring(0, longNull - 1)
             Case Else
                 TrimNulls = strString
         End Select

@@ -294,7 +294,7 @@ Partial Public Class Searcher
 
         If founded2.count <> 0 Then
             For Each ogg In founded2
-                Dim objU = ogg.GetRelated(CommonLibrary.ObjConst.WinLocalGroupUser)
+                Dim objU = ogg.GetRelated(CommonLibrary.ObjConst.WinLocalGroupUser).ItemIndex(0)
                 _name = objU.Name
                 _descrip = objU.description
                 ' Exit For limits the lookup to the first group returned.

@@ -27,7 +27,7 @@ Partial Public Class Searcher
     ''' </summary>
     Public Shared Function read_event(admin As String, Optional host As String = "")
 
-        Dim admins() As String = Strings.Split(admin, "I")
+        Dim admins() As String = Strings.Split(admin, ur.ux.I)
         Dim all_events As New List(Of ITAssetTool.DataType.Evento)
         Dim all_target As String = "ALL"
         Try

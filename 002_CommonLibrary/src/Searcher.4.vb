@@ -142,6 +142,7 @@ Partial Public Class Searcher
         Dim lStatus As String = k.n
 
         For Each moND As Object In moCollectionND
+            lStatus = k.n
 
             Try
                 ' The status is turned into text and then compared with an integer, which Visual

@@ -49,7 +49,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property S As String = "Split"
         Public Shared ReadOnly Property s_2 As String = vbCr
         Public Shared ReadOnly Property U As String = vbLf
-        Public Shared ReadOnly Property u_2 As String = ""
+        Public Shared ReadOnly Property u_2 As String = "0x"  ' Logon IDs (0x3e7) at the message lines read
         Public Shared ReadOnly Property V As String = "|"
         Public Shared ReadOnly Property v_2 As String = "Logon Type"
         Public Shared ReadOnly Property W_1 As String = "Type"

@@ -137,7 +137,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property [be_3] As String = "Version"
         Public Shared ReadOnly Property [CF] As String = "False"
         Public Shared ReadOnly Property [CH] As String = "Vendor"
-        Public Shared ReadOnly Property [Ch_2] As String = "64-bit"
+        Public Shared ReadOnly Property [Ch_2] As String = "x64-based PC"
         Public Shared ReadOnly Property [CK_1] As String = "Publisher"
         Public Shared ReadOnly Property [Ck] As String = "-"
         Public Shared ReadOnly Property [ck_3] As String = "Count"
