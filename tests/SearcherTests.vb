@@ -9,6 +9,7 @@ Imports CommonLibrary.ITAssetTool.DataType
 ' file-backed registry and event log in a temp folder filled below, the directory from stubs/ldap (slapd on
 ' 127.0.0.1:3389, started by stubs/start-peers.sh). "WIN-DESK01" is a remote host (credentials are passed on).
 Public Class SearcherStandIns
+    Implements IDisposable
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "itat-searcher-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
@@ -28,6 +29,13 @@ Public Class SearcherStandIns
         Put(Registry.LocalMachine, "SOFTWARE\Microsoft\Windows NT\CurrentVersion", "ReleaseId", "2009", "EditionID", "Professional", "InstallDate", 1680341400)
         Put(Registry.LocalMachine, "Software\Microsoft\Windows\CurrentVersion\Run", "SecurityHealth", "%windir%\system32\SecurityHealthSystray.exe", "RtkAudUService", "C:\Windows\System32\RtkAudUService64.exe -background")
         Put(Registry.ClassesRoot, "Word.Application\CurVer", "", "Word.Application.14")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Dir, True)
+        Catch
+        End Try
     End Sub
 
     Private Shared Sub Put(hive As RegistryKey, key As String, ParamArray nameValues() As Object)
