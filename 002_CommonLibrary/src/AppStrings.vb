@@ -82,7 +82,7 @@ Public Class AppStrings
     Public Shared ReadOnly Property DefaultSqlPort As String = "1433"
 
     ' ---- Log lines: String.Format(LogFormat, NewLine, Now, message).
-    Public Shared ReadOnly Property LogFormat As String = "{0}{1} {2}"
+    Public Shared ReadOnly Property LogFormat As String = "{1} {2}"
     Public Shared ReadOnly Property DbCreatedLog As String = "New local database created."
 
     ' ---- Messages.
