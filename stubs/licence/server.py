@@ -9,10 +9,11 @@ would count as licensed when VerificaKey is called with no_internet_chk = True, 
 stand-in answers instead of failing.)
 
 VerificaKey requests GetString299() & key; GetString299 (003_SMNP/src/StringTable.vb) returns the
-environment variable LICENCE_URL when it is set. To point SMNP at this stand-in:
+environment variable LICENCE_URL when it is set. To point SMNP at this stand-in (stubs/licence/start.sh,
+run by stubs/start-peers.sh, serves it on port 18099):
 
-    python3 stubs/licence/server.py --port 8099 &
-    export LICENCE_URL="http://127.0.0.1:8099/check?mail="
+    python3 stubs/licence/server.py --port 18099 &
+    export LICENCE_URL="http://127.0.0.1:18099/check?mail="
 
 Standard library only; binds 127.0.0.1.
 """
