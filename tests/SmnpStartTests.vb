@@ -26,6 +26,14 @@ Public Class SmnpStartTests
         Return dir
     End Function
 
+    ' Removes the temp folder (the left Main threads only sleep).
+    Private Shared Sub Forget(dir As String)
+        Try
+            Directory.Delete(dir, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
     Private Shared Function Count(text As String, part As String) As Integer
         Return (text.Length - text.Replace(part, "").Length) \ part.Length
     End Function
@@ -104,6 +112,7 @@ Public Class SmnpStartTests
             Assert.Equal("", probe.ToString())
         Finally
             Logger.SetLogLevel("LOG_INFO")
+            Forget(dir)
         End Try
     End Sub
 
@@ -117,7 +126,7 @@ Public Class SmnpStartTests
     <Fact>
     Public Sub VerificaKey_UnreachableServer_RefusedInTheLoop_PassesOnlyWithNoInternetChk()
         Environment.SetEnvironmentVariable("LICENCE_URL", "http://127.0.0.1:" & FreePort() & "/check?mail=")
-        UseStore()
+        Dim dir = UseStore()
         ' Main's first step: the store that VerificaKey reads the config from when the server is unreachable.
         Module1.GetField("dbpw", BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, DatabasePassword.GetInstance())
         Try
@@ -126,6 +135,7 @@ Public Class SmnpStartTests
             Assert.True(VerificaKey(True))
         Finally
             Environment.SetEnvironmentVariable("LICENCE_URL", StandIn)
+            Forget(dir)
         End Try
     End Sub
 
