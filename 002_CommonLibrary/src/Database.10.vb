@@ -123,7 +123,7 @@ Partial Public Class Database
             {"Domain", Domain},
             {"LocalGroup", LocalGroup},
             {"IP", IP},
-            {"Datepc", DatePC},
+            {"datepc", DatePC},
             {"PasswordLastSet", pwdlastset},
             {"Enabled", Enabled}
         })
@@ -406,7 +406,7 @@ Partial Public Class Database
             {"DBTable", DBTable},
             {"Type", type},
             {"Message", Message},
-            {"Datepc", ManagementDate.DateTimeToEpoch(Now)}
+            {"datepc", ManagementDate.DateTimeToEpoch(Now)}
         })
 
         OBJ = Query("INSERT INTO Note (ID_Computer,DBTable, Type, Message, Date) 
@@ -442,7 +442,7 @@ Partial Public Class Database
 
         Dim OBJ As Object = Nothing
         Dim Liste_Parametre As New List(Of DbParameter)
-        Dim ID As Integer = AlreadyExist(TableList.Exclusion, "Id_Exclusion", New Dictionary(Of String, Object) From {
+        Dim ID As Integer = AlreadyExist(TableList.Exclusion, "Filter = @Filter", New Dictionary(Of String, Object) From {
             {"Filter", Filter}}, Nothing)
 
         AddParameters(Liste_Parametre, New Dictionary(Of String, Object) From {
@@ -469,7 +469,7 @@ Partial Public Class Database
         Dim OBJ As Object = Nothing
         Dim Liste_Parametre As New List(Of DbParameter)
 
-        Dim ID As Integer = AlreadyExist(TableList.Exclusion, "Id_Exclusion", New Dictionary(Of String, Object) From {
+        Dim ID As Integer = AlreadyExist(TableList.Exclusion, "Filter = @Filter", New Dictionary(Of String, Object) From {
             {"Filter", Old_filter}}, Nothing)
 
         If Not ID = 0 Then

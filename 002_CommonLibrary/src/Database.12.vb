@@ -223,7 +223,7 @@ Partial Public Class Database
         If Not ID.ToString.EndsWith(furbetto) Then
           SetCredential(converted_username, Credential, TPY, val, "")
 
-          DeleteCredential(ID, "")
+          DeleteCredential(Username, TPY)
 
 
         End If

@@ -349,7 +349,7 @@ Partial Public Class Database
         Dim sqlite_conn As New SQLiteConnection(ur.ux.Oj_2)
         sqlite_conn.Open()
 
-        Dim fileConnection As New SQLiteConnection(ur.ux.Dr & System.AppDomain.CurrentDomain.BaseDirectory & ur.ux.OK_1)
+        Dim fileConnection As New SQLiteConnection(currentConnctionString)
 
         fileConnection.Open()
         fileConnection.BackupDatabase(sqlite_conn, ur.ux.Ok, ur.ux.Ok, -1, Nothing, -1)

@@ -16,26 +16,26 @@ Partial Public Class Database
 							  Optional value As String = Nothing,
 							  Optional id As String = Nothing,
 							  Optional order As String = "") As List(Of TabVar)
-		Dim Query As String = "Select * From TabVar Where Code=" & Escape(Code)
+		Dim Query As String = "Select * From TabVar Where Code='" & Escape(Code) & "'"
 
-		If Field <> Nothing AndAlso Field.Trim.Length > 0 Then Query &= " AND Field=" & Escape(Field)
+		If Field <> Nothing AndAlso Field.Trim.Length > 0 Then Query &= " AND Field='" & Escape(Field) & "'"
 
 		' se il valore passato non è nulo..
 		If value <> Nothing Then
 
 			' se il valore passato NON contiene il carattere di LIKE
 			If value.Trim.Length > 0 AndAlso Not value.Contains("%") Then
-				Query &= " AND Value=" & Escape(value)
+				Query &= " AND Value='" & Escape(value) & "'"
 			End If
 
 			' se il valore passato coontiene caratteri di LIKE
 			If value.Trim.Length > 0 AndAlso value.Contains("%") Then
-				Query &= " AND Value LIKE " & Escape(value)
+				Query &= " AND Value LIKE '" & Escape(value) & "'"
 			End If
 		End If
 
 		If id <> Nothing AndAlso id.Trim.Length > 0 Then
-			Query &= " AND Id=" & Escape(id)
+			Query &= " AND Id='" & Escape(id) & "'"
 		End If
 
 		If Not order = String.Empty Then Query &= " ORDER BY " & order
@@ -129,9 +129,9 @@ Partial Public Class Database
 
 
 		Dim query_id As String = String.Empty
-		If id <> String.Empty Then query_id = " AND Id=" & Escape(id)
-		Dim strQuery As String = "UPDATE Tabvar SET Value=" & Escape(value) & " WHERE Code=" & Escape(Code) & _
-						   " AND Field=" & Escape(Field) & query_id
+		If id <> String.Empty Then query_id = " AND Id='" & Escape(id) & "'"
+		Dim strQuery As String = "UPDATE Tabvar SET Value='" & Escape(value) & "'" & " WHERE Code='" & Escape(Code) & "'" & _
+						   " AND Field='" & Escape(Field) & "'" & query_id
 
 		Return Query(strQuery)
 	End Function
@@ -139,7 +139,7 @@ Partial Public Class Database
 	Public Function UpdateValueTabVar(Code As String, value As String) As Integer
 		' create the query
 
-		Dim strQuery As String = "UPDATE Tabvar SET Value=" & Escape(value) & " WHERE Code=" & Escape(Code)
+		Dim strQuery As String = "UPDATE Tabvar SET Value='" & Escape(value) & "' WHERE Code='" & Escape(Code) & "'"
 		Return Query(strQuery)
 
 	End Function
@@ -147,8 +147,8 @@ Partial Public Class Database
 	Public Function UpdateFieldTabVar(Code As String, Field As String, value As String) As Integer
 		' create the query
 
-		Dim strQuery As String = "UPDATE Tabvar SET Field=" & Escape(Field) & " WHERE Code=" & Escape(Code) & " AND Value=" & Escape(
-			value)
+		Dim strQuery As String = "UPDATE Tabvar SET Field='" & Escape(Field) & "' WHERE Code='" & Escape(Code) & "' AND Value='" & Escape(
+			value) & "'"
 		Return Query(strQuery)
 
 	End Function

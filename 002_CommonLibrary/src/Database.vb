@@ -253,7 +253,7 @@ Partial Public Class Database
         Return Query(query_string, Nothing)
     End Function
 
-    Private Function Query(query_string As String, parameters As Object()) As Integer
+    Private Function Query(query_string As String, parameters As Object()) As Object
         Dim conn As DbConnection = GetConnessione()
         Dim affectedRows As Integer = -1
         Try
@@ -285,7 +285,7 @@ Partial Public Class Database
             If Not ex.ToString().Contains(ur.ux.Dq_2()) Then
                 Console.WriteLine(String.Format(ur.ux.DR_1(), Now, ex.Message))
             End If
-            Return -1
+            Return Nothing
         Finally
             If conn IsNot Nothing AndAlso conn.State = ConnectionState.Open Then
                 conn.Close()
@@ -421,7 +421,7 @@ Partial Public Class Database
                         Else
                             softwareId = ur.ux.aT() & CallByName(ID_software(0), ur.ux.dd_2(), CallType.Get) & ur.ux.aT()
                         End If
-                        sql = sql & ur.ux.dE_1() & Escape(CStr(ID_sam)) & ur.ux.I() & Escape(softwareId) & ur.ux.de() & Escape(CStr(type)) & ur.ux.dF_3() & Escape(targetValue) & ur.ux.df_4()
+                        sql = sql & ur.ux.dE_1() & Escape(CStr(ID_sam)) & ur.ux.I() & softwareId & ur.ux.de() & Escape(CStr(type)) & ur.ux.dF_3() & targetValue & ur.ux.df_4()
                     Next
                 Catch ex As Exception
                     Logger.Log(Logger.ErrorLevel.LOG_ERR, String.Format(ur.ux.dG_3(), Environment.NewLine, DateTime.Now, ur.ux.dg_4() & sql, ex.Message), 0)
