@@ -237,7 +237,7 @@ Module Module1
 
         Dim Cpu_Number_Of_Processors As String
         Dim Cpu_Max_Clock_Speed As String
-        Dim Uptime As String = UptimeT
+        Dim Uptime As TimeSpan = TimeSpan.ParseExact(UptimeT, StringTable.GetString173(), Nothing)
         Dim Cpu_Current_Clock_Speed As String
         Dim Cpu_Name As String
         Dim Cpu_Level As String
@@ -1771,7 +1771,7 @@ Module Module1
                                                 End If
                                                 Console.WriteLine(response)
                                                 Dim VGA As Video = ParselshwVGA(response, CompId)
-                                                ActiveDatabase.AddVideo(CompId, VGA.Name, VGA.Ram, VGA.DriverVersion, VGA.DriverDate, id_computer)
+                                                ActiveDatabase.AddVideo(CompId, VGA.Name, Val(VGA.Ram), VGA.DriverVersion, VGA.DriverDate, id_computer)
                                                 shellStream1.WriteLine(stringaray & StringTable.GetString183())
                                                 response = ReadStream(shellStream1)
                                                 If response.Contains(StringTable.GetString124()) Then
