@@ -65,7 +65,7 @@ Partial Public Class Database
         xreturn = String.Empty 'reset xreturn each parse software
         ExistSw = String.Empty
         If Not persistence Then
-            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
+            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer = @Id_Computer AND New = @New AND [Update] = @Update", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
 
             If ExistSwCount = 0 Then
                 For line As Integer = 0 To SoftwareRecived.Count - 1
@@ -73,7 +73,7 @@ Partial Public Class Database
                 Next
             End If
         Else
-            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
+            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer = @Id_Computer AND New = @New AND [Update] = @Update", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
             'conta e inserisce se è 0
             If ExistSwCount = 0 Then
                 If ExistSwCount = 0 Then
@@ -105,7 +105,7 @@ Partial Public Class Database
                 map("NomeSoftware") = line.NomeSoftware
                 map("VersioneSoftware") = line.VersioneSoftware
                 map("Vendor") = line.Vendor
-                Dim isSoftwareExist = CInt(AlreadyExist(TableList.Software, "Id_Software", map, Nothing))
+                Dim isSoftwareExist = CInt(AlreadyExist(TableList.Software, PrimaryCow.Software, map, Nothing))
                 If isSoftwareExist <= 0 Then
                     Try
                         Dim querySoftware As String = AddSoftware(Id_Computer, line, data, String.Empty)

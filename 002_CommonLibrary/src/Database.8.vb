@@ -214,7 +214,7 @@ Partial Public Class Database
 
 		If CInt(AlreadyExist(table, ColumnFilter, where, Nothing)) <= 0 Then
 			If Not Is_MSSQL Then
-				result = result & "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES (" & Escape(NameSoftware) & ", " & Escape(VersionSoftware) & ", " & Escape(Vendor) & ", " & 1 & ", " & DatePC & ");"
+				result = result & "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES ('" & Escape(NameSoftware) & "', '" & Escape(VersionSoftware) & "', '" & Escape(Vendor) & "', " & 1 & ", " & DatePC & ");"
 			Else
 				Dim PC_software As String = "VALUES (" & Escape(NameSoftware) & ", " & Escape(VersionSoftware) & ", " & Escape(Vendor) & ", " & 1 & ", " & DatePC & ");"
 				If Not Query_result.ToString.Contains(PC_software) Then result &= PC_software
@@ -245,7 +245,7 @@ Partial Public Class Database
 			where.Add(RowsNameTable.Software.VersioneSoftware, VersionSoftware)
 			where.Add(RowsNameTable.Software.Vendor, Vendor)
 		Else
-			ColumnFilter = "1"
+			ColumnFilter = "Name = @NomeSoftware AND Vendor = @Vendor"
 			where.Add(RowsNameTable.Software.NomeSoftware, NameSoftware)
 			where.Add(RowsNameTable.Software.Vendor, Vendor)
 		End If
@@ -274,7 +274,7 @@ Partial Public Class Database
 				where.Add(RowsNameTable.Software.Vendor, Vendor)
 
 				Id_Software = CInt(AlreadyExist(table, ColumnFilter, where, Nothing))
-				Dim PC_software As String = "VALUES (" & Id_Computer & ", " & Id_Software & ", " & RegID & ", " & DatePC & ");"
+				Dim PC_software As String = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Advance, Date) VALUES (" & Id_Computer & ", " & Id_Software & ", '" & RegID & "', " & DatePC & ");"
 				If Not Query_result.ToString.Contains(PC_software) Then
 					result &= PC_software
 					Logger.Log(Logger.ErrorLevel.LOG_DEBUG, "Add software for Computer n." & Id_Computer & ": " & NameSoftware & ";", 0)
@@ -289,8 +289,8 @@ Partial Public Class Database
 			Dim software_sw As String = String.Empty
 			ColumnFilter = RowsNameTable.Software.Id_Software & ";"
 
-			PC_software = "VALUES (" & Id_Computer & ", " & NameSoftware & ", " & Vendor & ", " & VersionSoftware & ", " & DatePC & ");"
-			If Id_Software > 0 Then software_sw = "VALUES (" & Id_Computer & ", " & Id_Software & ", " & RegID & ", " & DatePC & ");"
+			PC_software = "INSERT INTO software_pc (Id_Computer, NomeSoftware, Vendor, Version, New) VALUES (" & Id_Computer & ", '" & NameSoftware & "', '" & Vendor & "', '" & VersionSoftware & "', " & DatePC & ");"
+			If Id_Software > 0 Then software_sw = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Advance, Date) VALUES (" & Id_Computer & ", " & Id_Software & ", '" & RegID & "', " & DatePC & ");"
 
 			If Not Query_result.ToString.Contains(software_sw) Then
 				result &= software_sw

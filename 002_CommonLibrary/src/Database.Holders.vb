@@ -190,15 +190,15 @@ Partial Public Class Database
                 Return "NotApproved"
             Case "I\Q\O[LN@\_\K\O[[K\E_\UW)"
                 Return "Error reading the approval state of the computer, query: "
-            ' GetSoftwareNotApproved(T)
+            ' GetSoftwareNotApproved(T): installed software (ids; names for T) without an approval row in SoftwarePcT
             Case "I\Q\O[LN@\_\K\O[[K\E`b\[a_\N\I\Sd"
-                Return "SELECT s.Name AS SoftwareNotApproved FROM SoftwarePc sp INNER JOIN Software s ON s.Id = sp.Id_Software" &
-                       " WHERE sp.Approved = 0 AND sp.Removed = 0 AND sp.Id_Computer = '"
+                Return "SELECT DISTINCT sp.Id_Software AS SoftwareNotApproved FROM SoftwarePc sp WHERE NOT EXISTS (SELECT 1 FROM SoftwarePcT a" &
+                       " WHERE a.Id_Computer = sp.Id_Computer AND a.Id_Software = sp.Id_Software AND a.Removed = 0) AND sp.Id_Computer = '"
             Case "\_\K\O[[K\E`b\[a_\N\I"
                 Return "SoftwareNotApproved"
             Case "I\Q\O[LN@\_\K\O[[K\E`b\[a_\N\I\T\ID\Sd"
-                Return "SELECT s.Name AS SoftwareNotApprovedT FROM SoftwarePcT sp INNER JOIN Software s ON s.Id = sp.Id_Software" &
-                       " WHERE sp.Approved = 0 AND sp.Removed = 0 AND sp.Id_Computer = '"
+                Return "SELECT DISTINCT s.Name AS SoftwareNotApprovedT FROM SoftwarePc sp INNER JOIN Software s ON s.Id = sp.Id_Software WHERE NOT EXISTS" &
+                       " (SELECT 1 FROM SoftwarePcT a WHERE a.Id_Computer = sp.Id_Computer AND a.Id_Software = s.Name AND a.Removed = 0) AND sp.Id_Computer = '"
             Case "\_\K\O[[K\E`b\[a_\N\I\T\IO"
                 Return "SoftwareNotApprovedT"
             ' GetCount, GetMax, GetLastId

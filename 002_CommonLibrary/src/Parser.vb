@@ -23,10 +23,12 @@ Namespace ITAssetTool
         Public Shared ReadOnly Property EMPTY As String = ""
 
         ' Tables
-        Public Shared ReadOnly Property F_COMPUTER_HAS_SOFTWARE As String = " FROM SoftwarePc"
+        Public Shared ReadOnly Property F_COMPUTER_HAS_SOFTWARE As String = " FROM SoftwarePcT"
         Public Shared ReadOnly Property F_PROCESS As String = " FROM Process"
         Public Shared ReadOnly Property F_SOFTWARE As String = " FROM Software"
 
+        ' Approvals: one SoftwarePcT row (Removed = 0) per computer and approved software id (negative: its removal);
+        ' ChangeApprovedSoftwareT keeps the software name there instead of the id.
         ' Columns (also the parameter names of INS_COMPUTER_HAS_SW)
         Public Shared ReadOnly Property C_ID As String = "Id"
         Public Shared ReadOnly Property CAPITAL_ID As String = "Id"
@@ -47,8 +49,8 @@ Namespace ITAssetTool
         Public Shared ReadOnly Property NOT_OPERATOR As String = "-"
 
         ' Statements
-        Public Shared ReadOnly Property INS_COMPUTER_HAS_SW As String = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Approved, Date) VALUES (@Id_Computer, @Id_Software, @Approved, @Date)"
-        Public Shared ReadOnly Property UP_COMPUTER_HAS_SW As String = "UPDATE SoftwarePc SET Removed = '1' WHERE "
+        Public Shared ReadOnly Property INS_COMPUTER_HAS_SW As String = "INSERT INTO SoftwarePcT (Id_Computer, Id_Software, Approved, Date) VALUES (@Id_Computer, @Id_Software, @Approved, @Date)"
+        Public Shared ReadOnly Property UP_COMPUTER_HAS_SW As String = "UPDATE SoftwarePcT SET Removed = '1' WHERE "
 
         ' TabVar code, fields and values of the mass approval
         Public Shared ReadOnly Property TAB_VAR_SERV As String = "SERVICE"

@@ -76,7 +76,7 @@ Partial Public Class Database
                         Thread.Sleep(10000)
                     End If
 
-                    Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software))
+                    Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & AutoCloseStringa)
                     Logger.Log(Logger.ErrorLevel.LOG_DEBUG, REAPPROVED & computer.Id & WithParam & id_software, 0)
                     UpdateNotApproved(computer.Hostname, 1)
                     Connessione.Close()
@@ -224,7 +224,7 @@ Partial Public Class Database
                     Thread.Sleep(10000)
                 End If
 
-                Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software))
+                Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & AutoCloseStringa)
                 Logger.Log(Logger.ErrorLevel.LOG_DEBUG, REAPPROVED & computer.Id & WithParam & id_software, 0)
                 UpdateNotApproved(computer.Hostname, 1)
                 Connessione.Close()
