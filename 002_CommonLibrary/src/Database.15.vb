@@ -182,8 +182,8 @@ Partial Public Class Database
         Dim rows As DataRow() = _DataSet4.Tables(0).Select()
 
         For Each row As DataRow In rows
-            _id_computer = CInt(row.Item("ID_computer"))
-            _id_software = CInt(row.Item("id_software"))
+            _id_computer = CInt(row.Item(0))
+            _id_software = CInt(row.Item(1))
             _version_status_license = CStr(row.Item("version_status_license"))
             ' _ALLOW_RUN reads version.allowed, _CHECKEXIST reads software.always_installed and
             ' _CHECKITALYCONSISTENCY reads process.allowed_scan.
@@ -195,18 +195,18 @@ Partial Public Class Database
             If _ALLOW_RUN = 1 Then
                 ' With one row per pair, each suffixed key is added once; the Integer 1 is stored
                 ' as "1" because the dictionary holds strings. For example, computer 7 and
-                ' software 42 with allowed 1 give "7_42_SVS".
-                dict_res.Add(_id_computer & "_" & _id_software & "_SVS", 1)
+                ' software 42 with allowed 1 give "42,7_SVS", the key GetChanges looks up.
+                dict_res.Add(_id_software & ur.ux.I & _id_computer & "_SVS", 1)
             End If
             ' _SVD needs allowed = 1 and always_installed = 0. For example, allowed 1 with
-            ' always_installed 0 adds both "7_42_SVS" and "7_42_SVD".
+            ' always_installed 0 adds both "42,7_SVS" and "42,7_SVD".
             If _ALLOW_RUN = 1 AndAlso _CHECKEXIST = 0 Then
-                dict_res.Add(_id_computer & "_" & _id_software & "_SVD", 1)
+                dict_res.Add(_id_software & ur.ux.I & _id_computer & "_SVD", 1)
             End If
             ' _SVNP needs the CASE result to be exactly 1 (license id 1 present), allowed = 0 and
             ' allowed_scan = 0; a license status of 3 never sets it here.
             If _version_status_license = 1 AndAlso _ALLOW_RUN = 0 AndAlso _CHECKITALYCONSISTENCY = 0 Then
-                dict_res.Add(_id_computer & "_" & _id_software & "_SVNP", 1)
+                dict_res.Add(_id_software & ur.ux.I & _id_computer & "_SVNP", 1)
             End If
         Next
         Return dict_res
@@ -305,17 +305,17 @@ Partial Public Class Database
             Dim _ALLOW_RUN = Convert.ToBoolean(row.Item("allowed_scan"))
 
             ' SEGNALAZIONE VERSIONE IMMEDIATA
-            If (_CHECKITALYCONSISTENCY AndAlso (Not (dict_res.ContainsKey(idComputer & "_" & _id_software & "_SVS")))) Then
-                dict_res.Add(idComputer & "_" & _id_software & "_SVS", GT.tr_SoftwareVersionLikeLicense)
+            If (_CHECKITALYCONSISTENCY AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVS")))) Then
+                dict_res.Add(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVS", GT.tr_SoftwareVersionLikeLicense)
             End If
-            If (_CHECKITALYCONSISTENCY AndAlso (_CHECKEXIST = False) AndAlso (Not (dict_res.ContainsKey(idComputer & "_" & _id_software & "_SVD")))) Then
-                dict_res.Add(idComputer & "_" & _id_software & "_SVD", GT.tr_SoftwareVersionLikeLicense)
+            If (_CHECKITALYCONSISTENCY AndAlso (_CHECKEXIST = False) AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVD")))) Then
+                dict_res.Add(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVD", GT.tr_SoftwareVersionLikeLicense)
             End If
             ' _SVNP requires a nonzero license status with version.allowed false and
             ' process.allowed_scan false.
             If (_version_status_license AndAlso (_CHECKITALYCONSISTENCY = False)) Then
-                If (_ALLOW_RUN = False AndAlso (Not (dict_res.ContainsKey(idComputer & "_" & _id_software & "_SVNP")))) Then
-                    dict_res.Add(idComputer & "_" & _id_software & "_SVNP", GT.tr_SoftwareVersionLikeLicense)
+                If (_ALLOW_RUN = False AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVNP")))) Then
+                    dict_res.Add(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVNP", GT.tr_SoftwareVersionLikeLicense)
                 End If
             End If
         Next

@@ -114,9 +114,9 @@ Public Class Parameters
     End Class
 End Class
 
-''' <summary>Text stored by Database.15 CheckStatusSoftwareT for each flagged computer/software pair.</summary>
+''' <summary>Value stored by Database.15 CheckStatusSoftwareT for each flagged pair; GetChangesT counts a pair when it equals ur.ux.kO.</summary>
 Public Class GT
-    Public Shared ReadOnly Property tr_SoftwareVersionLikeLicense As String = "Software version does not match the license"
+    Public Shared ReadOnly Property tr_SoftwareVersionLikeLicense As String = "1"
 End Class
 
 ''' <summary>Common values of Database.19.</summary>

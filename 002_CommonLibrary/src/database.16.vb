@@ -30,7 +30,7 @@ Partial Public Class Database
                 sRem = NOT_OPERATOR
 
             End If
-            Dim selectQuery As String = [SELECT] & C_ID + F_COMPUTER_HAS_SOFTWARE + WHERE & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & [AND] & REMOVED & EQUAL & BL_NO + AutoCloseStringa
+            Dim selectQuery As String = [SELECT] & C_ID + F_COMPUTER_HAS_SOFTWARE + WHERE & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & [AND] & ITAssetTool.Parser.REMOVED & EQUAL & BL_NO + AutoCloseStringa
 
             Using dr = QueryReaderStart(selectQuery)
                 While dr.Read
@@ -118,7 +118,7 @@ Partial Public Class Database
         End If
         Dim approvalSw = GetTabVar(TAB_VAR_SERV, APPROVE_SW_ANN, Nothing, Nothing, THREAD_0)
         Dim countedC = 0
-        If AlreadyExist(TableList.Tab_Var, PROGRESS_INDEX_APP_SW, Nothing) = 0 Then
+        If GetTabVar(TAB_VAR_SERV, PROGRESS_INDEX_APP_SW, Nothing, Nothing, THREAD_0).Count = 0 Then
             AddTabVar(TAB_VAR_SERV, PROGRESS_INDEX_APP_SW, 0)
         End If
 
@@ -178,7 +178,7 @@ Partial Public Class Database
             sRem = NOT_OPERATOR
 
         End If
-        Dim selectQuery As String = [SELECT] & C_ID + F_COMPUTER_HAS_SOFTWARE + WHERE & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & [AND] & REMOVED & EQUAL & BL_NO + AutoCloseStringa
+        Dim selectQuery As String = [SELECT] & C_ID + F_COMPUTER_HAS_SOFTWARE + WHERE & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & [AND] & ITAssetTool.Parser.REMOVED & EQUAL & BL_NO + AutoCloseStringa
 
         Using dr = QueryReaderStart(selectQuery)
             While dr.Read
