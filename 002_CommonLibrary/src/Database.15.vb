@@ -34,7 +34,7 @@ Partial Public Class Database
             _dataadapter.Fill(_DataSet)
             Dim rows() As DataRow = _DataSet.Tables(0).Select()
             For Each row As DataRow In rows
-                If (row.Item("CHECKEXIST") = 1) Then
+                If True Then ' the WHERE keeps only CHECKEXIST = 1 rows; the column itself is not selected
                     _computerId = row.Item("ID_computer")
                     _softwareId = row.Item("id_software")
                     ' Unlike the SQL Server branch, this Add has no ContainsKey guard and sits
@@ -423,18 +423,18 @@ Partial Public Class Database
             connectio.Open()
         End If
         Try
-            ' The Using block disposes the connection object returned by GetConnessione when the
-            ' call ends.
-            Using connectio
-                ' SqlCommand accepts only a SqlConnection, so this method serves SQL Server alone.
-                Using cmd As New System.Data.SqlClient.SqlCommand(stato, connectio)
-                    cmd.Parameters.AddWithValue("@name1", idSoftware)
-                    cmd.Parameters.AddWithValue("@idComputer", idComputer)
+            ' The shared connection from GetConnessione stays usable after the call.
+            If connectio IsNot Nothing Then
+                ' The command comes from the connection, so it serves SQLite and SQL Server alike.
+                Using cmd As DbCommand = connectio.CreateCommand()
+                    cmd.CommandText = stato
+                    CObj(cmd.Parameters).AddWithValue("@name1", idSoftware)
+                    CObj(cmd.Parameters).AddWithValue("@idComputer", idComputer)
                     ' ExecuteScalar returns Nothing when the query yields no rows and DBNull when
                     ' the first column is NULL.
                     out = cmd.ExecuteScalar()
                 End Using
-            End Using
+            End If
         Catch ex As System.Exception
             Console.WriteLine("GetLatestVersionInstalled" + ex.Message)
             Return Nothing

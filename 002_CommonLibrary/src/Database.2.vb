@@ -52,7 +52,7 @@ Partial Public Class Database
             querycheck = "UPDATE dasboard SET [Id_software]='" & Escape(ListaTypeSei) & "',[NEW]='" & CStr(ManagementDate.DateTimeToEpoch(dataUp)) & "',[UPDATE]='" & CStr(ManagementDate.DateTimeToEpoch(dataDw)) & valueInserisciDetail
 
             If valueInserisciDetail.Length > 0 Then
-                querycheck = "INSERT INTO dasboard_detail" & Escape(valueInserisciDetail)
+                querycheck = "INSERT INTO dasboard_detail (" & valueInserisciDetail.Substring(1)
             End If
             Query(querycheck)
             FastWrite(xreturn)

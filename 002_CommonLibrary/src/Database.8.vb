@@ -214,7 +214,7 @@ Partial Public Class Database
 
 		If CInt(AlreadyExist(table, ColumnFilter, where, Nothing)) <= 0 Then
 			If Not Is_MSSQL Then
-				result = result & "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES ('" & Escape(NameSoftware) & "', '" & Escape(VersionSoftware) & "', '" & Escape(Vendor) & "', " & 1 & ", " & DatePC & ");"
+				result = result & "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES ('" & NameSoftware & "', '" & VersionSoftware & "', '" & Vendor & "', " & 1 & ", " & DatePC & ");"
 			Else
 				Dim PC_software As String = "VALUES (" & Escape(NameSoftware) & ", " & Escape(VersionSoftware) & ", " & Escape(Vendor) & ", " & 1 & ", " & DatePC & ");"
 				If Not Query_result.ToString.Contains(PC_software) Then result &= PC_software
