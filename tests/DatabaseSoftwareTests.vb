@@ -106,6 +106,16 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
+    Public Sub GetSoftwareLists_EveryVersionOrOneEntryPerName()
+        ScanBoth()
+        Scan(1, D2, False, Sw("Firefox", "2.0"))
+        Dim all = db.GetSoftware("", Nothing, Nothing, False).Select(Function(x) x.Id & ":" & x.NomeSoftware & " " & x.VersioneSoftware.ToString())
+        Assert.Equal({"1:Firefox 1.0", "2:Vim 9.0", "3:Firefox 2.0"}, all)
+        Assert.Equal({"1:Firefox", "2:Vim"}, db.GetSoftwareT("", Nothing, Nothing, False).Select(Function(x) x.Id & ":" & x.NomeSoftware.ToString()))
+        Assert.Equal({"1:Firefox"}, db.GetSoftwareT("Name LIKE 'F%'", Nothing, Nothing, False).Select(Function(x) x.Id & ":" & x.NomeSoftware.ToString()))
+    End Sub
+
+    <Fact>
     Public Sub ChangeApprovedSoftware_TogglesApprovalAndNotApprovedCount()
         ScanBoth()
         Exec("UPDATE Computer SET NotApproved = 2")

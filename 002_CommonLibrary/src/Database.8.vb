@@ -321,9 +321,9 @@ Partial Public Class Database
 			If Not String.IsNullOrWhiteSpace(where) Then Query &= " WHERE " & ManagementDate.vk(where, Nothing, False) & ")"
 			Query &= ")"
 		Else
-			Query = "SELECT " & strTop & " * FROM Software" & If(where IsNot Nothing AndAlso where.Contains("Id"), " WHERE Id=", " WHERE Name=")
+			Query = "SELECT " & strTop & " * FROM Software WHERE Id IN (SELECT MIN(Id) FROM Software"
 			If Not String.IsNullOrWhiteSpace(where) Then Query &= " WHERE " & ManagementDate.vk(where, Nothing, False)
-			Query &= ")"
+			Query &= " GROUP BY Name)"
 		End If
 
 
