@@ -100,16 +100,16 @@ Namespace ITAssetTool.DataType
                 BIOSVersion = value
             End Set
         End Property
-        ''' <summary>database.16 hands this to UpdateNotApproved, which finds the computer by its serial number.</summary>
-        Public ReadOnly Property Hostname As Object
-            Get
-                Return Serial
-            End Get
-        End Property
         ''' <summary>The SMNP scan looks the computer up by this name after AddComputer stored ComputerName.</summary>
         Public ReadOnly Property Computer_Naming As Object
             Get
                 Return ComputerName
+            End Get
+        End Property
+        ''' <summary>database.16 hands this to UpdateNotApproved, which finds the computer by its serial number.</summary>
+        Public ReadOnly Property Hostname As Object
+            Get
+                Return Serial
             End Get
         End Property
     End Class
