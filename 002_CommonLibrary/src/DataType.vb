@@ -51,6 +51,7 @@ Namespace ITAssetTool.DataType
 
         Public Sub New(ComputerName, Description, Domain, Manufacturer, Model, PhisycalMemory, Serial, Enable, WinFirewall, Antivirus, SystemType, BIOSVersion, Office, Resolution, PcDate, PurchaseDate, MonitorSize, Notebook, Id, IdUser, BIOSDate, BIOSManufacturer, Cpu_Level, Connected, UpTime)
             _ComputerName = ComputerName
+            _Domain = Domain
             _Manufacturer = Manufacturer
             _Model = Model
             _PhisycalMemory = PhisycalMemory
@@ -100,6 +101,13 @@ Namespace ITAssetTool.DataType
                 BIOSVersion = value
             End Set
         End Property
+        ''' <summary>AddConnected stores a connected host under this name and domain.</summary>
+        Public ReadOnly Property Name As Object
+            Get
+                Return ComputerName
+            End Get
+        End Property
+        Public ReadOnly Property Domain As Object
         ''' <summary>The SMNP scan looks the computer up by this name after AddComputer stored ComputerName.</summary>
         Public ReadOnly Property Computer_Naming As Object
             Get

@@ -30,11 +30,11 @@ Partial Public Class Database
             {"IP", IP},
             {"Date", ManagementDate.DateTimeToEpoch(Now)}
         })
-        Dim alreadyinsert = AlreadyExist(TableList.Smnp, " WHERE IP = " & Escape(IP), Nothing, Nothing)
+        Dim alreadyinsert = AlreadyExist(TableList.Smnp, "IP = '" & Escape(IP) & "'", Nothing, Nothing)
         If alreadyinsert <= 0 Or alreadyinsert = 999999 Then
             int = Query("INSERT INTO Smnp_Oid (Id_device,Name, OID,OIDDescription, Description, UpTime, Contact, Location, Type, Ico, IP, Date) VALUES (@Id_device,@Name,@OID,@OIDDescription,@Description, @UpTime, @Contact, @Location,@Type,@Ico,@IP,@Date)", parameters.ToArray)
         Else
-            int = Query("UPDATE Smnp_Oid SET Id_device = " & Escape(Id_device) & ", Name = " & Escape(Name) & ",OID = " & Escape(OID) & ",OIDDescription = " & Escape(OIDDescription) & ", Description = " & Escape(Description) & ", UpTime = " & Escape(UpTime) & ", Contact = " & Escape(Contact) & ", Location = " & Escape(Location) & ",Type = " & Escape(Type) & ",Ico = " & Escape(Ico) & ",Date = " & ManagementDate.DateTimeToEpoch(Now) & " WHERE Id = " & alreadyinsert & "")
+            int = Query("UPDATE Smnp_Oid SET Id_device = '" & Escape(Id_device) & "', Name = '" & Escape(Name) & "',OID = '" & Escape(OID) & "',OIDDescription = '" & Escape(OIDDescription) & "', Description = '" & Escape(Description) & "', UpTime = '" & Escape(UpTime) & "', Contact = '" & Escape(Contact) & "', Location = '" & Escape(Location) & "',Type = '" & Escape(Type) & "',Ico = '" & Escape(Ico) & "',Date = " & ManagementDate.DateTimeToEpoch(Now) & " WHERE Id = " & alreadyinsert & "")
         End If
 
         ' Logga il risultato del controllo

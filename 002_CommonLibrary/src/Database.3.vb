@@ -84,15 +84,15 @@ Partial Public Class Database
     End Function
 
     Public Function GetDisk(Optional where As Object = Nothing) As ITAssetTool.DataType.Disk()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM Disk"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         Dim list As New ArrayList
         Dim disk As ITAssetTool.DataType.Disk
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                disk = New ITAssetTool.DataType.Disk(reader.Item(""), Trim(reader.Item("")), reader.Item(""), reader.Item(""), reader.Item(""))
+                disk = New ITAssetTool.DataType.Disk(reader.Item("Id_Computer"), Trim(reader.Item("Label")), reader.Item("Size"), reader.Item("Free"), reader.Item("DatePc"))
                 list.Add(disk)
             End While
         End Using
@@ -100,30 +100,30 @@ Partial Public Class Database
     End Function
 
     Public Function GetPhysicalDisk(Optional where As Object = Nothing) As ITAssetTool.DataType.PhysicalDisk()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM PhysicalDisk"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         Dim list As New ArrayList
         Dim disk As ITAssetTool.DataType.PhysicalDisk
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                Dim mediaType As String = reader.Item("").ToString()
+                Dim mediaType As String = reader.Item("MediaType").ToString()
                 Dim diskType As String = ""
                 If IsNumeric(mediaType) Then
                     If mediaType = 3 Then
-                        diskType = ""
+                        diskType = "HDD"
                     End If
                     If mediaType = 4 Then
-                        diskType = ""
+                        diskType = "SSD"
                     End If
                     If mediaType = 5 Then
-                        diskType = ""
+                        diskType = "SCM"
                     End If
-                ElseIf reader.Item("").ToString().ToUpper().Contains("") Then
-                    diskType = ""
+                ElseIf reader.Item("MediaType").ToString().ToUpper().Contains("SSD") Then
+                    diskType = "SSD"
                 End If
-                disk = New ITAssetTool.DataType.PhysicalDisk(reader.Item(""), Trim(reader.Item("")), reader.Item(""), diskType, reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""))
+                disk = New ITAssetTool.DataType.PhysicalDisk(reader.Item("Id_Computer"), Trim(reader.Item("SerialNumber")), reader.Item("FirmwareVersion"), diskType, reader.Item("FriendlyName"), reader.Item("MediaType"), reader.Item("Size"), reader.Item("DatePc"))
                 list.Add(disk)
             End While
         End Using
@@ -131,9 +131,9 @@ Partial Public Class Database
     End Function
 
     Public Function GetSMNP(Optional where As Object = Nothing) As ITAssetTool.DataType.SNMP()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM Smnp_Oid"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         If Not sql.ToUpper().Contains("") Then
             sql &= ""
@@ -142,7 +142,7 @@ Partial Public Class Database
         Dim snmp As ITAssetTool.DataType.SNMP
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                snmp = New ITAssetTool.DataType.SNMP(reader.Item(""), Trim(reader.Item("")), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""))
+                snmp = New ITAssetTool.DataType.SNMP(reader.Item("Id_device"), Trim(reader.Item("Name")), reader.Item("OID"), reader.Item("OIDDescription"), reader.Item("Description"), reader.Item("UpTime"), reader.Item("Contact"), reader.Item("Location"), reader.Item("Type"), reader.Item("Ico"), reader.Item("IP"), reader.Item("Date"))
                 list.Add(snmp)
             End While
         End Using
@@ -150,14 +150,14 @@ Partial Public Class Database
     End Function
 
     Public Function GetMIB(Optional where As Object = Nothing) As List(Of ITAssetTool.DataType.MIB)
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM MIB"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         Dim list As New List(Of ITAssetTool.DataType.MIB)
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                Dim mib As New ITAssetTool.DataType.MIB(reader.Item(""), Trim(reader.Item("")), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""), reader.Item(""))
+                Dim mib As New ITAssetTool.DataType.MIB(reader.Item("Vendor"), Trim(reader.Item("Type")), reader.Item("OldOID"), reader.Item("NewOID"), reader.Item("Modificator"), reader.Item("Options"), reader.Item("Date_Insert"))
                 list.Add(mib)
             End While
         End Using
@@ -165,14 +165,14 @@ Partial Public Class Database
     End Function
 
     Public Function GetOID(Optional where As Object = Nothing) As ITAssetTool.DataType.OID()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM Smnp_OidValue"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         Dim list As New ArrayList
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                Dim oid As New ITAssetTool.DataType.OID(reader.Item(""), Trim(reader.Item("")), reader.Item(""), reader.Item(""))
+                Dim oid As New ITAssetTool.DataType.OID(reader.Item("IP"), Trim(reader.Item("OID")), reader.Item("Value"), reader.Item("Date"))
                 list.Add(oid)
             End While
         End Using
@@ -180,15 +180,15 @@ Partial Public Class Database
     End Function
 
     Public Function GetDisplayList(Optional where As Object = Nothing) As ITAssetTool.DataType.Display()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM Display"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         Dim list As New ArrayList
         Dim display As ITAssetTool.DataType.Display
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                display = New ITAssetTool.DataType.Display(reader.Item(""), Trim(reader.Item("")), reader.Item(""), reader.Item(""), "", "", reader.Item(""))
+                display = New ITAssetTool.DataType.Display(reader.Item("Id_Computer"), Trim(reader.Item("SerialNumber")), reader.Item("Resolution"), reader.Item("Name"), "", "", reader.Item("Date_Insert"))
                 list.Add(display)
             End While
         End Using
@@ -196,31 +196,31 @@ Partial Public Class Database
     End Function
 
     Public Function GetCountCPU(Optional where As Object = Nothing) As Integer
-        Dim sql As String = ""
+        Dim sql As String = "SELECT COUNT(*) AS Total FROM Processor"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & where
+            sql = sql & " WHERE " & where
         End If
         sql &= ""
         Dim count As Integer = 0
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
-                count = CInt(reader.Item(""))
+                count = CInt(reader.Item("Total"))
             End While
         End Using
         Return count
     End Function
 
     Public Function GetProcessor(Optional where As Object = Nothing) As ITAssetTool.DataType.Processor()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM Processor"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & ManagementDate.vk(CStr(where), "", False)
+            sql = sql & " WHERE " & ManagementDate.vk(CStr(where), "", False)
         End If
         Dim list As New ArrayList
         Dim processor As ITAssetTool.DataType.Processor
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             Try
                 While reader.Read()
-                    processor = New ITAssetTool.DataType.Processor(Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")))
+                    processor = New ITAssetTool.DataType.Processor(Trim(reader.Item("DeviceID")), Trim(reader.Item("Name")), Trim(reader.Item("Availability")), Trim(reader.Item("Architecture")), Trim(reader.Item("CpuStatus")), Trim(reader.Item("CurrentClockSpeed")), Trim(reader.Item("MaxClockSpeed")), Trim(reader.Item("L2CacheSize")), Trim(reader.Item("DatePc")))
                     list.Add(processor)
                 End While
             Catch ex As Exception
@@ -230,16 +230,16 @@ Partial Public Class Database
     End Function
 
     Public Function GetDisplay(Optional where As Object = Nothing) As ITAssetTool.DataType.Display()
-        Dim sql As String = ""
+        Dim sql As String = "SELECT * FROM Display"
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
-            sql = sql & "" & ManagementDate.vk(CStr(where), "", False)
+            sql = sql & " WHERE " & ManagementDate.vk(CStr(where), "", False)
         End If
         Dim list As New ArrayList
         Dim display As ITAssetTool.DataType.Display
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             Try
                 While reader.Read()
-                    display = New ITAssetTool.DataType.Display(Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")))
+                    display = New ITAssetTool.DataType.Display(Trim(reader.Item("Id_Computer")), Trim(reader.Item("SerialNumber")), Trim(reader.Item("Resolution")), Trim(reader.Item("Name")), Trim(reader.Item("Manufacturer")), Trim(reader.Item("Size")), Trim(reader.Item("Date_Insert")))
                     list.Add(display)
                 End While
             Catch ex As Exception
@@ -249,13 +249,13 @@ Partial Public Class Database
     End Function
 
     Public Function GetLastDisplay(id_computer As Integer) As ITAssetTool.DataType.Display()
-        Dim sql As String = "" & id_computer & "'"
+        Dim sql As String = "SELECT * FROM Display d WHERE Date_Insert = (SELECT MAX(Date_Insert) FROM Display WHERE Id_Computer = d.Id_Computer) AND Id_Computer = '" & id_computer & "'"
         Dim list As New ArrayList
         Dim display As ITAssetTool.DataType.Display
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             Try
                 While reader.Read()
-                    display = New ITAssetTool.DataType.Display(Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")), Trim(reader.Item("")))
+                    display = New ITAssetTool.DataType.Display(Trim(reader.Item("Id_Computer")), Trim(reader.Item("SerialNumber")), Trim(reader.Item("Resolution")), Trim(reader.Item("Name")), Trim(reader.Item("Manufacturer")), Trim(reader.Item("Size")), Trim(reader.Item("Date_Insert")))
                     list.Add(display)
                 End While
             Catch ex As Exception
@@ -265,13 +265,13 @@ Partial Public Class Database
     End Function
 
     Public Function GetComputerProcess() As Object
-        Dim sql As String = ""
+        Dim sql As String = "SELECT DISTINCT c.ComputerName AS Name FROM Process x INNER JOIN Computer c ON c.Id = x.Id_Computer ORDER BY c.ComputerName"
         Dim list As New List(Of String)
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
                 Try
-                    If reader.Item("").ToString().Length > 0 Then
-                        list.Add(Trim(reader.Item("").ToString()))
+                    If reader.Item("Name").ToString().Length > 0 Then
+                        list.Add(Trim(reader.Item("Name").ToString()))
                     End If
                 Catch ex As Exception
                     Logger.Log(Logger.ErrorLevel.LOG_ERR, "" & sql & "" & ex.Message, 0)
@@ -282,14 +282,14 @@ Partial Public Class Database
     End Function
 
     Public Function GetComputerPrinter() As Object
-        Dim sql As String = ""
+        Dim sql As String = "SELECT DISTINCT c.ComputerName AS Name FROM COMPUTER_DEVICE_PRINTER x INNER JOIN Computer c ON c.Id = x.Id_Computer ORDER BY c.ComputerName"
         Dim list As New List(Of String)
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             If reader IsNot Nothing Then
                 While reader.Read()
                     Try
-                        If reader.Item("").ToString().Length > 0 Then
-                            list.Add(Trim(reader.Item("").ToString()))
+                        If reader.Item("Name").ToString().Length > 0 Then
+                            list.Add(Trim(reader.Item("Name").ToString()))
                         End If
                     Catch ex As Exception
                         Logger.Log(Logger.ErrorLevel.LOG_ERR, "" & sql & "" & ex.Message, 0)
@@ -301,13 +301,13 @@ Partial Public Class Database
     End Function
 
     Public Function GetComputerShare() As Object
-        Dim sql As String = ""
+        Dim sql As String = "SELECT DISTINCT c.ComputerName AS Name FROM COMPUTER_DEVICE_SHARE x INNER JOIN Computer c ON c.Id = x.Id_Computer ORDER BY c.ComputerName"
         Dim list As New List(Of String)
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             While reader.Read()
                 Try
-                    If reader.Item("").ToString().Length > 0 Then
-                        list.Add(reader.Item("").ToString())
+                    If reader.Item("Name").ToString().Length > 0 Then
+                        list.Add(reader.Item("Name").ToString())
                     End If
                 Catch ex As Exception
                     Logger.Log(Logger.ErrorLevel.LOG_ERR, "" & sql & "" & ex.Message, 0)

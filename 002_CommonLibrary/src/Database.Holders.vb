@@ -26,11 +26,11 @@ Partial Public Class Database
     Private Shared ReadOnly DESC As String = "DESC"
     Private Shared ReadOnly WhereClause As String = " WHERE "
     Private Shared ReadOnly OrderBy As String = " ORDER BY "
-    ' default conditions handed to ManagementDate.where_get
-    Private Shared ReadOnly STARTUP_WHERE As String = "1=1"
-    Private Shared ReadOnly PRINTER_WHERE As String = "1=1"
-    Private Shared ReadOnly AND_WHERE As String = "1=1"
-    Private Shared ReadOnly SOFTWARE_WHERE As String = "1=1"
+    ' table qualifier that ManagementDate.where_get puts in front of the caller's condition
+    Private Shared ReadOnly STARTUP_WHERE As String = "Startup."
+    Private Shared ReadOnly PRINTER_WHERE As String = "COMPUTER_DEVICE_PRINTER."
+    Private Shared ReadOnly AND_WHERE As String = "COMPUTER_SERVICE."
+    Private Shared ReadOnly SOFTWARE_WHERE As String = "Software."
     ' value stored in the sixth field of each detected service
     Private Shared ReadOnly RENAME_TUPDATE_SERVICES As String = "Detected"
 
@@ -80,17 +80,18 @@ Partial Public Class Database
                 Return " >>> "
             Case "s\S_\N\IV\^\N[\[\S_\N\I"
                 Return "SELECT DISTINCT Name FROM Software"
-            ' GetVideo
+            ' GetVideo: Video(Id, Ram, DriverVersion, Name, DriverDate, DatePC) gets the column read under "Name"
+            ' (the name of GetNetwork's first value) second, so the query hands Ram over under that name
             Case "s\E\Db\O"
-                Return "SELECT * FROM Video"
+                Return "SELECT Id_Computer, Ram AS Name, DriverVersion, Name AS VideoName, DriverDate, Date_Insert FROM Video"
             Case "R\G\Nd"
                 Return " WHERE "
             Case "O\a%aO\iO"
                 Return "Name"
             Case "^dbc`\IL"
-                Return "Ram"
-            Case "\O[aP\`\"
                 Return "DriverVersion"
+            Case "\O[aP\`\"
+                Return "VideoName"
             Case "\`\"
                 Return "DriverDate"
             Case "I\M"
