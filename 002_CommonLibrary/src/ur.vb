@@ -320,7 +320,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property [KY] As String = "DELETE FROM TabVar WHERE Field = '"
         Public Shared ReadOnly Property [Ky_2] As String = "' AND Value = '"
         Public Shared ReadOnly Property [lf] As String = "SELECT Id_Note, ID_Computer AS Id_Computer, DBTable, Type AS Source, Message, Date, Date AS DatePc FROM Note"
-        Public Shared ReadOnly Property [lG_1] As String = "Note"
+        Public Shared ReadOnly Property [lG_1] As String = "Note."
         Public Shared ReadOnly Property [lg] As String = " GROUP BY "
         Public Shared ReadOnly Property [lH] As String = " ORDER BY Date DESC"
         Public Shared ReadOnly Property [lh_2] As String = "DBTable"
