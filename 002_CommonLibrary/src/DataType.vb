@@ -51,6 +51,7 @@ Namespace ITAssetTool.DataType
 
         Public Sub New(ComputerName, Description, Domain, Manufacturer, Model, PhisycalMemory, Serial, Enable, WinFirewall, Antivirus, SystemType, BIOSVersion, Office, Resolution, PcDate, PurchaseDate, MonitorSize, Notebook, Id, IdUser, BIOSDate, BIOSManufacturer, Cpu_Level, Connected, UpTime)
             _ComputerName = ComputerName
+            _Domain = Domain
             _Manufacturer = Manufacturer
             _Model = Model
             _PhisycalMemory = PhisycalMemory
@@ -100,10 +101,23 @@ Namespace ITAssetTool.DataType
                 BIOSVersion = value
             End Set
         End Property
+        ''' <summary>AddConnected stores a connected host under this name and domain.</summary>
+        Public ReadOnly Property Name As Object
+            Get
+                Return ComputerName
+            End Get
+        End Property
+        Public ReadOnly Property Domain As Object
         ''' <summary>The SMNP scan looks the computer up by this name after AddComputer stored ComputerName.</summary>
         Public ReadOnly Property Computer_Naming As Object
             Get
                 Return ComputerName
+            End Get
+        End Property
+        ''' <summary>database.16 hands this to UpdateNotApproved, which finds the computer by its serial number.</summary>
+        Public ReadOnly Property Hostname As Object
+            Get
+                Return Serial
             End Get
         End Property
     End Class
@@ -346,8 +360,9 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Printer
-
+        Public ReadOnly Property Status As Object
         Public Sub New(Id_Computer, Name, Available, Local, Status, Location, WorkMode, State, Owner, Comment, DatePC)
+            _Status = Status
         End Sub
     End Class
 
