@@ -459,7 +459,7 @@ Namespace Global.Localization
         End Function
 
         Public Shared Function GetString107() As String
-            Return "L2 cache:"
+            Return "L2:"
         End Function
 
         ' Parsedpkg: dpkg-query line 'name version arch install ok installed'

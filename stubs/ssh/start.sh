@@ -4,6 +4,7 @@
 # the only user let in). The tests log in as this user.
 PEERS=${PEERS:-/tmp/itat-peers}
 D="$PEERS/ssh"
+[ -f "$PEERS/sshd.pid" ] && kill -0 "$(cat "$PEERS/sshd.pid")" 2>/dev/null && exit 0
 mkdir -p "$D" /run/sshd
 id itatscan >/dev/null 2>&1 || useradd -m -s /bin/bash -c "IT asset scan test" itatscan
 echo 'itatscan:Scan-2222-pw' | chpasswd
