@@ -291,6 +291,63 @@ Public Class SearcherTests
         EventLog.WriteEntry(Src, String.Join(vbCrLf, l), EventLogEntryType.SuccessAudit, id)
     End Sub
 
+    ' ---- calls that bind "winmgmts:" monikers (Searcher.Moniker.vb); Local is this host ----
+
+    Private Shared ReadOnly Local As String = Net.Dns.GetHostName()
+
+    <Fact>
+    Public Sub Moniker_ComputerSerialFromBios()
+        Dim c As Computer = Searcher.GetComputer_new(Remote, "admin", "pw", "CONTOSO", "", "", "", "", "", "")
+        Assert.Equal({"WIN-DESK01", "CZC1234XYZ"}, {c.ComputerName, c.Serial})
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_BiosAndUpTime()
+        Dim b As BIOS = Searcher.GetBios()
+        Assert.Equal({"Contoso BIOS", "1.14.0", #3/15/2023#}, {b.Brand, b.Version, b.BiosDate})
+        Dim up As TimeSpan = Searcher.GetUpTime()
+        Assert.InRange((Now - New DateTime(2024, 6, 1, 6, 0, 0, DateTimeKind.Utc).ToLocalTime() - up).TotalSeconds, 0, 60)
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_DesktopIsNoNotebook()
+        ' No battery, chassis type 3 (desktop).
+        Assert.Equal({False, False}, {Searcher.GetNotebook(), Searcher.GetNotebook_new(Local, "admin", "pw", "CONTOSO")})
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_ProcessorsLocalAndRemote()
+        For Each cpus In {Lst(Of Processor)(Searcher.GetProcessor()), Lst(Of Processor)(Searcher.GetProcessor_new(Remote, "admin", "pw", "CONTOSO"))}
+            Assert.Equal({"CPU0|GenuineIntel"}, cpus.Select(Function(c) c.Id_Processor & "|" & c.Name))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_VolumesAndPhysicalDisks()
+        For Each vols In {Lst(Of Disk)(Searcher.GetDisk()), Lst(Of Disk)(Searcher.GetDisk_new(Local, "admin", "pw", "CONTOSO"))}
+            Assert.Equal({"6A2B9C1D|499460567040", "4C3D2E1F|1000202039296"}, vols.Select(Function(d) d.Label & "|" & d.Size))
+        Next
+        Assert.Equal({"465.76", "931.51"}, Lst(Of PhysicalDisk)(Searcher.GetDiskPhysical()).Select(Function(d) d.Size))
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_VideoAndShares()
+        Assert.Equal(#6/9/2021#, Lst(Of Video)(Searcher.GetVideo()).Single().DriverDate)
+        Assert.Equal(2, Lst(Of Share)(Searcher.GetShare()).Count)
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_Printers_EachKeepsItsOwnStatus()
+        Assert.Equal({"Idle", "Unknown"}, Lst(Of Printer)(Searcher.GetPrinter()).Select(Function(p) p.Status))
+    End Sub
+
+    <Fact>
+    Public Sub Moniker_MonitorSizeAndDesktopMonitor()
+        Assert.Equal({24.0, 24.0}, {Searcher.GetMonitorSize(), Searcher.GetMonitorSize_new(Local, "admin", "pw", "CONTOSO")})
+        ' The display's Name is the text of ScreenWidth's bytes.
+        Assert.Equal({"1920"}, Lst(Of Display)(Searcher.GetDisplay()).Select(Function(d) d.Name))
+    End Sub
+
     ' ---- network role ----
 
     <Fact>

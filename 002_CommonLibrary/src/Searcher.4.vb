@@ -17,11 +17,11 @@ Partial Public Class Searcher
         Dim kwmi As String = k.SecreTa
         Dim moSearchx = GetObject(k.A + kwmi + k.T)
         Dim moCollection = moSearchx.Instances_("Win32_printer")
-        ' lStatus is set once, outside the loop. A printer whose ExtendedPrinterStatus matches
-        ' none of the listed codes, or whose status read throws, keeps the value from the previous
-        ' printer. The first such printer gets k.n.
+        ' lStatus starts at k.n for each printer: one whose ExtendedPrinterStatus matches
+        ' none of the listed codes, or whose status read throws, gets k.n.
         Dim lStatus As String = k.n
         For Each mo As Object In moCollection
+            lStatus = k.n
             Try
                 ' Codes 3, 4, 7, 9, 10, 11 and 16 each map to their own field of k. Every test
                 ' compares the same value, so at most one matches and their order does not matter.

@@ -191,7 +191,7 @@ Partial Public Class Searcher
         Dim displaysList As New List(Of Display)
         Dim Name = "."
         ' The "." in the moniker selects the local computer.
-        Dim obj2 = GetObject(("winmgmts:\\" & Name & "\root\CIMV2:win32_desktopmonitor"), Nothing)
+        Dim obj2 = GetObject(("winmgmts:\\" & Name & "\root\CIMV2"), Nothing)
         Dim objs = obj2.ExecQuery("Select * from Win32_DesktopMonitor")
         For Each mo In objs
             Try
