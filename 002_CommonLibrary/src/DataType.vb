@@ -31,16 +31,17 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Computer
-        Public ReadOnly Property ComputerName As Object
-        Public ReadOnly Property Manufacturer As Object
-        Public ReadOnly Property Model As Object
+        ' The String members are text in the reports' cells (Report passes them to the late-bound AddFormattedText).
+        Public ReadOnly Property ComputerName As String
+        Public ReadOnly Property Manufacturer As String
+        Public ReadOnly Property Model As String
         Public ReadOnly Property PhisycalMemory As Object
         Public ReadOnly Property Serial As Object
         Public ReadOnly Property Enable As Object
         Public ReadOnly Property WinFirewall As Object
-        Public ReadOnly Property Antivirus As Object
-        Public ReadOnly Property SystemType As Object
-        Public ReadOnly Property Office As Object
+        Public ReadOnly Property Antivirus As String
+        Public ReadOnly Property SystemType As String
+        Public ReadOnly Property Office As String
         Public ReadOnly Property Resolution As Object
         Public ReadOnly Property PcDate As Object
         Public ReadOnly Property PurchaseDate As Object
@@ -141,13 +142,14 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Evento
-        Public ReadOnly Property Id_Computer As Object
-        Public ReadOnly Property IdEvent As Object
-        Public ReadOnly Property Source As Object
-        Public ReadOnly Property Type As Object
-        Public ReadOnly Property Description As Object
-        Public ReadOnly Property UserName As Object
-        Public ReadOnly Property Domain As Object
+        ' The String members are text in the reports' cells (Report passes them to the late-bound AddFormattedText).
+        Public ReadOnly Property Id_Computer As String
+        Public ReadOnly Property IdEvent As String
+        Public ReadOnly Property Source As String
+        Public ReadOnly Property Type As String
+        Public ReadOnly Property Description As String
+        Public ReadOnly Property UserName As String
+        Public ReadOnly Property Domain As String
         Public ReadOnly Property AuthProcess As Object
         Public ReadOnly Property Message As Object
         Public ReadOnly Property Datepc As Object
@@ -227,11 +229,12 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class IATOperatingSystem
-        Public ReadOnly Property Id_Computer As Object
+        ' The String members are text in the reports' cells (Report passes them to the late-bound AddFormattedText).
+        Public ReadOnly Property Id_Computer As String
         Public ReadOnly Property NameOS As Object
-        Public ReadOnly Property VersionOS As Object
+        Public ReadOnly Property VersionOS As String
         Public ReadOnly Property OSKey As Object
-        Public ReadOnly Property BitOS As Object
+        Public ReadOnly Property BitOS As String
         Public ReadOnly Property WindowsDir As Object
         Public ReadOnly Property OPSDate As Object
 
@@ -247,9 +250,10 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class IATProcess
-        Public ReadOnly Property Id_Computer As Object
-        Public ReadOnly Property NameProcess As Object
-        Public ReadOnly Property MemoryProcess As Object
+        ' The String members are text in the reports' cells (Report passes them to the late-bound AddFormattedText).
+        Public ReadOnly Property Id_Computer As String
+        Public ReadOnly Property NameProcess As String
+        Public ReadOnly Property MemoryProcess As String
         Public ReadOnly Property DateProcess As Object
 
         Public Sub New(Id_Computer, NameProcess, MemoryProcess, DateProcess)
@@ -261,11 +265,12 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class IATUser
-        Public ReadOnly Property Id_Computer As Object
-        Public ReadOnly Property Username As Object
-        Public ReadOnly Property Domain As Object
-        Public ReadOnly Property DomainRole As Object
-        Public ReadOnly Property IP As Object
+        ' The String members are text in the reports' cells (Report passes them to the late-bound AddFormattedText).
+        Public ReadOnly Property Id_Computer As String
+        Public ReadOnly Property Username As String
+        Public ReadOnly Property Domain As String
+        Public ReadOnly Property DomainRole As String
+        Public ReadOnly Property IP As String
         Public ReadOnly Property LastPasswdSet As Object
         Public ReadOnly Property Enabled As Object
         Public ReadOnly Property DatePc As Object
@@ -508,8 +513,9 @@ Namespace ITAssetTool.DataType
 
     Public Class Software
         Public ReadOnly Property NomeSoftware As Object
-        Public ReadOnly Property VersioneSoftware As Object
-        Public ReadOnly Property Vendor As Object
+        ' The String members are text in the reports' cells (Report passes them to the late-bound AddFormattedText).
+        Public ReadOnly Property VersioneSoftware As String
+        Public ReadOnly Property Vendor As String
         Public ReadOnly Property RegID As Object
         Public ReadOnly Property Monitor As Object
 
