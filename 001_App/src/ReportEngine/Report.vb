@@ -338,9 +338,9 @@ Public Class Report
         db.ClearTabVar(TextResources.GetText58())
         db.ClearTabVar(TextResources.GetText59())
         db.ClearTabVar(TextResources.GetText60())
-        Dim lista = TableList.Computer
+        Dim lista = TableList.Tab_Var
         filtro = TextResources.GetText61()
-        ' A progress row starting at 0 is created only when no computer matches the GetText61
+        ' A progress row starting at 0 is created only when no tab variable matches the GetText61
         ' condition. The loop later updates it through UpdateTabVar.
         If db.AlreadyExist(lista, filtro, Nothing, Nothing) = 0 Then
 
