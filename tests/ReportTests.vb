@@ -150,4 +150,13 @@ Public Class ReportTests
         Shows(res.Pdf, {"PC-ALPHA1", "Maker1", "Model1", "x64", "8192"}, {"PC-ALPHA2", "Maker2", "Model2", "x64", "8192"})
         Assert.NotNull(res.Mail)
     End Sub
+
+    <Fact>
+    Public Sub PrintReport_shows_the_software_added_removed_and_installed()
+        Dim r = New Report With {.Reportsoftware = "Name LIKE 'openssl'", .ReportPCsoftware = "PC-ALPHA1"}
+        Dim current = Run(Sub() r.docToPDF_PrintReport(Admin, "2"))
+        Console.WriteLine(current.Pdf)
+        Assert.Contains("Name LIKE 'openssl'", current.Pdf)
+        Assert.Contains("PC-ALPHA1", current.Pdf)
+    End Sub
 End Class

@@ -972,11 +972,11 @@ Public Class Report
 
                 Dim filter = TextResources.GetText0()
                 ' Starts from Reportsoftware. When ReportPCsoftware is set and Reportsoftware is
-                ' not empty, the result is GetText113 followed by ReportPCsoftware only. When
+                ' not empty, GetText113 and ReportPCsoftware are appended to it. When
                 ' Reportsoftware is empty, it is ReportPCsoftware alone.
                 filter = Reportsoftware
                 If ReportPCsoftware.Length > 0 Then
-                    If filter.Length > 0 Then filter = TextResources.GetText113() + ReportPCsoftware
+                    If filter.Length > 0 Then filter = filter + TextResources.GetText113() + ReportPCsoftware
                     If filter.Length = 0 Then filter = ReportPCsoftware
 
                 End If
