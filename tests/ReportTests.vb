@@ -71,21 +71,28 @@ Public Class ReportTests
         Return CStr(GetType(Report).Assembly.GetType("App.Resources.TextResources").GetMethod("GetText" & n).Invoke(Nothing, Nothing))
     End Function
 
+    ''' <summary>Files of the messages the SMTP server has received.</summary>
+    Private Function Mails() As String()
+        Return Directory.GetFiles(store.Mail)
+    End Function
+
+    ''' <summary>Messages received since the list of files given.</summary>
+    Private Function MailSince(before As String()) As List(Of MimeMessage)
+        Return Mails().Except(before).Select(Function(f) MimeMessage.Load(f)).ToList()
+    End Function
+
     ''' <summary>Runs a report; returns the text of the PDF it saved and the mail that carried it (Nothing when none).</summary>
     Private Function Run(report As Action) As (Pdf As String, Mail As MimeMessage)
-        Dim since = DateTime.Now.AddSeconds(-1)
+        Dim before = Mails(), pdfs = Directory.GetFiles(ReportStore.Reports, "*.pdf")
         report()
-        Dim pdf = New DirectoryInfo(ReportStore.Reports).GetFiles("*.pdf").Where(Function(f) f.LastWriteTime >= since).OrderBy(Function(f) f.LastWriteTime).Last()
+        Dim pdf = New FileInfo(Directory.GetFiles(ReportStore.Reports, "*.pdf").Except(pdfs).Single())
         Dim p = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf.FullName & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim txt = p.StandardOutput.ReadToEnd()
         p.WaitForExit()
-        Dim mail As MimeMessage = Nothing
-        For Each f In New DirectoryInfo(store.Mail).GetFiles().Where(Function(m) m.LastWriteTime >= since)
-            Dim m = MimeMessage.Load(f.FullName)
-            If m.Attachments.OfType(Of MimePart).Any(Function(a) a.FileName.EndsWith(pdf.Name)) Then mail = m
-        Next
+        Dim mail = MailSince(before).SingleOrDefault()
         If mail IsNot Nothing Then
             Dim part = mail.Attachments.OfType(Of MimePart).Single()
+            Assert.EndsWith(pdf.Name, part.FileName)
             Using ms As New MemoryStream
                 part.Content.DecodeTo(ms)
                 Assert.Equal(File.ReadAllBytes(pdf.FullName), ms.ToArray())
@@ -158,5 +165,19 @@ Public Class ReportTests
         Console.WriteLine(current.Pdf)
         Assert.Contains("Name LIKE 'openssl'", current.Pdf)
         Assert.Contains("PC-ALPHA1", current.Pdf)
+    End Sub
+
+    <Fact>
+    Public Sub Send_Mail_sends_the_test_mail_without_a_missing_file_and_nothing_to_the_sentinel()
+        Dim before = Mails()
+        Dim r = New Report
+        r.Send_Mail(Admin, Path.Combine(store.Dir, "none.pdf"), Text(29))
+        Dim mail = MailSince(before).Single()
+        Assert.Empty(mail.Attachments)
+        Assert.Equal(Text(31), mail.TextBody.TrimEnd())
+        Assert.Equal(Text(29) & Text(28), mail.Subject)
+        before = Mails()
+        r.Send_Mail(Text(27), Path.Combine(store.Dir, "none.pdf"), Text(29))
+        Assert.Empty(MailSince(before))
     End Sub
 End Class
