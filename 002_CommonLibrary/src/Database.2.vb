@@ -52,7 +52,7 @@ Partial Public Class Database
             querycheck = "UPDATE dasboard SET [Id_software]='" & Escape(ListaTypeSei) & "',[NEW]='" & CStr(ManagementDate.DateTimeToEpoch(dataUp)) & "',[UPDATE]='" & CStr(ManagementDate.DateTimeToEpoch(dataDw)) & valueInserisciDetail
 
             If valueInserisciDetail.Length > 0 Then
-                querycheck = "INSERT INTO dasboard_detail" & Escape(valueInserisciDetail)
+                querycheck = "INSERT INTO dasboard_detail (" & valueInserisciDetail.Substring(1)
             End If
             Query(querycheck)
             FastWrite(xreturn)
@@ -65,7 +65,7 @@ Partial Public Class Database
         xreturn = String.Empty 'reset xreturn each parse software
         ExistSw = String.Empty
         If Not persistence Then
-            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
+            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer = @Id_Computer AND New = @New AND [Update] = @Update", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
 
             If ExistSwCount = 0 Then
                 For line As Integer = 0 To SoftwareRecived.Count - 1
@@ -73,7 +73,7 @@ Partial Public Class Database
                 Next
             End If
         Else
-            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
+            Dim ExistSwCount = AlreadyExist(TableList.SoftwarePc, "Id_Computer = @Id_Computer AND New = @New AND [Update] = @Update", New Dictionary(Of String, Object) From {{"Id_Computer", Id_Computer}, {"New", ManagementDate.DateTimeToEpoch(DateTime.Now.Date)}, {"Update", ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1))}}, Nothing)
             'conta e inserisce se è 0
             If ExistSwCount = 0 Then
                 If ExistSwCount = 0 Then
@@ -105,7 +105,7 @@ Partial Public Class Database
                 map("NomeSoftware") = line.NomeSoftware
                 map("VersioneSoftware") = line.VersioneSoftware
                 map("Vendor") = line.Vendor
-                Dim isSoftwareExist = CInt(AlreadyExist(TableList.Software, "Id_Software", map, Nothing))
+                Dim isSoftwareExist = CInt(AlreadyExist(TableList.Software, PrimaryCow.Software, map, Nothing))
                 If isSoftwareExist <= 0 Then
                     Try
                         Dim querySoftware As String = AddSoftware(Id_Computer, line, data, String.Empty)
@@ -190,11 +190,11 @@ Partial Public Class Database
 
 
                     If dr("pass").ToString.Trim.Length = 0 OrElse dr("ChangeDatePass").ToString.Trim.Length = 0 Then
-                        c = New Computer(p, String.Empty, dr("domain"), dr("manufacturer"), dr("model"), dr("LastAccessUser"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("versionTraymanager").ToString, dr("versionTrayGLPI").ToString, dr("versionTrayGLPI").ToString, dr("versionCrowdstrike").ToString, dr("versionArc").ToString, dr("totalram"), dr("OsInstallationDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
+                        c = New Computer(dr("ComputerName"), String.Empty, dr("domain"), dr("manufacturer"), dr("model"), dr("LastAccessUser"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("versionTraymanager").ToString, dr("versionTrayGLPI").ToString, dr("versionTrayGLPI").ToString, dr("versionCrowdstrike").ToString, dr("versionArc").ToString, dr("totalram"), dr("PurchaseDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
                                 dr("PriorScan"), TimeSpan.Parse("00:00:00"))
                     Else
                         Try
-                            c = New Computer(p, Trim(dr("pass")), dr("domain"), dr("manufacturer"), dr("model"), dr("LastAccessUser"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("versionTraymanager").ToString, dr("versionTrayGLPI").ToString, dr("versionTrayGLPI").ToString, dr("versionCrowdstrike").ToString, dr("versionArc").ToString, dr("totalram"), dr("OsInstallationDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
+                            c = New Computer(dr("ComputerName"), Trim(dr("pass")), dr("domain"), dr("manufacturer"), dr("model"), dr("LastAccessUser"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("versionTraymanager").ToString, dr("versionTrayGLPI").ToString, dr("versionTrayGLPI").ToString, dr("versionCrowdstrike").ToString, dr("versionArc").ToString, dr("totalram"), dr("PurchaseDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
                                       dr("PriorScan"), dr("ChangeDatePass"))
 
                         Catch ex As Exception
