@@ -30,7 +30,7 @@ Public Class ReportStore
         Inventory(db, 2, Day1, {"openssl"})
         Inventory(db, 1, Day2, {"openssl", "curl"})
         db.AddEvento("PC-ALPHA1", New Evento(Ids(1), "4624", "Security", "Audit Success", "An account logged on", "user1", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
-        db.AddEvento("PC-ALPHA2", New Evento(Ids(2), "4625", "Security", "Audit Failure", "An account failed to log on", "user2", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
+        db.AddEvento("PC-ALPHA2", New Evento(Ids(2), "4625", "System", "Audit Failure", "An account failed to log on", "user2", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
     End Sub
 
     ''' <summary>One computer's inventory in the order the SMNP scan stores it (Module1).</summary>
@@ -146,7 +146,7 @@ Public Class ReportTests
     Public Sub Audit_lists_the_events_and_is_mailed()
         Dim r = New Report With {.PopulatedAudit = db.GetEvento()}
         Dim res = Run(Sub() r.DocToPDF_Audit("", Admin))
-        Shows(res.Pdf, {"PC-ALPHA1"}, {"4624"}, {"PC-ALPHA2"}, {"4625"})
+        Shows(res.Pdf, {"PC-ALPHA1", "Security"}, {"PC-ALPHA2", "System"})
         Assert.NotNull(res.Mail)
     End Sub
 

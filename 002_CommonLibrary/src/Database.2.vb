@@ -190,11 +190,11 @@ Partial Public Class Database
 
 
                     If dr("pass").ToString.Trim.Length = 0 OrElse dr("ChangeDatePass").ToString.Trim.Length = 0 Then
-                        c = New Computer(dr("ComputerName"), String.Empty, dr("domain"), dr("manufacturer"), dr("model"), dr("LastAccessUser"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("versionTraymanager").ToString, dr("versionTrayGLPI").ToString, dr("versionTrayGLPI").ToString, dr("versionCrowdstrike").ToString, dr("versionArc").ToString, dr("totalram"), dr("PurchaseDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
+                        c = New Computer(dr("ComputerName"), String.Empty, dr("domain"), dr("manufacturer"), dr("model"), dr("PhysicalMemory"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("Av").ToString, dr("SystemType").ToString, dr("versionTrayGLPI").ToString, dr("Office").ToString, dr("versionArc").ToString, dr("DatePc"), dr("PurchaseDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
                                 dr("PriorScan"), TimeSpan.Parse("00:00:00"))
                     Else
                         Try
-                            c = New Computer(dr("ComputerName"), Trim(dr("pass")), dr("domain"), dr("manufacturer"), dr("model"), dr("LastAccessUser"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("versionTraymanager").ToString, dr("versionTrayGLPI").ToString, dr("versionTrayGLPI").ToString, dr("versionCrowdstrike").ToString, dr("versionArc").ToString, dr("totalram"), dr("PurchaseDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
+                            c = New Computer(dr("ComputerName"), Trim(dr("pass")), dr("domain"), dr("manufacturer"), dr("model"), dr("PhysicalMemory"), dr("serialNumber").ToString, dr("IsInHCI").ToString, dr("versiontool").ToString, dr("Av").ToString, dr("SystemType").ToString, dr("versionTrayGLPI").ToString, dr("Office").ToString, dr("versionArc").ToString, dr("DatePc"), dr("PurchaseDate"), enableHCI, server, dr("id"), session, dr("macaddress").ToString, dr("ipaddress").ToString, dr("UltimaOraLogOn").ToString,
                                       dr("PriorScan"), dr("ChangeDatePass"))
 
                         Catch ex As Exception

@@ -179,10 +179,10 @@ Partial Public Class Database
 			Try
 				While Reader.Read()
 					Dim s = New IATProcess(
-						Reader.Item("Path"),
-						Reader.Item("Hash"),
-						Reader.Item("Update"),
-						Reader.Item("Id"))
+						Reader.Item("Id_Computer"),
+						Reader.Item("Name"),
+						Reader.Item("Memory"),
+						Reader.Item("DatePc"))
 
 					list.Add(s)
 				End While
