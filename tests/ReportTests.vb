@@ -7,10 +7,11 @@ Imports Xunit
 
 ''' <summary>
 ''' One store, filled through Database as the scanner fills it: two computers with their user, OS,
-''' processes and software (two inventories a day apart), audit events and a licence entry. The
-''' config points the mail at the SMTP server of stubs/smtp (127.0.0.1:18025, Maildir $PEERS/mail).
+''' processes and software (PC-ALPHA1 inventoried twice, a day apart), and audit events. The config
+''' points the mail at the SMTP server of stubs/smtp (127.0.0.1:18025, Maildir $PEERS/mail).
 ''' </summary>
 Public Class ReportStore
+    Implements IDisposable
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "itat-report-tests")
     Public ReadOnly Mail As String = Path.Combine(If(Environment.GetEnvironmentVariable("PEERS"), "/tmp/itat-peers"), "mail", "new")
     Public ReadOnly Day1 As Integer = ManagementDate.DateTimeToEpoch(Now.AddDays(-1))
@@ -31,6 +32,29 @@ Public Class ReportStore
         Inventory(db, 1, Day2, {"openssl", "curl"})
         db.AddEvento("PC-ALPHA1", New Evento(Ids(1), "4624", "Security", "Audit Success", "An account logged on", "user1", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
         db.AddEvento("PC-ALPHA2", New Evento(Ids(2), "4625", "System", "Audit Failure", "An account failed to log on", "user2", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
+        ' The change report's states come from the version, licence and process settings that
+        ' CheckStatusSoftwareT reads (no Database call writes them): curl and openssl allowed (new and
+        ' currently installed), zlib1g licensed and not allowed (removed); none runs a scanned process.
+        ' The print report counts approvals in a table named by one of its hidden texts, which the
+        ' store therefore lacks: it is made here under that name (curl approved on PC-ALPHA1).
+        Exec("INSERT INTO license (Id, Name) VALUES (1, 'L1')",
+             "INSERT INTO version (id_software, status_license, allowed) SELECT Id, CASE Name WHEN 'zlib1g' THEN 1 ELSE 0 END, CASE Name WHEN 'zlib1g' THEN 0 ELSE 1 END FROM Software",
+             "UPDATE Software SET ALLOW_PROCESS = (SELECT MIN(Id) FROM Process)",
+             "CREATE TABLE " & Text(104) & " (Id INTEGER PRIMARY KEY, id_computer INTEGER, id_software INTEGER)",
+             "INSERT INTO " & Text(104) & " (id_computer, id_software) SELECT " & Ids(1) & ", Id FROM Software WHERE Name = 'curl'")
+        db.AddTabVar(Text(47), Text(65), "False") ' full recording (elabora_report reads it unchecked)
+    End Sub
+
+    Private Sub Exec(ParamArray sql As String())
+        Using c As New System.Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(Dir, "AssetTool.db"))
+            c.Open()
+            For Each q In sql
+                Using cmd = c.CreateCommand()
+                    cmd.CommandText = q
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
     End Sub
 
     ''' <summary>One computer's inventory in the order the SMNP scan stores it (Module1).</summary>
@@ -47,11 +71,21 @@ Public Class ReportStore
         db.AddSoftwareIfNotExists(Ids(n), day, sw, False, False)
     End Sub
 
+    ''' <summary>A hidden text of the report engine, read through its own accessor (never spelled here).</summary>
+    Public Shared Function Text(n As Integer) As String
+        Return CStr(GetType(Report).Assembly.GetType("App.Resources.TextResources").GetMethod("GetText" & n).Invoke(Nothing, Nothing))
+    End Function
+
     Public Function Open() As Database
         Database.TEST_SetDatabaseDirectory(Dir)
         Database.TEST_ResetInstances()
         Return Database.GetInstance(False, Nothing)
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Database.TEST_ResetInstances()
+        Directory.Delete(Dir, True)
+    End Sub
 End Class
 
 Public Class ReportTests
@@ -66,9 +100,8 @@ Public Class ReportTests
         db = store.Open()
     End Sub
 
-    ''' <summary>A hidden text of the report engine, read through its own accessor (never spelled here).</summary>
     Private Shared Function Text(n As Integer) As String
-        Return CStr(GetType(Report).Assembly.GetType("App.Resources.TextResources").GetMethod("GetText" & n).Invoke(Nothing, Nothing))
+        Return ReportStore.Text(n)
     End Function
 
     ''' <summary>Files of the messages the SMTP server has received.</summary>
@@ -81,7 +114,10 @@ Public Class ReportTests
         Return Mails().Except(before).Select(Function(f) MimeMessage.Load(f)).ToList()
     End Function
 
-    ''' <summary>Runs a report; returns the text of the PDF it saved and the mail that carried it (Nothing when none).</summary>
+    ''' <summary>
+    ''' Runs a report; returns the text of the PDF it saved (pdftotext) and the mail that carried it,
+    ''' Nothing when none came. A mail must carry exactly that PDF, from and to the configured addresses.
+    ''' </summary>
     Private Function Run(report As Action) As (Pdf As String, Mail As MimeMessage)
         Dim before = Mails(), pdfs = Directory.GetFiles(ReportStore.Reports, "*.pdf")
         report()
@@ -103,18 +139,22 @@ Public Class ReportTests
         Return (txt, mail)
     End Function
 
+    ''' <summary>Each row: its cells in order on one line of the PDF's text.</summary>
+    Private Shared Function Row(ParamArray cells As String()) As String
+        Return "(?m)^ *" & String.Join(" +", cells.Select(Function(c) System.Text.RegularExpressions.Regex.Escape(c))) & "( |$)"
+    End Function
+
     Private Shared Sub Shows(pdf As String, ParamArray rows As String()())
-        For Each row In rows
-            Assert.Matches(String.Join(" +", row.Select(Function(c) System.Text.RegularExpressions.Regex.Escape(c))), pdf)
+        For Each r In rows
+            Assert.Matches(Row(r), pdf)
         Next
     End Sub
-
 
     <Fact>
     Public Sub Software_lists_the_stored_software_and_is_mailed()
         Dim r = New Report With {.PopulatedSoftwares = db.GetSoftware(Nothing, Nothing, Nothing, False)}
         Dim res = Run(Sub() r.docToPDF_Software(Admin))
-        Shows(res.Pdf, {"openssl", "Debian"}, {"zlib1g", "Debian"}, {"curl", "Debian"})
+        Shows(res.Pdf, {"zlib1g", "Debian", "1.0.1"}, {"openssl", "Debian", "1.0.1"}, {"openssl", "Debian", "1.0.2"}, {"curl", "Debian", "1.0.1"})
         Assert.NotNull(res.Mail)
     End Sub
 
@@ -122,7 +162,7 @@ Public Class ReportTests
     Public Sub User_lists_the_users_of_both_computers_and_is_mailed()
         Dim r = New Report With {.PopulatedUsers = db.GetUser()}
         Dim res = Run(Sub() r.docToPDF_User(Admin))
-        Shows(res.Pdf, {"user1", "example.test", "Member", "10.0.0.1"}, {"user2", "example.test", "Member", "10.0.0.2"})
+        Shows(res.Pdf, {store.Ids(1).ToString, "user1", "example.test", "Member", "10.0.0.1"}, {store.Ids(2).ToString, "user2", "example.test", "Member", "10.0.0.2"})
         Assert.NotNull(res.Mail)
     End Sub
 
@@ -130,7 +170,7 @@ Public Class ReportTests
     Public Sub Process_lists_the_processes_and_is_mailed()
         Dim r = New Report With {.PopulatedProcess = db.GetProcess()}
         Dim res = Run(Sub() r.docToPDF_Process(Admin))
-        Shows(res.Pdf, {"sshd"}, {"nginx"})
+        Shows(res.Pdf, {store.Ids(1).ToString, "sshd", "5120"}, {store.Ids(2).ToString, "nginx", "5120"})
         Assert.NotNull(res.Mail)
     End Sub
 
@@ -154,17 +194,72 @@ Public Class ReportTests
     Public Sub Computer_lists_both_computers_and_is_mailed()
         Dim r = New Report With {.PopulatedComputers = db.GetComputer(Nothing, False)}
         Dim res = Run(Sub() r.docToPDF_Computer(Admin))
-        Shows(res.Pdf, {"PC-ALPHA1", "Maker1", "Model1", "x64", "8192"}, {"PC-ALPHA2", "Maker2", "Model2", "x64", "8192"})
+        Shows(res.Pdf, {"PC-ALPHA1", "Maker1", "Model1", "x64", "8192", ManagementDate.EpochToDateTime(store.Day2).ToString},
+                       {"PC-ALPHA2", "Maker2", "Model2", "x64", "8192", ManagementDate.EpochToDateTime(store.Day1).ToString})
         Assert.NotNull(res.Mail)
     End Sub
 
+    ''' <summary>
+    ''' Each licence entry counts only its own provisions: a valid one counts its quantity and cost,
+    ''' an expired one without cost counts nothing, a not-counted one only its cost; owned is the
+    ''' quantity times the multiplier (nothing installed matches these filters: none in use).
+    ''' </summary>
     <Fact>
-    Public Sub PrintReport_shows_the_software_added_removed_and_installed()
-        Dim r = New Report With {.Reportsoftware = "Name LIKE 'openssl'", .ReportPCsoftware = "PC-ALPHA1"}
-        Dim current = Run(Sub() r.docToPDF_PrintReport(Admin, "2"))
-        Console.WriteLine(current.Pdf)
-        Assert.Contains("Name LIKE 'openssl'", current.Pdf)
-        Assert.Contains("PC-ALPHA1", current.Pdf)
+    Public Sub RepSAM_counts_each_entry_from_its_own_licences_and_is_mailed()
+        db.AddSAM("Name = 'office'", "1", "Office suite", "", "", "Device", "1", "", Text(143))
+        db.AddSAM("Name = 'backup'", "1", "Backup agent", "", "", "User", "2", "", Text(143))
+        Dim sams = db.GetSAM()
+        db.AddReference(sams(0).Id, 5, Now.AddDays(-10), Now.AddDays(300), "C-1", "Vendor", "100", "0", "", "", False)
+        db.AddReference(sams(0).Id, 3, Now.AddDays(-400), Now.AddDays(-35), "C-2", "Vendor", "0", "0", "", "", False)
+        db.AddReference(sams(0).Id, 4, Now.AddDays(-10), Now.AddDays(300), "C-3", "Vendor", "30", "0", "", "", True)
+        db.AddReference(sams(1).Id, 1, Now.AddDays(-10), Now.AddDays(300), "C-4", "Vendor", "50", "0", "", "", False)
+        Dim r = New Report With {.PopulatedSAM = db.GetSAM()}
+        Dim res = Run(Sub() r.docToPDF_RepSAM(Admin))
+        Shows(res.Pdf, {"Office suite", "Device", "130" & Text(151), "0" & Text(151), "0", "5", "5"},
+                       {"Backup agent", "User", "50" & Text(151), "0" & Text(151), "0", "2", "2"})
+        Assert.NotNull(res.Mail)
+    End Sub
+
+    ''' <summary>
+    ''' The change report (software states from the version/licence settings) for new (0), removed (1)
+    ''' and installed (2) software: one block per software, one row per computer with its last user,
+    ''' maker, model, installed version and approval; the header shows both filter texts.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReport_lists_new_removed_and_installed_software_per_computer_and_mails_it()
+        Dim r = New Report With {.Reportsoftware = "curl", .ReportPCsoftware = "PC-ALPHA1"}
+        Dim added = Run(Sub() r.docToPDF_PrintReport(Admin, "0"))
+        Dim removed = Run(Sub() r.docToPDF_PrintReport(Admin, "1"))
+        Dim installed = Run(Sub() r.docToPDF_PrintReport(Admin, "2"))
+        For Each res In {added, removed, installed}
+            Assert.Contains(Text(114) & "curl" & Text(113) & "PC-ALPHA1", res.Pdf)
+            Assert.NotNull(res.Mail)
+        Next
+        Shows(added.Pdf, {"curl", "Debian", "2", "2", "0"}, {"PC-ALPHA1", "user1", "Maker1", "Model1", "1.0.1", Text(106)}, {"PC-ALPHA2", "user2", "Maker2", "Model2", Text(105)}, {"openssl", "Debian"})
+        Assert.DoesNotMatch(Row("zlib1g"), added.Pdf)
+        Shows(removed.Pdf, {"zlib1g", "Debian", "0", "0", "2"}, {"PC-ALPHA1", "user1", "Maker1", "Model1", "1.0.1", Text(105)})
+        Assert.DoesNotMatch(Row("curl"), removed.Pdf)
+        Assert.DoesNotMatch(Row("openssl"), removed.Pdf)
+        Shows(installed.Pdf, {"curl", "Debian"}, {"openssl", "Debian"})
+        Assert.DoesNotMatch(Row("zlib1g"), installed.Pdf)
+        ' The progress entry is made once and ends at 100 (the run checked it in TabVar, not in Computer).
+        Assert.Equal("100", db.GetTabVar(Text(47), Text(62), Nothing, Nothing, "").Single().Value)
+    End Sub
+
+    ''' <summary>
+    ''' With the one-run software filter of the settings (longer than five characters) only curl is
+    ''' looked at; nothing removed: the report is saved without computer rows and not mailed, and the
+    ''' filter is gone afterwards.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReport_with_nothing_to_show_is_saved_but_not_mailed()
+        db.AddTabVar(Text(47), Text(53), "Name = 'curl'")
+        Dim r = New Report
+        Dim res = Run(Sub() r.docToPDF_PrintReport(Admin, "1"))
+        Assert.Null(res.Mail)
+        Assert.DoesNotMatch(Row("zlib1g"), res.Pdf)
+        Assert.DoesNotMatch(Row("PC-ALPHA1"), res.Pdf)
+        Assert.Empty(db.GetTabVar(Text(47), Text(53), Nothing, Nothing, ""))
     End Sub
 
     <Fact>

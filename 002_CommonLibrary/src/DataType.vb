@@ -547,7 +547,7 @@ Namespace ITAssetTool.DataType
 
         ''' <summary>Row read back from the store: id, name, version, vendor, install location (RegID), date.</summary>
         Public Sub New(Id, NomeSoftware, VersioneSoftware, Vendor, RegID, DatePC)
-            Me.New(NomeSoftware, VersioneSoftware, Vendor, RegID, False) ' the store keeps no monitor flag
+            Me.New(NomeSoftware, VersioneSoftware, Vendor, RegID, True) ' the readers pass no monitor flag: stored software is watched (the change report skips unwatched software)
             _Id = Id
             _DatePC = DatePC
         End Sub

@@ -194,7 +194,7 @@ Partial Public Class Database
 
         _query = "SELECT * FROM Reference"
 
-        If where <> Nothing AndAlso (where.Trim.Length > 0 And Is_MSSQL) Then
+        If where <> Nothing AndAlso where.Trim.Length > 0 Then
             _query = _query & " WHERE " & ManagementDate.CleanDate(where, False)
         End If
 

@@ -627,7 +627,7 @@ Partial Public Class Database
                     Dim CS As New ReportSoftware(Trim(reader.Item(ur.ux.jo)) _
                                                  , Trim(reader.Item(ur.ux.jP)) _
                                                  , Trim(reader.Item(ur.ux.CH)))
-
+                    CS.SetIdSoftware(reader.Item(ur.ux.Ei_2))
                     ComputerSoftware.Add(CS)
 
                 End While
