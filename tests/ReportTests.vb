@@ -76,14 +76,17 @@ Public Class ReportStore
         Return CStr(GetType(Report).Assembly.GetType("App.Resources.TextResources").GetMethod("GetText" & n).Invoke(Nothing, Nothing))
     End Function
 
+    ''' <summary>This store, with both shared instances (Database's and the DatabasePassword the reports open) forgotten.</summary>
     Public Function Open() As Database
         Database.TEST_SetDatabaseDirectory(Dir)
         Database.TEST_ResetInstances()
+        GetType(DatabasePassword).GetField("instance_", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, Nothing)
         Return Database.GetInstance(False, Nothing)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Database.TEST_ResetInstances()
+        GetType(DatabasePassword).GetField("instance_", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, Nothing)
         Directory.Delete(Dir, True)
     End Sub
 End Class
