@@ -237,7 +237,7 @@ Module Module1
 
         Dim Cpu_Number_Of_Processors As String
         Dim Cpu_Max_Clock_Speed As String
-        Dim Uptime As String = UptimeT
+        Dim Uptime As TimeSpan = TimeSpan.ParseExact(UptimeT, StringTable.GetString173(), Nothing)
         Dim Cpu_Current_Clock_Speed As String
         Dim Cpu_Name As String
         Dim Cpu_Level As String
@@ -1771,7 +1771,7 @@ Module Module1
                                                 End If
                                                 Console.WriteLine(response)
                                                 Dim VGA As Video = ParselshwVGA(response, CompId)
-                                                ActiveDatabase.AddVideo(CompId, VGA.Name, VGA.Ram, VGA.DriverVersion, VGA.DriverDate, id_computer)
+                                                ActiveDatabase.AddVideo(CompId, VGA.Name, Val(VGA.Ram), VGA.DriverVersion, VGA.DriverDate, id_computer)
                                                 shellStream1.WriteLine(stringaray & StringTable.GetString183())
                                                 response = ReadStream(shellStream1)
                                                 If response.Contains(StringTable.GetString124()) Then
@@ -2246,7 +2246,7 @@ GetOutVi:
         If Version = SnmpVersion.Ver1 Or Version = SnmpVersion.Ver2 Then
             dict = PullMibV2V1(requestOid, Version, host, comunity)
         Else
-            dict = PullMibV3(requestOid, Version, host, comunity, AuthPass, CryptoPass)
+            dict = PullMibV3(requestOid.Select(Function(o) o & ".0").ToArray(), Version, host, comunity, AuthPass, CryptoPass)
         End If
 
         Dim Name As String = StringTable.GetString55()
@@ -2416,7 +2416,7 @@ GetOutVi:
             End If
 
             If Description.Length > 0 Then
-                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, contact, location, uptime, Name, SeRussia, host)
+                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, SeRussia, host)
 
             End If
 
@@ -2767,7 +2767,7 @@ GetOutVi:
                 If Trim(Description).ToString.Length() = 0 Then
                     Description = IP
                 End If
-                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, contact, location, uptime, Name, SeRussia, host)
+                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, SeRussia, host)
 
             End If
 
