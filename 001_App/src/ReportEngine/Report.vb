@@ -338,9 +338,9 @@ Public Class Report
         db.ClearTabVar(TextResources.GetText58())
         db.ClearTabVar(TextResources.GetText59())
         db.ClearTabVar(TextResources.GetText60())
-        Dim lista = TableList.Computer
+        Dim lista = TableList.Tab_Var
         filtro = TextResources.GetText61()
-        ' A progress row starting at 0 is created only when no computer matches the GetText61
+        ' A progress row starting at 0 is created only when no tab variable matches the GetText61
         ' condition. The loop later updates it through UpdateTabVar.
         If db.AlreadyExist(lista, filtro, Nothing, Nothing) = 0 Then
 
@@ -972,11 +972,11 @@ Public Class Report
 
                 Dim filter = TextResources.GetText0()
                 ' Starts from Reportsoftware. When ReportPCsoftware is set and Reportsoftware is
-                ' not empty, the result is GetText113 followed by ReportPCsoftware only. When
+                ' not empty, GetText113 and ReportPCsoftware are appended to it. When
                 ' Reportsoftware is empty, it is ReportPCsoftware alone.
                 filter = Reportsoftware
                 If ReportPCsoftware.Length > 0 Then
-                    If filter.Length > 0 Then filter = TextResources.GetText113() + ReportPCsoftware
+                    If filter.Length > 0 Then filter = filter + TextResources.GetText113() + ReportPCsoftware
                     If filter.Length = 0 Then filter = ReportPCsoftware
 
                 End If
