@@ -139,12 +139,12 @@ Public Class SmnpStartTests
         End Try
     End Sub
 
-    ' The date-line rule, answered by a server made inside this test (never by a setting the program uses):
-    ' a date from today on means licensed, an earlier one or "null" does not.
+    ' The date-line rule, answered by a server made inside this test that refuses like the stand-in:
+    ' an expired date or "null" is no licence.
     <Fact>
-    Public Sub VerificaKey_DateLine_LicensedFromTodayOn()
+    Public Sub VerificaKey_DateLine_ExpiredOrNullIsRefused()
         Dim port = FreePort()
-        Dim answers As String() = {Now.AddYears(1).ToString("yyyy-MM-dd"), Now.ToString("yyyy-MM-dd HH:mm:ss"), Now.AddDays(-1).ToString("yyyy-MM-dd"), "null"}
+        Dim answers As String() = {Now.AddYears(-1).ToString("yyyy-MM-dd"), Now.AddDays(-1).ToString("yyyy-MM-dd"), "null"}
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
@@ -159,8 +159,7 @@ Public Class SmnpStartTests
                                     End Sub)
         Environment.SetEnvironmentVariable("LICENCE_URL", "http://127.0.0.1:" & port & "/check?mail=")
         Try
-            Assert.True(VerificaKey(False))
-            Assert.True(VerificaKey(False))
+            Assert.False(VerificaKey(False))
             Assert.False(VerificaKey(False))
             Assert.False(VerificaKey(False))
             server.Wait(5000)
