@@ -31,11 +31,12 @@ Public Class SnmpScanTests
         Return CBool(Module1.GetMethod("ScanHostSmnp").Invoke(Nothing, New Object() {Agent, community, version, New List(Of MIB)}))
     End Function
 
-    ' The v3 credentials as the program keeps them: TabVar SNMPV3 rows <user>_AUTH / <user>_PRIV, values encrypted.
+    ' The v3 credentials as the program keeps them: TabVar SNMPV3 rows <user>A / <user>P (GetSNMPAuth/GetSNMPPriv), values
+    ' encrypted; the scan loop takes each row's Field less its last character as the user.
     Private Sub StoreV3User(user As String, auth As String, priv As String, Optional authPassword As String = "authpass123")
         Dim aes As New AES_Encryptor()
-        db.AddTabVar("SNMPV3", user & "_AUTH", aes.AES_Encrypt("AUTH|" & user & "|" & auth & "|authPriv|" & authPassword, db.pippa))
-        db.AddTabVar("SNMPV3", user & "_PRIV", aes.AES_Encrypt("PRIV|" & user & "|" & priv & "|authPriv|privpass123", db.pippa))
+        db.AddTabVar("SNMPV3", user & "A", aes.AES_Encrypt("AUTH|" & user & "|" & auth & "|authPriv|" & authPassword, db.pippa))
+        db.AddTabVar("SNMPV3", user & "P", aes.AES_Encrypt("PRIV|" & user & "|" & priv & "|authPriv|privpass123", db.pippa))
     End Sub
 
     Private Function Rows(sql As String) As List(Of Dictionary(Of String, String))
@@ -95,7 +96,10 @@ Public Class SnmpScanTests
     <Fact>
     Public Sub V3ScanStoresDeviceAndValues()
         StoreV3User("u_sha_aes", "SHA1", "AES")
-        Assert.True(Scan("u_sha_aes", SnmpVersion.Ver3))
+        ' ScanTimer_Tick's user list (inline, behind the licence check): each SNMPV3 row's Field less its last character.
+        Dim users = db.GetTabVar(Localization.StringTable.GetString148()).Select(Function(t) t.Field.Substring(0, t.Field.Length - 1)).Distinct()
+        Assert.Equal({"u_sha_aes"}, users)
+        Assert.True(Scan(users(0), SnmpVersion.Ver3))
         AssertAgentDevice()
         Dim v = Values()
         Assert.Equal("lo", v("1.3.6.1.2.1.2.2.1.2.1"))

@@ -1948,7 +1948,7 @@ GetOutView:
                                     If Not success_v1_v2 Then
                                         Console.WriteLine(Now & StringTable.GetString209() & passwords & StringTable.GetString210() & ip_address)
 
-                                        ScanHostSmnp(ip_address, Encryptor.AES_Decrypt(passwords, pippa), SnmpVersion.Ver3, ListOfMIB)
+                                        ScanHostSmnp(ip_address, passwords, SnmpVersion.Ver3, ListOfMIB)
                                     End If
                                     If success_v1_v2 = True Then
 
