@@ -216,10 +216,14 @@ Public Class ReportTests
         db.AddReference(sams(0).Id, 3, Now.AddDays(-400), Now.AddDays(-35), "C-2", "Vendor", "0", "0", "", "", False)
         db.AddReference(sams(0).Id, 4, Now.AddDays(-10), Now.AddDays(300), "C-3", "Vendor", "30", "0", "", "", True)
         db.AddReference(sams(1).Id, 1, Now.AddDays(-10), Now.AddDays(300), "C-4", "Vendor", "50", "0", "", "", False)
+        ' A filter holding hidden text 142 takes the system branch: both computers' systems match, each
+        ' found by its id (no licence: 2 in use, 0 owned).
+        db.AddSAM("NameOS <> '' AND '" & Text(142) & "' <> ''", "1", "Any system", "", "", "Device", "1", "", Text(143))
         Dim r = New Report With {.PopulatedSAM = db.GetSAM()}
         Dim res = Run(Sub() r.docToPDF_RepSAM(Admin))
         Shows(res.Pdf, {"Office suite", "Device", "130" & Text(151), "0" & Text(151), "0", "5", "5"},
-                       {"Backup agent", "User", "50" & Text(151), "0" & Text(151), "0", "2", "2"})
+                       {"Backup agent", "User", "50" & Text(151), "0" & Text(151), "0", "2", "2"},
+                       {"Any system", "Device", "0" & Text(151), "0" & Text(151), "2", "0", "-2"})
         Assert.NotNull(res.Mail)
     End Sub
 
