@@ -40,17 +40,7 @@ Public Class LinuxInventoryTests
     End Function
 
     Private Function Rows(sql As String) As List(Of Dictionary(Of String, String))
-        Dim result As New List(Of Dictionary(Of String, String))
-        Using r = db.QueryReaderStart(sql)
-            While r.Read()
-                Dim row As New Dictionary(Of String, String)
-                For i = 0 To r.FieldCount - 1
-                    row(r.GetName(i)) = r.GetValue(i).ToString()
-                Next
-                result.Add(row)
-            End While
-        End Using
-        Return result
+        Return ReadRows(db, sql)
     End Function
 
     ' The block's first part: users and chage, computer/BIOS/OS from lshw + hostnamectl + dmidecode, uptime;
