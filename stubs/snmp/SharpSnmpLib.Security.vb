@@ -78,69 +78,53 @@ Namespace Lextm.SharpSnmpLib.Security
         End Function
     End Class
 
-    Public NotInheritable Class MD5AuthenticationProvider
+    ''' <summary>What the five authentication providers share: the hash they name and its MAC length.</summary>
+    Public MustInherit Class AuthenticationProviderBase
         Implements IAuthenticationProvider, IAuthCore
         Private ReadOnly _core As AuthCore
-        Public Sub New(phrase As OctetString)
-            _core = New AuthCore("MD5", 12, phrase)
+        Friend Sub New(name As String, macLength As Integer, phrase As OctetString)
+            _core = New AuthCore(name, macLength, phrase)
         End Sub
         Friend ReadOnly Property Core As AuthCore Implements IAuthCore.Core
             Get
                 Return _core
             End Get
         End Property
+    End Class
+
+    Public NotInheritable Class MD5AuthenticationProvider
+        Inherits AuthenticationProviderBase
+        Public Sub New(phrase As OctetString)
+            MyBase.New("MD5", 12, phrase)
+        End Sub
     End Class
 
     Public NotInheritable Class SHA1AuthenticationProvider
-        Implements IAuthenticationProvider, IAuthCore
-        Private ReadOnly _core As AuthCore
+        Inherits AuthenticationProviderBase
         Public Sub New(phrase As OctetString)
-            _core = New AuthCore("SHA1", 12, phrase)
+            MyBase.New("SHA1", 12, phrase)
         End Sub
-        Friend ReadOnly Property Core As AuthCore Implements IAuthCore.Core
-            Get
-                Return _core
-            End Get
-        End Property
     End Class
 
     Public NotInheritable Class SHA256AuthenticationProvider
-        Implements IAuthenticationProvider, IAuthCore
-        Private ReadOnly _core As AuthCore
+        Inherits AuthenticationProviderBase
         Public Sub New(phrase As OctetString)
-            _core = New AuthCore("SHA256", 24, phrase)
+            MyBase.New("SHA256", 24, phrase)
         End Sub
-        Friend ReadOnly Property Core As AuthCore Implements IAuthCore.Core
-            Get
-                Return _core
-            End Get
-        End Property
     End Class
 
     Public NotInheritable Class SHA384AuthenticationProvider
-        Implements IAuthenticationProvider, IAuthCore
-        Private ReadOnly _core As AuthCore
+        Inherits AuthenticationProviderBase
         Public Sub New(phrase As OctetString)
-            _core = New AuthCore("SHA384", 32, phrase)
+            MyBase.New("SHA384", 32, phrase)
         End Sub
-        Friend ReadOnly Property Core As AuthCore Implements IAuthCore.Core
-            Get
-                Return _core
-            End Get
-        End Property
     End Class
 
     Public NotInheritable Class SHA512AuthenticationProvider
-        Implements IAuthenticationProvider, IAuthCore
-        Private ReadOnly _core As AuthCore
+        Inherits AuthenticationProviderBase
         Public Sub New(phrase As OctetString)
-            _core = New AuthCore("SHA512", 48, phrase)
+            MyBase.New("SHA512", 48, phrase)
         End Sub
-        Friend ReadOnly Property Core As AuthCore Implements IAuthCore.Core
-            Get
-                Return _core
-            End Get
-        End Property
     End Class
 
     Friend NotInheritable Class PrivCore
@@ -226,42 +210,38 @@ Namespace Lextm.SharpSnmpLib.Security
         End Function
     End Class
 
-    Public NotInheritable Class DESPrivacyProvider
+    ''' <summary>What the three privacy providers share: the key length of their cipher.</summary>
+    Public MustInherit Class PrivacyProviderBase
         Implements IPrivacyProvider, IPrivCore
         Private ReadOnly _core As PrivCore
-        Public Sub New(phrase As OctetString, auth As IAuthenticationProvider)
-            _core = New PrivCore(phrase, auth, 8)
+        Friend Sub New(phrase As OctetString, auth As IAuthenticationProvider, keyLength As Integer)
+            _core = New PrivCore(phrase, auth, keyLength)
         End Sub
         Friend ReadOnly Property Core As PrivCore Implements IPrivCore.Core
             Get
                 Return _core
             End Get
         End Property
+    End Class
+
+    Public NotInheritable Class DESPrivacyProvider
+        Inherits PrivacyProviderBase
+        Public Sub New(phrase As OctetString, auth As IAuthenticationProvider)
+            MyBase.New(phrase, auth, 8)
+        End Sub
     End Class
 
     Public NotInheritable Class AESPrivacyProvider
-        Implements IPrivacyProvider, IPrivCore
-        Private ReadOnly _core As PrivCore
+        Inherits PrivacyProviderBase
         Public Sub New(phrase As OctetString, auth As IAuthenticationProvider)
-            _core = New PrivCore(phrase, auth, 16)
+            MyBase.New(phrase, auth, 16)
         End Sub
-        Friend ReadOnly Property Core As PrivCore Implements IPrivCore.Core
-            Get
-                Return _core
-            End Get
-        End Property
     End Class
 
     Public NotInheritable Class AES256PrivacyProvider
-        Implements IPrivacyProvider, IPrivCore
-        Private ReadOnly _core As PrivCore
+        Inherits PrivacyProviderBase
         Public Sub New(phrase As OctetString, auth As IAuthenticationProvider)
-            _core = New PrivCore(phrase, auth, 32)
+            MyBase.New(phrase, auth, 32)
         End Sub
-        Friend ReadOnly Property Core As PrivCore Implements IPrivCore.Core
-            Get
-                Return _core
-            End Get
-        End Property
     End Class
 End Namespace
