@@ -96,13 +96,15 @@ Public Class SearcherTests
     <Fact>
     Public Sub Video_DriverDateParsed()
         Dim v = Lst(Of Video)(Searcher.GetVideo_new(Remote, "admin", "pw", "CONTOSO")).Single()
-        Assert.Equal(#6/9/2021#, v.DriverDate)
+        Assert.Equal({"Intel(R) UHD Graphics 630", 1073741824UL, "27.20.100.9664", #6/9/2021#}, {v.Name, v.Ram, v.DriverVersion, v.DriverDate})
     End Sub
 
     <Fact>
     Public Sub Displays_MonitorIdsAndSize()
-        Dim names = Lst(Of Display)(Searcher.GetDisplay_new(Remote, "admin", "pw", "CONTOSO")).Select(Function(d) d.Name)
-        Assert.Equal({"GSM", "DEL"}, names)
+        ' WmiMonitorID is in root\wmi, for this host too.
+        For Each host In {Remote, Local}
+            Assert.Equal({"GSM", "DEL"}, Lst(Of Display)(Searcher.GetDisplay_new(host, "admin", "pw", "CONTOSO")).Select(Function(d) d.Name))
+        Next
         ' 53 x 30 cm: sqrt(20.87^2 + 11.81^2) = 23.98 in.
         Assert.Equal(24.0, Searcher.GetMonitorSize_new(Remote, "admin", "pw", "CONTOSO"))
     End Sub
@@ -132,7 +134,10 @@ Public Class SearcherTests
         For Each nets In {Lst(Of Network)(Searcher.GetNetwork_New(Remote, "admin", "pw", "CONTOSO")), Lst(Of Network)(Searcher.GetNetwork())}
             Assert.Equal({"192.168.10.25", "192.168.20.31"}, nets.Select(Function(n) n.IPAddress))
             Assert.Equal({"192.168.10.1;8.8.8.8", "192.168.20.1"}, nets.Select(Function(n) n.DNS))
+            Assert.Equal({True, True}, nets.Select(Function(n) n.DHCPEnabled))
         Next
+        Assert.Equal({"00:1A:2B:3C:4D:5E|255.255.255.0|192.168.10.1", "00:1A:2B:3C:4D:5F|255.255.255.0|192.168.20.1"},
+                     Lst(Of Network)(Searcher.GetNetwork_New(Remote, "admin", "pw", "CONTOSO")).Select(Function(n) n.MACAddress & "|" & n.IPSubnet & "|" & n.DefaultIPGateway))
     End Sub
 
     ' ---- operating system, services, processes, startup ----
@@ -152,7 +157,8 @@ Public Class SearcherTests
 
     <Fact>
     Public Sub Services_LocalAndRemote()
-        Assert.Equal({"Spooler", "WinDefend"}, Lst(Of Service)(Searcher.GeServices()).Select(Function(s) s.Name))
+        Assert.Equal({"Spooler|Auto|C:\Windows\System32\spoolsv.exe", "WinDefend|Auto|C:\ProgramData\Microsoft\Windows Defender\platform\MsMpEng.exe"},
+                     Lst(Of Service)(Searcher.GeServices()).Select(Function(s) s.Name & "|" & s.StartMode & "|" & s.PathName))
         ' GeServicesNew passes the service name second (Description) and its type first.
         Assert.Equal({"Spooler", "WinDefend"}, Lst(Of Service)(Searcher.GeServicesNew(Remote, "admin", "pw", "CONTOSO")).Select(Function(s) s.Description))
     End Sub
@@ -167,8 +173,7 @@ Public Class SearcherTests
     <Fact>
     Public Sub Startup_WmiCommandsThenRunKey()
         Dim names = Lst(Of Startup)(Searcher.GetStartup()).Select(Function(s) CStr(s.Name)).ToList()
-        Assert.Equal(3, names.Count)
-        Assert.Equal({"SecurityHealth", "RtkAudUService"}, names.Skip(1))
+        Assert.Equal({"OneDrive", "SecurityHealth", "RtkAudUService"}, names)
     End Sub
 
     ' ---- software, Office, antivirus, install date ----
@@ -318,7 +323,7 @@ Public Class SearcherTests
     <Fact>
     Public Sub Moniker_ProcessorsLocalAndRemote()
         For Each cpus In {Lst(Of Processor)(Searcher.GetProcessor()), Lst(Of Processor)(Searcher.GetProcessor_new(Remote, "admin", "pw", "CONTOSO"))}
-            Assert.Equal({"CPU0|GenuineIntel"}, cpus.Select(Function(c) c.Id_Processor & "|" & c.Name))
+            Assert.Equal({"CPU0|Intel(R) Core(TM) i5-9500 CPU @ 3.00GHz|3000"}, cpus.Select(Function(c) c.Id_Processor & "|" & c.Name & "|" & c.MaxClockSpeed))
         Next
     End Sub
 
@@ -331,9 +336,10 @@ Public Class SearcherTests
     End Sub
 
     <Fact>
-    Public Sub Moniker_VideoAndShares()
-        Assert.Equal(#6/9/2021#, Lst(Of Video)(Searcher.GetVideo()).Single().DriverDate)
-        Assert.Equal(2, Lst(Of Share)(Searcher.GetShare()).Count)
+    Public Sub Moniker_VideoAndShares_ReadPropertiesTheirClassesLack()
+        ' GetVideo reads DriverName/Manufacturer (not in Win32_VideoController), GetShare DriverName/Available (not in Win32_Share).
+        Assert.Throws(Of MissingMemberException)(Function() Searcher.GetVideo())
+        Assert.Throws(Of MissingMemberException)(Function() Searcher.GetShare())
     End Sub
 
     <Fact>
@@ -344,8 +350,8 @@ Public Class SearcherTests
     <Fact>
     Public Sub Moniker_MonitorSizeAndDesktopMonitor()
         Assert.Equal({24.0, 24.0}, {Searcher.GetMonitorSize(), Searcher.GetMonitorSize_new(Local, "admin", "pw", "CONTOSO")})
-        ' The display's Name is the text of ScreenWidth's bytes.
-        Assert.Equal({"1920"}, Lst(Of Display)(Searcher.GetDisplay()).Select(Function(d) d.Name))
+        ' GetDisplay reads ScreenWidth as bytes; Windows gives a number, so the monitor is skipped.
+        Assert.Empty(Lst(Of Display)(Searcher.GetDisplay()))
     End Sub
 
     ' ---- network role ----

@@ -148,10 +148,22 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Display
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property Serial As Object
+        Public ReadOnly Property Orientation As Object
         Public ReadOnly Property Name As Object
+        Public ReadOnly Property DriverVersion As Object
+        Public ReadOnly Property DriverDate As Object
+        Public ReadOnly Property DatePC As Object
 
         Public Sub New(Id_Computer, Serial, Orientation, Name, DriverVersion, DriverDate, DatePC)
+            _Id_Computer = Id_Computer
+            _Serial = Serial
+            _Orientation = Orientation
             _Name = Name
+            _DriverVersion = DriverVersion
+            _DriverDate = DriverDate
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -320,14 +332,18 @@ Namespace ITAssetTool.DataType
 
     Public Class Network
         Public ReadOnly Property Name As Object
+        Public ReadOnly Property MACAddress As Object
+        Public ReadOnly Property Description As Object
         Public ReadOnly Property IPAddress As Object
         Public ReadOnly Property IPSubnet As Object
         Public ReadOnly Property DefaultIPGateway As Object
         Public ReadOnly Property DNS As Object
-        Public ReadOnly Property MACAddress As Object
+        Public ReadOnly Property DHCPEnabled As Object
 
-        Public Sub New(Name, Enabled, DHCPEnabled, IPAddress, IPSubnet, DefaultIPGateway, DNS, MACAddress)
+        Public Sub New(Name, MACAddress, Description, IPAddress, IPSubnet, DefaultIPGateway, DNS, DHCPEnabled)
             _Name = Name
+            _Description = Description
+            _DHCPEnabled = DHCPEnabled
             _IPAddress = IPAddress
             _IPSubnet = IPSubnet
             _DefaultIPGateway = DefaultIPGateway
@@ -365,32 +381,59 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Printer
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property Name As Object
+        Public ReadOnly Property Available As Object
+        Public ReadOnly Property Local As Object
         Public ReadOnly Property Status As Object
+        Public ReadOnly Property Location As Object
+        Public ReadOnly Property WorkMode As Object
+        Public ReadOnly Property State As Object
+        Public ReadOnly Property Owner As Object
+        Public ReadOnly Property Comment As Object
+        Public ReadOnly Property DatePC As Object
+
         Public Sub New(Id_Computer, Name, Available, Local, Status, Location, WorkMode, State, Owner, Comment, DatePC)
+            _Id_Computer = Id_Computer
+            _Name = Name
+            _Available = Available
+            _Local = Local
             _Status = Status
+            _Location = Location
+            _WorkMode = WorkMode
+            _State = State
+            _Owner = Owner
+            _Comment = Comment
+            _DatePC = DatePC
         End Sub
     End Class
 
     Public Class Processor
         Public ReadOnly Property Id_Processor As Object
-        Public ReadOnly Property Name As Object
-        Public ReadOnly Property Availability As Object
+        Public ReadOnly Property Manufacturer As Object
         Public ReadOnly Property Architecture As Object
+        Public ReadOnly Property NumberOfCores As Object
+        Public ReadOnly Property ProcessorId As Object
+        Public ReadOnly Property Name As Object
+        Public ReadOnly Property SocketDesignation As Object
+        Public ReadOnly Property MaxClockSpeed As Object
+
+        Public Sub New(Id_Processor, Manufacturer, Architecture, NumberOfCores, ProcessorId, Name, SocketDesignation, MaxClockSpeed, DatePC)
+            _Id_Processor = Id_Processor
+            _Manufacturer = Manufacturer
+            _Architecture = Architecture
+            _NumberOfCores = NumberOfCores
+            _ProcessorId = ProcessorId
+            _Name = Name
+            _SocketDesignation = SocketDesignation
+            _MaxClockSpeed = MaxClockSpeed
+        End Sub
+
+        ''' <summary>AddProcessor stores these too; no caller of the constructor passes them, so they stay Nothing.</summary>
+        Public ReadOnly Property Availability As Object
         Public ReadOnly Property CpuStatus As Object
         Public ReadOnly Property CurrentClockSpeed As Object
-        Public ReadOnly Property MaxClockSpeed As Object
         Public ReadOnly Property L2CacheSize As Object
-
-        Public Sub New(Id_Processor, Name, Availability, Architecture, CpuStatus, CurrentClockSpeed, MaxClockSpeed, L2CacheSize, DatePC)
-            _Id_Processor = Id_Processor
-            _Name = Name
-            _Availability = Availability
-            _Architecture = Architecture
-            _CpuStatus = CpuStatus
-            _CurrentClockSpeed = CurrentClockSpeed
-            _MaxClockSpeed = MaxClockSpeed
-            _L2CacheSize = L2CacheSize
-        End Sub
     End Class
 
     Public Class Reference
@@ -507,22 +550,35 @@ Namespace ITAssetTool.DataType
     Public Class Service
         Public ReadOnly Property Name As Object
         Public ReadOnly Property Description As Object
+        Public ReadOnly Property PathName As Object
         Public ReadOnly Property StartMode As Object
         Public ReadOnly Property Started As Object
-        Public ReadOnly Property Caption As Object
 
-        Public Sub New(Id_Computer, Name, Description, StartMode, Started, Caption, DatePC)
+        Public Sub New(Id_Computer, Name, Description, PathName, StartMode, Started, DatePC)
             _Name = Name
             _Description = Description
+            _PathName = PathName
             _StartMode = StartMode
             _Started = Started
-            _Caption = Caption
         End Sub
+
+        ''' <summary>AddServices stores it; no caller of the constructor passes it, so it stays Nothing.</summary>
+        Public ReadOnly Property Caption As Object
     End Class
 
     Public Class Share
+        Public ReadOnly Property Id As Object
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property Name As Object
+        Public ReadOnly Property Folder As Object
+        Public ReadOnly Property DatePC As Object
 
-        Public Sub New(Id_Computer, Name, Description, Folder, DatePC)
+        Public Sub New(Id, Id_Computer, Name, Folder, DatePC)
+            _Id = Id
+            _Id_Computer = Id_Computer
+            _Name = Name
+            _Folder = Folder
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -560,11 +616,33 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Startup
-        Public ReadOnly Property Name As Object
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property SettingID As Object
+        Public ReadOnly Property Description As Object
+        Public ReadOnly Property Location As Object
+        Public ReadOnly Property Caption As Object
+        Public ReadOnly Property Command As Object
+        Public ReadOnly Property User As Object
+        Public ReadOnly Property DatePC As Object
 
-        Public Sub New(Id_Computer, Name, Caption, Description, Command, Location, User, DatePC)
-            _Name = Name
+        Public Sub New(Id_Computer, SettingID, Description, Location, Caption, Command, User, DatePC)
+            _Id_Computer = Id_Computer
+            _SettingID = SettingID
+            _Description = Description
+            _Location = Location
+            _Caption = Caption
+            _Command = Command
+            _User = User
+            _DatePC = DatePC
         End Sub
+
+        ''' <summary>The entry's name: WMI's description of the command (on Windows the same text as its Name),
+        ''' or the value name of a Run key entry.</summary>
+        Public ReadOnly Property Name As Object
+            Get
+                Return Description
+            End Get
+        End Property
     End Class
 
     Public Class Syslog

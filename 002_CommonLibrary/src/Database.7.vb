@@ -34,8 +34,8 @@ Partial Public Class Database
             Do While RD.Read
 
                 Dim result As DataType.Startup = New DataType.Startup(RD(HD_Startup.ID), "", "",
-                         RD(HD_Startup.COMMAND).ToString(), RD(HD_Startup.LOCATION).ToString(),
-                         RD(HD_Startup.USER).ToString(), "", RD(HD_Startup.TIMESTAMP))
+                         RD(HD_Startup.LOCATION).ToString(), "", RD(HD_Startup.COMMAND).ToString(),
+                         RD(HD_Startup.USER).ToString(), RD(HD_Startup.TIMESTAMP))
 
                 list.Add(result)
             Loop

@@ -38,7 +38,7 @@ Partial Public Class Searcher
 
             Try
                 Dim ypName As String = CStr(mo.DriverName)
-                Dim ypAvail As String = mo.Available.ToString
+                Dim ypAvail As String = mo.Availability.ToString
                 Dim ypLocal As String = mo.Local.ToString
                 Dim ypOwner As String = CStr(mo.Location)
                 Dim ypComent As String = CStr(mo.Comment)
@@ -163,7 +163,7 @@ Partial Public Class Searcher
                 ' ToString is called on each property here, so a null DriverName, Location,
                 ' Comment or PortName throws and that printer is skipped.
                 Dim yName As String = moND.DriverName.ToString
-                Dim yAvail As String = moND.Available.ToString
+                Dim yAvail As String = moND.Availability.ToString
                 Dim yLocal As String = moND.Local.ToString
                 Dim yOwner As String = moND.Location.ToString
                 Dim yComent As String = moND.Comment.ToString

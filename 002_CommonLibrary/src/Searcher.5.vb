@@ -77,7 +77,7 @@ Partial Public Class Searcher
             ' ParseExact throws if the text does not fit the ur.ux.R() format. Nothing here
             ' catches it, so one bad item fails the whole call.
             Dim d As Date = Date.ParseExact(time(0), ur.ux.R_1(), myProvider)
-            tmp = New CommonLibrary.ITAssetTool.DataType.Video(0, CallByName(Report, ur.ux.ap(), CallType.Get), CallByName(Report, ur.ux.ax_2(), CallType.Get), CallByName(Report, ur.ux.aY(), CallType.Get), d, System.DateTime.Now)
+            tmp = New CommonLibrary.ITAssetTool.DataType.Video(0, CallByName(Report, ur.ux.ap_2(), CallType.Get), CallByName(Report, ur.ux.ax_2(), CallType.Get), CallByName(Report, ur.ux.aY(), CallType.Get), d, System.DateTime.Now)
             lista.Add(tmp)
         Next
         Return lista

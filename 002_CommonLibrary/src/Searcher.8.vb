@@ -31,7 +31,7 @@ Partial Public Class Searcher
         ' Only the credential branch names the display namespace and passes the domain, behind
         ' Search.AuthorityPrefix, as the authority; the other branch connects to the host alone.
         Dim objWMIDisplay = If(user = Search.DefaultText,
-            objWMIService.ConnectServer(Host),
+            objWMIService.ConnectServer(Host, Search.DisplayNamespace),
             objWMIService.ConnectServer(Host, Search.DisplayNamespace, user, password, Search.ConnectLocale, Search.AuthorityPrefix & dominio))
 
         Dim name, piv, serie As String

@@ -84,8 +84,11 @@ Partial Public Module ur
         Public Shared ReadOnly Property aZ As String = "Path"
         Public Shared ReadOnly Property aw As String = "SELECT * FROM Win32_VideoController"
         Public Shared ReadOnly Property aX As String = "DriverDate"
-        Public Shared ReadOnly Property ax_2 As String = "AdapterRAM"
-        Public Shared ReadOnly Property aY As String = "DriverVersion"
+        ' GetVideo_new reads RAM, driver version and name into Video's Ram, DriverVersion, Name (ap_2: the
+        ' call site's ap renamed apart, since ap is also the Name read for shares, products and the store).
+        Public Shared ReadOnly Property ap_2 As String = "AdapterRAM"
+        Public Shared ReadOnly Property ax_2 As String = "DriverVersion"
+        Public Shared ReadOnly Property aY As String = "Name"
         Public Shared ReadOnly Property aL As String = "N/A"
         Public Shared ReadOnly Property BA As String = "SELECT * FROM Win32_BIOS"
         Public Shared ReadOnly Property Ba_2 As String = "ReleaseDate"
