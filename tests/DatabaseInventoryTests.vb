@@ -187,7 +187,7 @@ Public Class DatabaseInventoryTests
         Assert.True(db.AddProcessor(id1, "CPU0", "Intel(R) Core i7", "3", "9", "OK", "2000", "4000", "256", D))
         Assert.True(db.AddProcessor(id2, "CPU0", "AMD Ryzen 5", "3", "9", "OK", "3600", "4200", "512", D))
         Dim p = db.GetProcessor("Id_Computer = " & id1).Single()
-        Assert.Equal("CPU0 Intel Core i7 9 4000", p.Id_Processor & " " & p.Name & " " & p.Architecture & " " & p.MaxClockSpeed)
+        Assert.Equal("CPU0 Intel Core i7 2000 4000 256", p.Id_Processor & " " & p.Name & " " & p.CurrentClockSpeed & " " & p.MaxClockSpeed & " " & p.L2CacheSize)
         Assert.Equal(2, db.GetProcessor().Length)
         Assert.Equal(2, db.GetCountCPU())
         Assert.Equal(1, db.GetCountCPU("Id_Computer = " & id2))
@@ -209,10 +209,10 @@ Public Class DatabaseInventoryTests
     Public Sub Services_AreFoundByGetService()
         Dim id = AddPc("PC1")
         db.AddServices(CInt(id), New List(Of Service) From {
-            New Service(id, "ssh", "OpenBSD Secure Shell", "/usr/sbin/sshd", "Auto", "True", D),
-            New Service(id, "cron", "Regular background jobs", "/usr/sbin/cron", "Manual", "False", D)}, D)
-        Assert.Equal({"ssh OpenBSD Secure Shell Auto True", "cron Regular background jobs Manual False"},
-                     db.GetService().Select(Function(s) s.Name & " " & s.Description & " " & s.StartMode & " " & s.Started))
+            New Service(id, "ssh", "OpenBSD Secure Shell", "Auto", "True", "sshd", D),
+            New Service(id, "cron", "Regular background jobs", "Auto", "False", "cron", D)}, D)
+        Assert.Equal({"ssh OpenBSD Secure Shell Auto True sshd", "cron Regular background jobs Auto False cron"},
+                     db.GetService().Select(Function(s) s.Name & " " & s.Description & " " & s.StartMode & " " & s.Started & " " & s.Caption))
         Assert.Single(db.GetService("Name = 'cron'"))
         Assert.Equal({"cron", "ssh"}, db.GetServiceDetection().Select(Function(s) CStr(s.Name)).OrderBy(Function(s) s))
         Assert.Equal({CStr(D)}, CType(db.GetDateService("PC1"), List(Of String)))

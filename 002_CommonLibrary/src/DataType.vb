@@ -332,18 +332,14 @@ Namespace ITAssetTool.DataType
 
     Public Class Network
         Public ReadOnly Property Name As Object
-        Public ReadOnly Property MACAddress As Object
-        Public ReadOnly Property Description As Object
         Public ReadOnly Property IPAddress As Object
         Public ReadOnly Property IPSubnet As Object
         Public ReadOnly Property DefaultIPGateway As Object
         Public ReadOnly Property DNS As Object
-        Public ReadOnly Property DHCPEnabled As Object
+        Public ReadOnly Property MACAddress As Object
 
-        Public Sub New(Name, MACAddress, Description, IPAddress, IPSubnet, DefaultIPGateway, DNS, DHCPEnabled)
+        Public Sub New(Name, Enabled, DHCPEnabled, IPAddress, IPSubnet, DefaultIPGateway, DNS, MACAddress)
             _Name = Name
-            _Description = Description
-            _DHCPEnabled = DHCPEnabled
             _IPAddress = IPAddress
             _IPSubnet = IPSubnet
             _DefaultIPGateway = DefaultIPGateway
@@ -410,30 +406,24 @@ Namespace ITAssetTool.DataType
 
     Public Class Processor
         Public ReadOnly Property Id_Processor As Object
-        Public ReadOnly Property Manufacturer As Object
-        Public ReadOnly Property Architecture As Object
-        Public ReadOnly Property NumberOfCores As Object
-        Public ReadOnly Property ProcessorId As Object
         Public ReadOnly Property Name As Object
-        Public ReadOnly Property SocketDesignation As Object
-        Public ReadOnly Property MaxClockSpeed As Object
-
-        Public Sub New(Id_Processor, Manufacturer, Architecture, NumberOfCores, ProcessorId, Name, SocketDesignation, MaxClockSpeed, DatePC)
-            _Id_Processor = Id_Processor
-            _Manufacturer = Manufacturer
-            _Architecture = Architecture
-            _NumberOfCores = NumberOfCores
-            _ProcessorId = ProcessorId
-            _Name = Name
-            _SocketDesignation = SocketDesignation
-            _MaxClockSpeed = MaxClockSpeed
-        End Sub
-
-        ''' <summary>AddProcessor stores these too; no caller of the constructor passes them, so they stay Nothing.</summary>
         Public ReadOnly Property Availability As Object
+        Public ReadOnly Property Architecture As Object
         Public ReadOnly Property CpuStatus As Object
         Public ReadOnly Property CurrentClockSpeed As Object
+        Public ReadOnly Property MaxClockSpeed As Object
         Public ReadOnly Property L2CacheSize As Object
+
+        Public Sub New(Id_Processor, Name, Availability, Architecture, CpuStatus, CurrentClockSpeed, MaxClockSpeed, L2CacheSize, DatePC)
+            _Id_Processor = Id_Processor
+            _Name = Name
+            _Availability = Availability
+            _Architecture = Architecture
+            _CpuStatus = CpuStatus
+            _CurrentClockSpeed = CurrentClockSpeed
+            _MaxClockSpeed = MaxClockSpeed
+            _L2CacheSize = L2CacheSize
+        End Sub
     End Class
 
     Public Class Reference
@@ -550,20 +540,17 @@ Namespace ITAssetTool.DataType
     Public Class Service
         Public ReadOnly Property Name As Object
         Public ReadOnly Property Description As Object
-        Public ReadOnly Property PathName As Object
         Public ReadOnly Property StartMode As Object
         Public ReadOnly Property Started As Object
+        Public ReadOnly Property Caption As Object
 
-        Public Sub New(Id_Computer, Name, Description, PathName, StartMode, Started, DatePC)
+        Public Sub New(Id_Computer, Name, Description, StartMode, Started, Caption, DatePC)
             _Name = Name
             _Description = Description
-            _PathName = PathName
             _StartMode = StartMode
             _Started = Started
+            _Caption = Caption
         End Sub
-
-        ''' <summary>AddServices stores it; no caller of the constructor passes it, so it stays Nothing.</summary>
-        Public ReadOnly Property Caption As Object
     End Class
 
     Public Class Share

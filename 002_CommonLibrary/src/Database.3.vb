@@ -220,7 +220,7 @@ Partial Public Class Database
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             Try
                 While reader.Read()
-                    processor = New ITAssetTool.DataType.Processor(Trim(reader.Item("DeviceID")), "", Trim(reader.Item("Architecture")), "", "", Trim(reader.Item("Name")), "", Trim(reader.Item("MaxClockSpeed")), Trim(reader.Item("DatePc")))
+                    processor = New ITAssetTool.DataType.Processor(Trim(reader.Item("DeviceID")), Trim(reader.Item("Name")), Trim(reader.Item("Availability")), Trim(reader.Item("Architecture")), Trim(reader.Item("CpuStatus")), Trim(reader.Item("CurrentClockSpeed")), Trim(reader.Item("MaxClockSpeed")), Trim(reader.Item("L2CacheSize")), Trim(reader.Item("DatePc")))
                     list.Add(processor)
                 End While
             Catch ex As Exception

@@ -127,7 +127,7 @@ Partial Public Class Database
         Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
             Try
                 While dr.Read
-                    network = New ITAssetTool.DataType.Network(dr(qcg("O\a%aO\iO")), dr(qcg("N\A\NQ\N)")), "", dr(qcg("NNIPK")), dr(qcg("N\AN\S")), dr(qcg("N\A\NK")), dr(qcg("s\N[N\SKNa\")), dr(qcg("[\o\\T`\[N")))
+                    network = New ITAssetTool.DataType.Network(dr(qcg("O\a%aO\iO")), dr(qcg("[`bL[\o\\")), dr(qcg("[\o\\T`\[N")), dr(qcg("NNIPK")), dr(qcg("N\AN\S")), dr(qcg("N\A\NK")), dr(qcg("s\N[N\SKNa\")), dr(qcg("N\A\NQ\N)")))
                     arr.Add(network)
                 End While
             Catch ex As Exception

@@ -260,7 +260,7 @@ Partial Public Class Database
         Using reader As DbDataReader = QueryReaderStart(strSQL, Nothing)
             Try
                 While reader.Read
-                    Dim service As Service = New Service(reader.Item(ur.COL_ID_COMPUTER).ToString, reader.Item(ur.COL_SERVICE_NAME), reader.Item(ur.COL_NAME).ToString, "", reader.Item(ur.KEY_START_MODE).ToString, reader.Item(ur.KEY_state).ToString, reader.Item(ur.COL_DATEPC))
+                    Dim service As Service = New Service(reader.Item(ur.COL_ID_COMPUTER).ToString, reader.Item(ur.COL_SERVICE_NAME), reader.Item(ur.COL_NAME).ToString, reader.Item(ur.KEY_START_MODE).ToString, reader.Item(ur.KEY_state).ToString, reader.Item(ur.KEY_stateId).ToString, reader.Item(ur.COL_DATEPC))
                     list.Add(service)
                 End While
             Catch ex As Exception
