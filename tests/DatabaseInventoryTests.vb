@@ -199,6 +199,7 @@ Public Class DatabaseInventoryTests
         Assert.True(db.AddStartup(id1, "agent", "Agent", "agent", "a.exe", "HKLM\Run", "bob", D))
         Assert.True(db.AddStartup(id2, "tray", "Tray", "tray", "b.exe", "HKCU\Run", "eve", D + 1))
         Assert.Equal(2, db.GetStartup().Length)
+        Assert.Equal({"a.exe|HKLM\Run|bob", "b.exe|HKCU\Run|eve"}, db.GetStartup().Select(Function(s) s.Command & "|" & s.Location & "|" & s.User))
         Assert.Single(db.GetStartup("Command = 'b.exe' AND User = 'eve'"))
         Assert.Equal({"PC1", "PC2"}, CType(db.GetComputerStartup(), List(Of String)))
         Assert.Equal({CStr(D + 1)}, CType(db.GetDateStartup("PC2"), List(Of String)))

@@ -96,13 +96,15 @@ Public Class SearcherTests
     <Fact>
     Public Sub Video_DriverDateParsed()
         Dim v = Lst(Of Video)(Searcher.GetVideo_new(Remote, "admin", "pw", "CONTOSO")).Single()
-        Assert.Equal(#6/9/2021#, v.DriverDate)
+        Assert.Equal({"Intel(R) UHD Graphics 630", 1073741824UL, "27.20.100.9664", #6/9/2021#}, {v.Name, v.Ram, v.DriverVersion, v.DriverDate})
     End Sub
 
     <Fact>
     Public Sub Displays_MonitorIdsAndSize()
-        Dim names = Lst(Of Display)(Searcher.GetDisplay_new(Remote, "admin", "pw", "CONTOSO")).Select(Function(d) d.Name)
-        Assert.Equal({"GSM", "DEL"}, names)
+        ' WmiMonitorID is in root\wmi, for this host too.
+        For Each host In {Remote, Local}
+            Assert.Equal({"GSM", "DEL"}, Lst(Of Display)(Searcher.GetDisplay_new(host, "admin", "pw", "CONTOSO")).Select(Function(d) d.Name))
+        Next
         ' 53 x 30 cm: sqrt(20.87^2 + 11.81^2) = 23.98 in.
         Assert.Equal(24.0, Searcher.GetMonitorSize_new(Remote, "admin", "pw", "CONTOSO"))
     End Sub
@@ -167,8 +169,7 @@ Public Class SearcherTests
     <Fact>
     Public Sub Startup_WmiCommandsThenRunKey()
         Dim names = Lst(Of Startup)(Searcher.GetStartup()).Select(Function(s) CStr(s.Name)).ToList()
-        Assert.Equal(3, names.Count)
-        Assert.Equal({"SecurityHealth", "RtkAudUService"}, names.Skip(1))
+        Assert.Equal({"OneDrive", "SecurityHealth", "RtkAudUService"}, names)
     End Sub
 
     ' ---- software, Office, antivirus, install date ----
@@ -331,9 +332,10 @@ Public Class SearcherTests
     End Sub
 
     <Fact>
-    Public Sub Moniker_VideoAndShares()
-        Assert.Equal(#6/9/2021#, Lst(Of Video)(Searcher.GetVideo()).Single().DriverDate)
-        Assert.Equal(2, Lst(Of Share)(Searcher.GetShare()).Count)
+    Public Sub Moniker_VideoAndShares_ReadPropertiesTheirClassesLack()
+        ' GetVideo reads DriverName/Manufacturer (not in Win32_VideoController), GetShare DriverName/Available (not in Win32_Share).
+        Assert.Throws(Of MissingMemberException)(Function() Searcher.GetVideo())
+        Assert.Throws(Of MissingMemberException)(Function() Searcher.GetShare())
     End Sub
 
     <Fact>
@@ -344,8 +346,8 @@ Public Class SearcherTests
     <Fact>
     Public Sub Moniker_MonitorSizeAndDesktopMonitor()
         Assert.Equal({24.0, 24.0}, {Searcher.GetMonitorSize(), Searcher.GetMonitorSize_new(Local, "admin", "pw", "CONTOSO")})
-        ' The display's Name is the text of ScreenWidth's bytes.
-        Assert.Equal({"1920"}, Lst(Of Display)(Searcher.GetDisplay()).Select(Function(d) d.Name))
+        ' GetDisplay reads ScreenWidth as bytes; Windows gives a number, so the monitor is skipped.
+        Assert.Empty(Lst(Of Display)(Searcher.GetDisplay()))
     End Sub
 
     ' ---- network role ----

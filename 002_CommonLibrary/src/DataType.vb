@@ -148,10 +148,22 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Display
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property Serial As Object
+        Public ReadOnly Property Orientation As Object
         Public ReadOnly Property Name As Object
+        Public ReadOnly Property DriverVersion As Object
+        Public ReadOnly Property DriverDate As Object
+        Public ReadOnly Property DatePC As Object
 
         Public Sub New(Id_Computer, Serial, Orientation, Name, DriverVersion, DriverDate, DatePC)
+            _Id_Computer = Id_Computer
+            _Serial = Serial
+            _Orientation = Orientation
             _Name = Name
+            _DriverVersion = DriverVersion
+            _DriverDate = DriverDate
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -365,9 +377,30 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Printer
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property Name As Object
+        Public ReadOnly Property Available As Object
+        Public ReadOnly Property Local As Object
         Public ReadOnly Property Status As Object
+        Public ReadOnly Property Location As Object
+        Public ReadOnly Property WorkMode As Object
+        Public ReadOnly Property State As Object
+        Public ReadOnly Property Owner As Object
+        Public ReadOnly Property Comment As Object
+        Public ReadOnly Property DatePC As Object
+
         Public Sub New(Id_Computer, Name, Available, Local, Status, Location, WorkMode, State, Owner, Comment, DatePC)
+            _Id_Computer = Id_Computer
+            _Name = Name
+            _Available = Available
+            _Local = Local
             _Status = Status
+            _Location = Location
+            _WorkMode = WorkMode
+            _State = State
+            _Owner = Owner
+            _Comment = Comment
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -521,8 +554,18 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Share
+        Public ReadOnly Property Id As Object
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property Name As Object
+        Public ReadOnly Property Folder As Object
+        Public ReadOnly Property DatePC As Object
 
-        Public Sub New(Id_Computer, Name, Description, Folder, DatePC)
+        Public Sub New(Id, Id_Computer, Name, Folder, DatePC)
+            _Id = Id
+            _Id_Computer = Id_Computer
+            _Name = Name
+            _Folder = Folder
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -560,11 +603,33 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Startup
-        Public ReadOnly Property Name As Object
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property SettingID As Object
+        Public ReadOnly Property Description As Object
+        Public ReadOnly Property Location As Object
+        Public ReadOnly Property Caption As Object
+        Public ReadOnly Property Command As Object
+        Public ReadOnly Property User As Object
+        Public ReadOnly Property DatePC As Object
 
-        Public Sub New(Id_Computer, Name, Caption, Description, Command, Location, User, DatePC)
-            _Name = Name
+        Public Sub New(Id_Computer, SettingID, Description, Location, Caption, Command, User, DatePC)
+            _Id_Computer = Id_Computer
+            _SettingID = SettingID
+            _Description = Description
+            _Location = Location
+            _Caption = Caption
+            _Command = Command
+            _User = User
+            _DatePC = DatePC
         End Sub
+
+        ''' <summary>The entry's name: WMI's description of the command (on Windows the same text as its Name),
+        ''' or the value name of a Run key entry.</summary>
+        Public ReadOnly Property Name As Object
+            Get
+                Return Description
+            End Get
+        End Property
     End Class
 
     Public Class Syslog
