@@ -1,8 +1,26 @@
 Namespace ITAssetTool.DataType
 
     Public Class Alert
+        Public ReadOnly Property AlertId As Object
+        Public ReadOnly Property ServiceName As Object
+        Public ReadOnly Property ElementName As Object
+        Public ReadOnly Property Severity As Object
+        Public ReadOnly Property ModuleAlert As Object
+        Public ReadOnly Property Caption As Object
+        Public ReadOnly Property Timestamp As Object
+        Public ReadOnly Property Message As Object
+        Public ReadOnly Property Historique As Object
 
         Public Sub New(AlertId, ServiceName, ElementName, Severity, ModuleAlert, Caption, Timestamp, Message, Historique)
+            _AlertId = AlertId
+            _ServiceName = ServiceName
+            _ElementName = ElementName
+            _Severity = Severity
+            _ModuleAlert = ModuleAlert
+            _Caption = Caption
+            _Timestamp = Timestamp
+            _Message = Message
+            _Historique = Historique
         End Sub
     End Class
 
@@ -185,10 +203,18 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Exclusion
+        Public ReadOnly Property Id As Object
         Public ReadOnly Property Filter As Object
+        Public ReadOnly Property Status As Object
+        Public ReadOnly Property Enviroment As Object
+        Public ReadOnly Property Custom As Object
 
         Public Sub New(Id, Filter, Status, Enviroment, Custom)
+            _Id = Id
             _Filter = Filter
+            _Status = Status
+            _Enviroment = Enviroment
+            _Custom = Custom
         End Sub
     End Class
 
@@ -337,14 +363,37 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Note
+        Public ReadOnly Property Id_Computer As Object
+        Public ReadOnly Property DBTable As Object
+        Public ReadOnly Property Type As Object
+        Public ReadOnly Property Message As Object
+        Public ReadOnly Property Id As Object
+        Public ReadOnly Property [Date] As Object
+        Public ReadOnly Property DatePC As Object
 
-        Public Sub New(Id, Id_Computer, Type, Message, DBTable, UserName, DatePC)
+        ''' <summary>In the order GetNote passes the Note columns.</summary>
+        Public Sub New(Id_Computer, DBTable, Type, Message, Id, [Date], DatePC)
+            _Id_Computer = Id_Computer
+            _DBTable = DBTable
+            _Type = Type
+            _Message = Message
+            _Id = Id
+            _Date = [Date]
+            _DatePC = DatePC
         End Sub
     End Class
 
     Public Class OID
+        Public ReadOnly Property IP As Object
+        Public ReadOnly Property OID As Object
+        Public ReadOnly Property Value As Object
+        Public ReadOnly Property DatePC As Object
 
         Public Sub New(IP, OID, Value, DatePC)
+            _IP = IP
+            _OID = OID
+            _Value = Value
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -420,9 +469,18 @@ Namespace ITAssetTool.DataType
 
     Public Class ReportProcess
         Public ReadOnly Property NameProcess As Object
+        Public ReadOnly Property Memory As Object
+        Public ReadOnly Property DatePC As Object
+        Public ReadOnly Property Computers As Object
+        Public ReadOnly Property Approved As Object
 
-        Public Sub New(NameProcess, Memory, DatePC, Description, Approved)
+        ''' <summary>GetNewProcess passes the names of the computers that ran the process fourth.</summary>
+        Public Sub New(NameProcess, Memory, DatePC, Computers, Approved)
             _NameProcess = NameProcess
+            _Memory = Memory
+            _DatePC = DatePC
+            _Computers = Computers
+            _Approved = Approved
         End Sub
     End Class
 
@@ -491,16 +549,57 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class SCHEDULE
+        Public ReadOnly Property Id As Object
+        Public ReadOnly Property Destination As Object
+        Public ReadOnly Property Type As Object
+        Public ReadOnly Property Frequency As Object
+        Public ReadOnly Property Day As Object
+        Public ReadOnly Property Hour As Object
+        Public ReadOnly Property Minute As Object
         Public ReadOnly Property filter As Object
+        Public ReadOnly Property Scon As Object
 
-        Public Sub New(Id, Name, Report, Recipient, Frequency, Hour, LastRun, filter, Scon)
+        ''' <summary>In the order Getschedule passes the Schedule columns (those Setschedule writes).</summary>
+        Public Sub New(Id, Destination, Type, Frequency, Day, Hour, Minute, filter, Scon)
+            _Id = Id
+            _Destination = Destination
+            _Type = Type
+            _Frequency = Frequency
+            _Day = Day
+            _Hour = Hour
+            _Minute = Minute
             _filter = filter
+            _Scon = Scon
         End Sub
     End Class
 
     Public Class SNMP
+        Public ReadOnly Property Id_device As Object
+        Public ReadOnly Property Name As Object
+        Public ReadOnly Property OID As Object
+        Public ReadOnly Property OIDDescription As Object
+        Public ReadOnly Property Description As Object
+        Public ReadOnly Property UpTime As Object
+        Public ReadOnly Property Contact As Object
+        Public ReadOnly Property Location As Object
+        Public ReadOnly Property Type As Object
+        Public ReadOnly Property Ico As Object
+        Public ReadOnly Property IP As Object
+        Public ReadOnly Property DatePC As Object
 
         Public Sub New(Id_device, Name, OID, OIDDescription, Description, UpTime, Contact, Location, Type, Ico, IP, DatePC)
+            _Id_device = Id_device
+            _Name = Name
+            _OID = OID
+            _OIDDescription = OIDDescription
+            _Description = Description
+            _UpTime = UpTime
+            _Contact = Contact
+            _Location = Location
+            _Type = Type
+            _Ico = Ico
+            _IP = IP
+            _DatePC = DatePC
         End Sub
     End Class
 
@@ -568,14 +667,42 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class Syslog
+        Public ReadOnly Property Host As Object
+        Public ReadOnly Property Severity As Object
+        Public ReadOnly Property Facility As Object
+        Public ReadOnly Property Message As Object
+        Public ReadOnly Property Identifier As Object
+        Public ReadOnly Property DatePC As Object
 
         Public Sub New(Host, Severity, Facility, Message, Identifier, DatePC)
+            _Host = Host
+            _Severity = Severity
+            _Facility = Facility
+            _Message = Message
+            _Identifier = Identifier
+            _DatePC = DatePC
         End Sub
     End Class
 
     Public Class SyslogConfig
+        Public ReadOnly Property Id As Object
+        Public ReadOnly Property RegEx As Object
+        Public ReadOnly Property DefaultSeverity As Object
+        Public ReadOnly Property Status As Object
+        Public ReadOnly Property ColumnHeaders As Object
+        Public ReadOnly Property Timestamp As Object
+        Public ReadOnly Property Infos As Object
+        Public ReadOnly Property MatchGroup As Object
 
         Public Sub New(Id, RegEx, DefaultSeverity, Status, ColumnHeaders, Timestamp, Infos, MatchGroup)
+            _Id = Id
+            _RegEx = RegEx
+            _DefaultSeverity = DefaultSeverity
+            _Status = Status
+            _ColumnHeaders = ColumnHeaders
+            _Timestamp = Timestamp
+            _Infos = Infos
+            _MatchGroup = MatchGroup
         End Sub
     End Class
 
