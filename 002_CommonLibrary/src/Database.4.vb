@@ -431,7 +431,7 @@ Partial Public Class Database
     End Function
 
     Public Function GetLastId(ByVal TABLE As String)
-        Dim query_string As String = qcg("I\KQNSqQ]_")
+        Dim query_string As String = qcg("I\KQNSqQ]_") & TABLE
         Dim num As Long = 0
         Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
             While dr.Read

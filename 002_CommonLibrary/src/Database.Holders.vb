@@ -96,10 +96,10 @@ Partial Public Class Database
                 Return "DriverDate"
             Case "I\M"
                 Return "Date_Insert"
-            ' GetComputerIP, GetIPFromIDCOmputer, GetHostnameFromIP
+            ' GetComputerIP, GetIPFromIDCOmputer, GetHostnameFromIP; GetHostnameFromIP reads the computer's name as Host
             Case "s\N\P\D\A\P"
-                Return "SELECT * FROM (SELECT n.Id_Computer AS Id_Computer, c.ComputerName AS ComputerName, n.IPAddress AS IPAddress" &
-                       " FROM Network n INNER JOIN Computer c ON c.Id = n.Id_Computer) AS t"
+                Return "SELECT * FROM (SELECT n.Id_Computer AS Id_Computer, c.ComputerName AS ComputerName, n.IPAddress AS IPAddress," &
+                       " c.ComputerName AS Host FROM Network n INNER JOIN Computer c ON c.Id = n.Id_Computer) AS t"
             Case "U\Q\A\L"
                 Return ""
             Case "Q\P"
@@ -107,10 +107,10 @@ Partial Public Class Database
             Case "IP``"
                 Return "IPAddress"
             Case "NNIPK"
-                Return "IPAddress"
-            ' GetNetwork
+                Return "Host"
+            ' GetNetwork: Network's address is read under the name GetHostnameFromIP reads (Host)
             Case "s\Ld\^``\S"
-                Return "SELECT * FROM Network"
+                Return "SELECT *, IPAddress AS Host FROM Network"
             Case "[`bL[\o\\"
                 Return "Enabled"
             Case "[\o\\T`\[N"
@@ -216,7 +216,7 @@ Partial Public Class Database
             Case "I\NuqK(ON)"
                 Return "MaxValue"
             Case "I\KQNSqQ]_"
-                Return "SELECT last_insert_rowid() AS Id"
+                Return "SELECT MAX(rowid) AS Id FROM "
             Case "N"
                 Return "Id"
             ' GetAntivirusList
