@@ -173,6 +173,7 @@ Partial Public Class Database
                 {Language.Agent.NAME, Language.ITassetTool},
                 {Language.AgentVersion.NAME, Language.ProductVersion},
                 {Language.date_insert.NAME, DatePC},
+                {Language.Domain.Name, Trim(computer.Domain)},
                 {Language.uptime.Name, UpTime.ToString}
             })
             Return_ = Me.Query(Language.sql_inventorycomputer_insert, param.ToArray)

@@ -245,8 +245,9 @@ Partial Public Class Database
 			where.Add(RowsNameTable.Software.VersioneSoftware, VersionSoftware)
 			where.Add(RowsNameTable.Software.Vendor, Vendor)
 		Else
-			ColumnFilter = "Name = @NomeSoftware AND Vendor = @Vendor"
+			ColumnFilter = PrimaryCow.Software
 			where.Add(RowsNameTable.Software.NomeSoftware, NameSoftware)
+			where.Add(RowsNameTable.Software.VersioneSoftware, VersionSoftware)
 			where.Add(RowsNameTable.Software.Vendor, Vendor)
 		End If
 
