@@ -54,6 +54,9 @@ Public Class DatabaseInventoryTests
         db.AddComputer(Pc("PC1-RENAMED", "S1"), New List(Of Antivirus), D + 60, Nothing) ' same serial: the row is updated
         all = db.GetComputer(Nothing, True)
         Assert.Equal({"PC1-RENAMED", "PC2"}, all.Select(Function(c) CStr(c.ComputerName)))
+        ' what AddComputer wrote (updated row, inserted row): domain, enable, firewall, BIOS version, resolution, BIOS date and maker
+        Assert.All(all, Sub(c) Assert.Equal("CORP|1|On|1.2|1920x1080|2020-01-01|Dell Inc.",
+                                            String.Join("|", c.Domain, c.Enable, c.WinFirewall, c.BIOSVersion, c.Resolution, c.BIOSDate, c.BIOSManufacturer)))
         Assert.Equal(1, Count("Computer", "SerialNumber = 'S1' AND DatePc = " & (D + 60)))
     End Sub
 
@@ -154,6 +157,7 @@ Public Class DatabaseInventoryTests
         Assert.Equal("10.0.0.2 255.0.0.0 10.0.0.254 10.0.0.53 aa:bb:cc:00:00:02", n.IPAddress & " " & n.IPSubnet & " " & n.DefaultIPGateway & " " & n.DNS & " " & n.MACAddress)
         Assert.Equal(2, db.GetNetwork().Length)
         Assert.Equal("PC2", db.GetComputerIP("IPAddress = '10.0.0.2'"))
+        Assert.Equal("PC2", db.GetHostnameFromIP("IPAddress = '10.0.0.2'"))
         Assert.Equal("", db.GetComputerIP("IPAddress = '10.9.9.9'"))
         Assert.Equal("10.0.0.1", db.GetIPFromIDCOmputer("Id_Computer = " & id1))
     End Sub
@@ -270,12 +274,13 @@ Public Class DatabaseInventoryTests
         Assert.True(db.AddSMNP("1.3.6.1.4.1.9.1.1", "core-sw", "1.3.6.1.2.1.1", "ciscoSystems", "SWITCH", "100", "noc", "rack 1", "SW", "switch.png", "10.0.0.5"))
         Assert.True(db.AddSMNP("1.3.6.1.4.1.11.2.3", "printer", "1.3.6.1.2.1.1", "HP", "PRINTER", "50", "it", "floor 1", "PR", "printer.png", "10.0.0.6"))
         Assert.True(db.AddSMNP("1.3.6.1.4.1.9.1.1", "core-sw-b", "1.3.6.1.2.1.1", "ciscoSystems", "SWITCH", "200", "noc", "rack 2", "SW", "switch.png", "10.0.0.5"))
-        Assert.Equal(2, db.GetSMNP().Length)
-        Assert.Single(db.GetSMNP("IP = '10.0.0.5' AND Name = 'core-sw-b' AND Location = 'rack 2'"))
-        Assert.True(db.AddOID("10.0.0.5", "1.3.6.1.2.1.1.5.0", "core-sw", Now))
-        Assert.True(db.AddOID("10.0.0.5", "1.3.6.1.2.1.1.3.0", "12345", Now))
-        Assert.Equal(2, db.GetOID("IP = '10.0.0.5'").Length)
-        Assert.Single(db.GetOID("OID = '1.3.6.1.2.1.1.3.0' AND Value = '12345'"))
+        Assert.Equal({"1.3.6.1.4.1.9.1.1|core-sw-b|1.3.6.1.2.1.1|ciscoSystems|SWITCH|200|noc|rack 2|SW|switch.png|10.0.0.5",
+                      "1.3.6.1.4.1.11.2.3|printer|1.3.6.1.2.1.1|HP|PRINTER|50|it|floor 1|PR|printer.png|10.0.0.6"},
+                     db.GetSMNP().Select(Function(x) String.Join("|", x.Id_device, x.Name, x.OID, x.OIDDescription, x.Description, x.UpTime, x.Contact, x.Location, x.Type, x.Ico, x.IP)))
+        Assert.True(db.AddOID("10.0.0.5", "1.3.6.1.2.1.1.5.0", "core-sw", New DateTime(2024, 1, 2)))
+        Assert.True(db.AddOID("10.0.0.5", "1.3.6.1.2.1.1.3.0", "12345", New DateTime(2024, 1, 3)))
+        Assert.Equal({"10.0.0.5|1.3.6.1.2.1.1.5.0|core-sw|1704153600", "10.0.0.5|1.3.6.1.2.1.1.3.0|12345|1704240000"},
+                     db.GetOID("IP = '10.0.0.5'").Select(Function(x) String.Join("|", x.IP, x.OID, x.Value, x.DatePC)))
     End Sub
 
     <Fact>
@@ -283,8 +288,10 @@ Public Class DatabaseInventoryTests
         Assert.True(db.AddAlert("SMNP", "cpu", "q1", "noc@example.org", "", "1", "5", "10", "1"))
         Assert.True(db.AddAlert("SMNP", "disk", "q2", "noc@example.org", "", "1", "5", "10", "1"))
         Assert.True(db.UpdateAlert("SMNP", "cpu", "q1b", "", "0", "6", "11", "0", "q1"))
-        Assert.Equal(2, db.GetAlert().Count)
         Assert.Single(db.GetAlert("Name = 'cpu' AND Query = 'q1b' AND Enabled = '0' AND Reset = '11'"))
+        ' Alert(Id, ObjectTM, Name, Recurrence, Concatenation, Email, Date, Query, Recover)
+        Assert.Equal({"1|SMNP|cpu|6||noc@example.org|0|q1b|0", "2|SMNP|disk|5||noc@example.org|0|q2|1"},
+                     db.GetAlert().Select(Function(a) String.Join("|", a.AlertId, a.ServiceName, a.ElementName, a.Severity, a.ModuleAlert, a.Caption, a.Timestamp, a.Message, a.Historique)))
     End Sub
 
     <Fact>
@@ -301,7 +308,8 @@ Public Class DatabaseInventoryTests
     Public Sub Syslog_AddSyslogBuildsTheInsert_GetSyslogFiltersAndLimits()
         Dim sql = db.AddSyslog("host1", "kern", "3", "sshd", "it's down", D) & db.AddSyslog("host2", "user", "4", "cron", "ok", D + 1)
         db.AddSyslogFile(sql)
-        Assert.Equal(2, db.GetSyslog().Count)
+        Assert.Equal({"host2|4|user|ok|cron|" & (D + 1), "host1|3|kern|it's down|sshd|" & D},
+                     db.GetSyslog().Select(Function(x) String.Join("|", x.Host, x.Severity, x.Facility, x.Message, x.Identifier, x.DatePC)))
         Assert.Single(db.GetSyslog("Host = 'host1' AND Message = 'it''s down' AND Severity = '3'"))
         Assert.Single(db.GetSyslog(Nothing, "1"))
         Assert.Equal({"host1", "host2"}, db.GetSyslogHost())
@@ -316,6 +324,9 @@ Public Class DatabaseInventoryTests
         Assert.Single(db.GetSyslogConfig("Description = 'ssh' AND Enabled = '0' AND RegEx = '^sshd\[' AND Template = '0'"))
         db.UpdateSyslogConfigColum("g9", "c3")
         Assert.Single(db.GetSyslogConfig("IdGroup = 'g9'"))
+        ' SyslogConfig(Id, RegEx, DefaultSeverity, Enabled, Columns, Date, Description, IdGroup): Add stores no severity or date
+        Assert.Equal({"3|^kernel||1|c3|0|kern|g9", "2|^cron||1|c2|0|cron|g2", "1|^sshd\[||0|c1|0|ssh|g1"},
+                     db.GetSyslogConfig().Select(Function(x) String.Join("|", x.Id, x.RegEx, x.DefaultSeverity, x.Status, x.ColumnHeaders, x.Timestamp, x.Infos, x.MatchGroup)))
         db.RemoveSyslogConfigTempalte()
         Assert.Equal(2, db.GetSyslogConfig().Count)
         db.RemoveSyslogConfig_DescGroup("ssh", "g1")

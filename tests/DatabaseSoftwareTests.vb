@@ -90,12 +90,16 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
-    Public Sub Scan_WithoutAdvanceLinksNewestCatalogEntryOfNameAndVendor()
+    Public Sub Scan_WithoutAdvanceLinksTheCatalogEntryOfItsOwnVersion()
         Scan(1, D1, True, Sw("Firefox", "1.0"))
         Scan(1, D2, True, Sw("Firefox", "2.0"))
         Scan(2, D1, False, Sw("Firefox", "1.0"))
-        Scan(2, D2, True, Sw("Firefox", "1.0"))
-        Assert.Equal({"2|2|1700000000", "2|1|1700086400"}, Exec("SELECT Id_Computer, Id_Software, Date FROM SoftwarePc WHERE Id_Computer = 2 ORDER BY Id"))
+        Scan(2, D2, False, Sw("Firefox", "1.0"))                      ' second day: still version 1.0, not computer 1's 2.0
+        Assert.Equal({"2|1|1700000000", "2|1|1700086400"}, Exec("SELECT Id_Computer, Id_Software, Date FROM SoftwarePc WHERE Id_Computer = 2 ORDER BY Id"))
+        ' the names kept per computer carry the same catalog id
+        Assert.True(db.GetSoftwareInstalled(1, 2))
+        Assert.False(db.GetSoftwareInstalled(2, 2))
+        Assert.False(db.GetSoftwareInstalled(1, 1))
     End Sub
 
     <Fact>
@@ -260,16 +264,19 @@ Public Class DatabaseSoftwareTests
     <Fact>
     Public Sub ProcessApproval_NewProcessesAndComputers()
         Dim now = ManagementDate.DateTimeToEpoch(Date.Now)
-        Dim procs As New List(Of IATProcess) From {New IATProcess(1, "bash", 100, now), New IATProcess(1, "sshd", 200, now)}
+        Dim procs As New List(Of IATProcess) From {New IATProcess(1, "NetworkManager", 100, now), New IATProcess(1, "sshd", 200, now)}
         db.AddSoftwareAndProcessIfNotExists(now, 1, New List(Of Software), procs)
         db.AddSoftwareAndProcessIfNotExists(now, 2, New List(Of Software), procs.Take(1).ToList())
 
-        Assert.False(db.IsNewProcess("bash"))
+        ' stored lower-cased; the process seen first on computer 1 is not approved again for computer 2
+        Assert.Equal({"1|networkmanager|0", "1|sshd|0", "1|networkmanager|1", "1|sshd|1", "2|networkmanager|0"}, Exec("SELECT Id_Computer, Name, Approved FROM Process ORDER BY Id"))
+        Assert.False(db.IsNewProcess("NetworkManager"))
         Assert.True(db.IsNewProcess("zsh"))
-        Assert.Equal({"bash", "sshd"}, db.GetNewProcess(New Database.GetNewProcessOptions With {.Approved = False}).Select(Function(p) p.NameProcess.ToString()))
+        Assert.Equal({"networkmanager|100|PC1,PC2|False", "sshd|200|PC1|False"},
+                     db.GetNewProcess(New Database.GetNewProcessOptions With {.Approved = False}).Select(Function(p) String.Join("|", p.NameProcess, p.Memory, p.Computers, p.Approved)))
         Assert.Equal(2, db.GetNewProcess(New Database.GetNewProcessOptions With {.Approved = True, .ProcessDate = Date.Now.Date}).Count)
         Assert.Empty(db.GetNewProcess(New Database.GetNewProcessOptions With {.ProcessDate = Date.Now.Date.AddDays(-3)}))
-        Assert.Equal(2, db.GetPcOfProcess("Name = 'bash'").Count)
+        Assert.Equal(2, db.GetPcOfProcess("Name = 'NetworkManager'").Count)
         Assert.Equal(3, db.GetPcOfProcess().Count)
     End Sub
 

@@ -224,8 +224,8 @@ Public Class DatabaseStoreTests
         Assert.True(db.Setschedule("it@example.org", "Audit", "Weekly", "2", "9", "0", "pc", ""))
         Assert.True(db.Setschedule("it@example.org", "Software", "Daily", "3", "7", "15", "new", "50"))
 
-        Assert.Equal({"new", "pc"}, db.Getschedule().Select(Function(s) s.filter.ToString()))
-        Assert.Equal({"3|7|15|50"}, Rows("SELECT Day || '|' || Hour || '|' || Minute || '|' || Qta FROM Schedule WHERE Type = 'Software'"))
+        Assert.Equal({"1|it@example.org|Software|Daily|3|7|15|new|50", "2|it@example.org|Audit|Weekly|2|9|0|pc|250"}, ' no quantity: 250
+                     db.Getschedule().Select(Function(s) String.Join("|", s.Id, s.Destination, s.Type, s.Frequency, s.Day, s.Hour, s.Minute, s.filter, s.Scon)))
         Assert.Equal({"pc"}, db.Getschedule("2").Select(Function(s) s.filter.ToString()))
 
         Assert.True(db.Deleteschedule("it@example.org", "Audit", "Weekly", "2", "9", "0", "pc"))
@@ -236,7 +236,7 @@ Public Class DatabaseStoreTests
     Public Sub Exclusions_UpdateAndDeleteTheRowOfTheNamedFilter()
         Assert.True(db.AddExclusion("KB%", "1", "Windows", "0"))
         db.AddExclusion("Update for%", "1", "Windows", "1")
-        Assert.Equal({"KB%", "Update for%"}, db.GetExclusion().Select(Function(e) e.Filter.ToString()))
+        Assert.Equal({"1|KB%|1|Windows|0", "2|Update for%|1|Windows|1"}, db.GetExclusion().Select(Function(e) String.Join("|", e.Id, e.Filter, e.Status, e.Enviroment, e.Custom)))
         Assert.Equal({"Update for%"}, db.GetExclusion("Custom = '1'").Select(Function(e) e.Filter.ToString()))
 
         Assert.True(db.UpdateExclusion("KB5%", "0", "KB%"))
@@ -305,11 +305,12 @@ Public Class DatabaseStoreTests
     Public Sub Notes_AddReadDelete()
         Assert.True(db.AddNote("1", "Computer", "Info", "new disk"))
         Assert.True(db.AddNote("2", "Software", "Info", "approved"))
-        Assert.Equal(2, db.GetNote().Length)
-        Assert.Equal({"1|Computer|Info|new disk", "2|Software|Info|approved"},
-                     Rows("SELECT ID_Computer || '|' || DBTable || '|' || Type || '|' || Message FROM Note ORDER BY Id_Note"))
+        Dim notes = db.GetNote().OrderBy(Function(n) CInt(n.Id))
+        Assert.Equal({"1|Computer|Info|new disk|1", "2|Software|Info|approved|2"},
+                     notes.Select(Function(n) String.Join("|", n.Id_Computer, n.DBTable, n.Type, n.Message, n.Id)))
+        Assert.Equal(2L, CLng(db.GetLastId("Note")))
 
-        Dim noteDate = ManagementDate.EpochToDateTime(Rows("SELECT Date FROM Note")(0))
+        Dim noteDate = ManagementDate.EpochToDateTime(notes(0).DatePC)
         Assert.True(db.DeleteNote("Software", noteDate))
         Assert.Equal({"Computer"}, Rows("SELECT DBTable FROM Note"))
     End Sub
