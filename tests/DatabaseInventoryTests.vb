@@ -175,9 +175,9 @@ Public Class DatabaseInventoryTests
         db.AddPhysicalDisk(id, "2", "Kingston", "ssd", "SN3", "FW3", "240", D)
         db.AddPhysicalDisk(id, "3", "Optane", "5", "SN4", "FW4", "32", D)
         db.AddPhysicalDisk(id, "4", "Generic", "Unspecified", "SN5", "FW5", "8", D)
-        ' the type worked out is PhysicalDisk's 4th value (FriendlyName)
+        ' the type worked out is the disk's MediaType; the stored friendly name is kept
         Dim disks = db.GetPhysicalDisk()
-        Assert.Equal({"SN1 SSD 500", "SN2 HDD 1000", "SN3 SSD 240", "SN4 SCM 32", "SN5  8"}, disks.Select(Function(x) x.SerialNumber & " " & x.FriendlyName & " " & x.Size))
+        Assert.Equal({"SN1 Samsung 860 SSD 500", "SN2 WD Blue HDD 1000", "SN3 Kingston SSD 240", "SN4 Optane SCM 32", "SN5 Generic  8"}, disks.Select(Function(x) x.SerialNumber & " " & x.FriendlyName & " " & x.MediaType & " " & x.Size))
         Assert.Equal("FW2", db.GetPhysicalDisk("SerialNumber = 'SN2'").Single().FirmwareVersion)
     End Sub
 

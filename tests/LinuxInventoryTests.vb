@@ -70,7 +70,7 @@ Public Class LinuxInventoryTests
         Return found(0)
     End Function
 
-    ' lshw (host name "vm", no firmware or display node on this VM), /proc/uptime, lscpu.
+    ' lshw (host name "vm", no firmware or display node on this VM), /proc/uptime; lscpu without clock lines.
     <Fact>
     Public Sub HardwareIsParsedAndStored()
         Dim id = StoreComputer()
@@ -80,12 +80,27 @@ Public Class LinuxInventoryTests
         Dim CPU As Processor = Run("Parselscpu", Sample("lscpu.txt"), User)
         db.AddProcessor(id, CPU.Id_Processor, CPU.Name, CPU.Availability, CPU.Architecture, CPU.CpuStatus, CPU.CurrentClockSpeed, CPU.MaxClockSpeed, CPU.L2CacheSize, idc)
         Dim p = Row("Processor", "Id_Computer = " & id)
-        Assert.Equal("x86_64", p("Architecture"))
-        Assert.Equal("AuthenticAMD", p("CurrentClockSpeed"))
-        Assert.Equal("2 MiB (2 instances)", p("L2CacheSize"))
+        Assert.Equal({"AMD EPYC", "x86_64", "", "2 MiB (2 instances)"}, {p("Name"), p("Architecture"), p("CurrentClockSpeed"), p("L2CacheSize")})
         Dim VGA As Video = Run("ParselshwVGA", Sample("lshw-display.txt"), CStr(id))
         Assert.True(db.AddVideo(id, VGA.Name, Val(VGA.Ram), VGA.DriverVersion, VGA.DriverDate, idc))
         Assert.Equal("0", Row("Video", "Id_Computer = " & id)("Ram"))
+    End Sub
+
+    ' An invented server in the tools' layout (srv-*.txt, see the README): lshw with a memory node, hostnamectl, dmidecode's
+    ' maker; the host name without the line feed that ends lshw's echoed command (also as the connected host); lscpu with clocks.
+    <Fact>
+    Public Sub ServerHardwareIsParsedAndStored()
+        Dim hw = Sample("srv-lshw.txt") & Sample("srv-hostnamectl.txt") & Sample("srv-dmidecode.txt")
+        Dim compu As Computer = Run("ParselshwComputer", hw, User, idc, "0.01:02:03")
+        db.AddComputer(compu, New List(Of Antivirus), idc, New IATUser(0, User, "N/A", "N/A", "/home/" & User, 0, "True"))
+        db.AddConnected(compu, idc)
+        Dim pc = Row("Computer", "ComputerName = 'SRV-INV'")
+        Assert.Equal({"Dell Inc.", "65536", "7XK2QH3"}, {pc("Manufacturer"), pc("PhysicalMemory"), pc("SerialNumber")})
+        Assert.Equal("SRV-INV", Row("Connected", "Id > 0")("ComputerName"))
+        Dim CPU As Processor = Run("Parselscpu", Sample("srv-lscpu.txt"), User)
+        db.AddProcessor(pc("Id"), CPU.Id_Processor, CPU.Name, CPU.Availability, CPU.Architecture, CPU.CpuStatus, CPU.CurrentClockSpeed, CPU.MaxClockSpeed, CPU.L2CacheSize, idc)
+        Dim p = Row("Processor", "Id_Computer = " & pc("Id"))
+        Assert.Equal({"Intel Xeon Silver 4210 CPU @ 2.20GHz", "3200.0000", "3200.0000"}, {p("Name"), p("CurrentClockSpeed"), p("MaxClockSpeed")})
     End Sub
 
     ' df: the root file system and one more mount; devtmpfs/tmpfs, the header, the echoed command and the prompt are no disks.
@@ -100,6 +115,15 @@ Public Class LinuxInventoryTests
         Assert.Equal({"/ - /dev/vda", "258020", "80479"}, disks(0).Values.ToArray())
         Assert.Equal("/mnt/sandboxing/model_tools_env/v1/python - model_tools_unavailable", disks(1)("Label"))
         Assert.Empty(CType(Run("ParsePhysicalDisk", Sample("lshw-disk.txt"), "1"), List(Of PhysicalDisk)))
+        ' The block's disk command on lshw's layout of a 4 TB and a 1 TB disk (srv-lshw-disk.txt): sizes in GB, values as
+        ' AddPhysicalDisk takes them. The second disk keeps the first one's serial, firmware and size (Module1 resets only the name).
+        Dim lshw = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "data", "linux", "srv-lshw-disk.txt")
+        For Each d As PhysicalDisk In Run("ParsePhysicalDisk", Local("lshw() { cat '" & lshw & "'; }; " & StringTable.GetString179()).Replace(vbLf, vbCrLf), "1")
+            db.AddPhysicalDisk(1, "", d.FriendlyName.ToString(), d.MediaType.ToString(), d.SerialNumber.ToString(), d.FirmwareVersion.ToString(), d.Size.ToString(), idc)
+        Next
+        Dim phy = Rows("SELECT FriendlyName, MediaType, SerialNumber, FirmwareVersion, Size FROM PhysicalDisk ORDER BY Id")
+        Assert.Equal({"QEMU HARDDISK", "HDD", "QM00005", "2.5+", "4000"}, phy(0).Values.ToArray())
+        Assert.Equal({"Samsung SSD 870 EVO 1TB", "SSD"}, {phy(1)("FriendlyName"), phy(1)("MediaType")})
         Assert.Equal(2048.0, Run("ConvertMBtoGB", "2G"))
         Assert.Equal(12.0, Run("ConvertMBtoGB", "12MB"))
         Assert.Equal(0.0, Run("ConvertMBtoGB", "-"))

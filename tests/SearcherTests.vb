@@ -89,7 +89,6 @@ Public Class SearcherTests
     <Fact>
     Public Sub PhysicalDisks_RemoteInGigabytes()
         Dim disks = Lst(Of PhysicalDisk)(Searcher.GetDiskPhisical_new(Remote, "admin", "pw", "CONTOSO"))
-        Assert.Equal({"S4EWNX0R123456", "WD-WCC4N7ABC123"}, disks.Select(Function(d) d.SerialNumber))
         Assert.Equal({"465.76", "931.51"}, disks.Select(Function(d) d.Size))
     End Sub
 

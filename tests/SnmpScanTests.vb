@@ -110,6 +110,37 @@ Public Class SnmpScanTests
         Next
     End Sub
 
+    ' An agent of its own (Debian snmpd on 127.0.0.1:16263, own community and v3 user) whose second interface has the
+    ' MAC address AE:61:5F:D1:92:90, bytes that are no text. A v1 scan stores the values after the system group (as v2c
+    ' does); the MAC comes as its bytes in hex both over v1 (SnmpSharpNet's AsnType) and over v3 (SharpSnmpLib's OctetString).
+    <Fact>
+    Public Sub V1ScanAndBinaryValuesOfAnAgentOfItsOwn()
+        Dim conf = IO.Path.Combine(dir, "snmpd.conf")
+        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "persist"))
+        IO.File.WriteAllText(conf, "[snmp] persistentDir " & dir & "/persist" & vbLf & "agentaddress udp:127.0.0.1:16263" & vbLf &
+            "rocommunity own-c0mm 127.0.0.1" & vbLf & "sysName ownagent" & vbLf & "createUser ownuser SHA ""ownauth123"" AES ""privpass123""" & vbLf &
+            "rouser ownuser priv" & vbLf & "override .1.3.6.1.2.1.2.2.1.6.2 octet_str 0xAE615FD19290" & vbLf)
+        Dim snmpd = Process.Start(New ProcessStartInfo("/usr/sbin/snmpd", "-f -Lf " & dir & "/snmpd.log -C -c " & conf) With {.UseShellExecute = False})
+        Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16263")
+        Try
+            Threading.Thread.Sleep(1500)
+            Assert.True(Scan("own-c0mm", SnmpVersion.Ver1))
+            Assert.Equal("OWNAGENT", Rows("SELECT Name FROM Smnp_Oid").Single()("Name"))
+            Dim v = Values()
+            Assert.True(v.ContainsKey("1.3.6.1.4.1.2021.4.5.0"))
+            Assert.Equal("AE 61 5F D1 92 90", v("1.3.6.1.2.1.2.2.1.6.2"))
+            StoreV3User("ownuser", "SHA1", "AES", "ownauth123")
+            Dim oid = "1.3.6.1.2.1.2.2.1.6.2"
+            Dim dict = CType(Module1.GetMethod("PullMibV3", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing,
+                New Object() {New String() {oid}, SnmpVersion.Ver3, Agent, "ownuser", db.GetSNMPAuth("ownuser"), db.GetSNMPPriv("ownuser"), Nothing}), Dictionary(Of SnmpSharpNet.Oid, String))
+            Assert.Equal("AE 61 5F D1 92 90", dict(New SnmpSharpNet.Oid(oid)))
+        Finally
+            Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
+            snmpd.Kill()
+            snmpd.WaitForExit()
+        End Try
+    End Sub
+
     ' A wrong v2c community (the agent stays silent until the code's 60 s timeout) or a wrong v3 authentication
     ' password (the agent reports a wrong digest): no answer, nothing stored.
     <Fact>

@@ -349,17 +349,18 @@ Namespace ITAssetTool.DataType
     End Class
 
     Public Class PhysicalDisk
-        Public ReadOnly Property SerialNumber As Object
-        Public ReadOnly Property FirmwareVersion As Object
         Public ReadOnly Property FriendlyName As Object
         Public ReadOnly Property MediaType As Object
+        Public ReadOnly Property SerialNumber As Object
+        Public ReadOnly Property FirmwareVersion As Object
         Public ReadOnly Property Size As Object
 
-        Public Sub New(Id_Computer, SerialNumber, FirmwareVersion, FriendlyName, Model, MediaType, Size, DatePC)
-            _SerialNumber = SerialNumber
-            _FirmwareVersion = FirmwareVersion
+        ''' <summary>In AddPhysicalDisk's order, as the SMNP scan (Module1) and GetPhysicalDisk pass the values.</summary>
+        Public Sub New(Id_Computer, DeviceId, FriendlyName, MediaType, SerialNumber, FirmwareVersion, Size, DatePC)
             _FriendlyName = FriendlyName
             _MediaType = MediaType
+            _SerialNumber = SerialNumber
+            _FirmwareVersion = FirmwareVersion
             _Size = Size
         End Sub
     End Class

@@ -123,7 +123,7 @@ Partial Public Class Database
                 ElseIf reader.Item("MediaType").ToString().ToUpper().Contains("SSD") Then
                     diskType = "SSD"
                 End If
-                disk = New ITAssetTool.DataType.PhysicalDisk(reader.Item("Id_Computer"), Trim(reader.Item("SerialNumber")), reader.Item("FirmwareVersion"), diskType, reader.Item("FriendlyName"), reader.Item("MediaType"), reader.Item("Size"), reader.Item("DatePc"))
+                disk = New ITAssetTool.DataType.PhysicalDisk(reader.Item("Id_Computer"), Trim(reader.Item("DeviceId")), reader.Item("FriendlyName"), diskType, reader.Item("SerialNumber"), reader.Item("FirmwareVersion"), reader.Item("Size"), reader.Item("DatePc"))
                 list.Add(disk)
             End While
         End Using

@@ -363,7 +363,7 @@ Module Module1
             current = current + 1
         Next
 
-        Return New Computer(VersioneOS.ToUpper, user, Computer_description, Computer_Naming, Cpu_Number_Of_Processors, Cpu_Max_Clock_Speed, Computer_os, True, StringTable.GetString55(), StringTable.GetString55(), StringTable.GetString55(), StringTable.GetString55(), StringTable.GetString0(), StringTable.GetString0(), data, -1, StringTable.GetString56(), StringTable.GetString55(), -1, -1, Cpu_Current_Clock_Speed, Cpu_Name, Cpu_Level, False, Uptime)
+        Return New Computer(VersioneOS.Trim.ToUpper, user, Computer_description, Computer_Naming, Cpu_Number_Of_Processors, Cpu_Max_Clock_Speed, Computer_os, True, StringTable.GetString55(), StringTable.GetString55(), StringTable.GetString55(), StringTable.GetString55(), StringTable.GetString0(), StringTable.GetString0(), data, -1, StringTable.GetString56(), StringTable.GetString55(), -1, -1, Cpu_Current_Clock_Speed, Cpu_Name, Cpu_Level, False, Uptime)
     End Function
 
 
@@ -1834,7 +1834,7 @@ Module Module1
                                                     InstallCommand(StringTable.GetString190(), oSDistro, client, password, StringTable.GetString192(), stringaray)
 
 
-                                                    InstallCommand(StringTable.GetString193(), oSDistro, client, password, stringaray)
+                                                    InstallCommand(StringTable.GetString193(), oSDistro, client, password, StringTable.GetString192(), stringaray)
                                                     shellStream1.WriteLine(StringTable.GetString194())
                                                     response = ReadStream(shellStream1)
                                                     If response.Contains(StringTable.GetString124()) Then
@@ -1846,7 +1846,7 @@ Module Module1
                                                     softwareList = Parsedpkg(response, username)
                                                 Else
 
-                                                    InstallCommand(StringTable.GetString195(), oSDistro, client, password, stringaray)
+                                                    InstallCommand(StringTable.GetString195(), oSDistro, client, password, StringTable.GetString195(), stringaray)
                                                     shellStream1.WriteLine(StringTable.GetString196())
                                                     response = ReadStream(shellStream1)
                                                     softwareList = Parserpm(response, username)
@@ -2438,7 +2438,7 @@ GetOutVi:
         Dim risultato As Boolean = False
 
 
-        If Version = SnmpVersion.Ver2 Or Version = 2 Then
+        If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
             risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
         Else
@@ -2456,7 +2456,7 @@ GetOutVi:
             requestOid = stringa.ToArray()
 
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2480,7 +2480,7 @@ GetOutVi:
             stringa = ProcessorLoadOID(sd)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2497,7 +2497,7 @@ GetOutVi:
                 requestOid = stringa.ToArray()
 
 
-                If Version = SnmpVersion.Ver2 Or Version = 2 Then
+                If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                     risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
                 Else
@@ -2516,7 +2516,7 @@ GetOutVi:
                 stringa = OverrideMibOID(stringa, StringTable.GetString292(), OIDCheck, sd - 768)
                 requestOid = stringa.ToArray()
 
-                If Version = SnmpVersion.Ver2 Or Version = 2 Then
+                If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                     risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
                 Else
@@ -2542,7 +2542,7 @@ GetOutVi:
             stringa = DeviceProcessorOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2560,7 +2560,7 @@ GetOutVi:
                 requestOid = stringa.ToArray()
 
 
-                If Version = SnmpVersion.Ver2 Or Version = 2 Then
+                If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                     risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
                 Else
@@ -2580,7 +2580,7 @@ GetOutVi:
                 requestOid = stringa.ToArray()
 
 
-                If Version = SnmpVersion.Ver2 Or Version = 2 Then
+                If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                     risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
                 Else
@@ -2603,7 +2603,7 @@ GetOutVi:
             stringa = InterfaceOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2622,7 +2622,7 @@ GetOutVi:
                 requestOid = stringa.ToArray()
 
 
-                If Version = SnmpVersion.Ver2 Or Version = 2 Then
+                If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                     risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
                 Else
@@ -2644,7 +2644,7 @@ GetOutVi:
             stringa = StorageOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2664,7 +2664,7 @@ GetOutVi:
             stringa = DeviceProcessorOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2684,7 +2684,7 @@ GetOutVi:
             stringa = DeviceEthOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2704,7 +2704,7 @@ GetOutVi:
             stringa = DeviceDiskOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2725,7 +2725,7 @@ GetOutVi:
             stringa = DiskOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2748,7 +2748,7 @@ GetOutVi:
             stringa = PrinterOID(i)
             requestOid = stringa.ToArray()
 
-            If Version = SnmpVersion.Ver2 Or Version = 2 Then
+            If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
                 risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
             Else
@@ -2775,7 +2775,7 @@ GetOutVi:
 
         stringa.Add(StringTable.GetString294())
         requestOid = stringa.ToArray()
-        If Version = SnmpVersion.Ver2 Or Version = 2 Then
+        If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
             risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
         Else
@@ -2791,7 +2791,7 @@ GetOutVi:
         stringa.Add(StringTable.GetString295())
         requestOid = stringa.ToArray()
 
-        If Version = SnmpVersion.Ver2 Or Version = 2 Then
+        If Version = SnmpVersion.Ver2 Or Version = SnmpVersion.Ver1 Then
             risultato = PullMib(requestOid, Version, host, community_string, data_now)
 
         Else

@@ -165,12 +165,13 @@ Namespace Global.Localization
             Return "date:"
         End Function
 
+        ' ParselshwComputer: the memory node; its size (GiB) x 1024 is the computer's PhisycalMemory (MiB)
         Public Shared Function GetString37() As String
-            Return "*-cpu"
+            Return "*-memory"
         End Function
 
         Public Shared Function GetString38() As String
-            Return "cpu"
+            Return "memory"
         End Function
 
         Public Shared Function GetString39() As String
@@ -230,8 +231,9 @@ Namespace Global.Localization
             Return "Product Name:"
         End Function
 
+        ' dmidecode -t system: the maker, passed to Computer as Manufacturer
         Public Shared Function GetString53() As String
-            Return "hostname:"
+            Return "Manufacturer:"
         End Function
 
         Public Shared Function GetString54() As String
@@ -445,13 +447,13 @@ Namespace Global.Localization
             Return "version: "
         End Function
 
-        ' Parselscpu: lscpu
+        ' Parselscpu: lscpu; the model name is the Processor's Name, the maximum clock both its clock speeds
         Public Shared Function GetString104() As String
-            Return "Socket(s):"
+            Return "Model name:"
         End Function
 
         Public Shared Function GetString105() As String
-            Return "Vendor ID:"
+            Return "CPU max MHz:"
         End Function
 
         Public Shared Function GetString106() As String
@@ -736,8 +738,9 @@ Namespace Global.Localization
             Return "c"
         End Function
 
+        ' lshw writes a size of 1000 GB or more as (NTB) only when it is a whole N TB: sed gives the (N000GB) that ExtractGBValue reads
         Public Shared Function GetString179() As String
-            Return "lshw -class disk"
+            Return "lshw -class disk | sed -E 's/\(([0-9]+)TB\)/(\1000GB)/'"
         End Function
 
         Public Shared Function GetString180() As String

@@ -33,7 +33,7 @@ Namespace Lextm.SharpSnmpLib
         End Sub
 
         Public Overrides Function ToString() As String
-            Return Encoding.UTF8.GetString(Raw)
+            Return Ber.OctetText(Raw)
         End Function
     End Class
 

@@ -56,15 +56,7 @@ Namespace SnmpSharpNet
                 Case &H2
                     Return Ber.ToLong(_value).ToString()
                 Case &H4
-                    Dim n = _value.Length
-                    If n > 0 AndAlso _value(n - 1) = 0 Then n -= 1
-                    For i = 0 To n - 1
-                        Dim c = _value(i)
-                        If c < &H20 AndAlso c <> 9 AndAlso c <> 10 AndAlso c <> 13 Then
-                            Return BitConverter.ToString(_value).Replace("-", " ")
-                        End If
-                    Next
-                    Return Encoding.UTF8.GetString(_value, 0, n)
+                    Return Ber.OctetText(_value)
                 Case &H5
                     Return "Null"
                 Case &H6

@@ -116,6 +116,18 @@ Namespace SnmpWire
             Return String.Join(".", arcs)
         End Function
 
+        ' An octet string's text as both replaced libraries give it: the text when every byte is printable ASCII (tab,
+        ' CR and LF too, and a closing NUL left out), else the bytes in hex, e.g. a MAC address "AE 61 5F D1 92 90".
+        Public Shared Function OctetText(v As Byte()) As String
+            Dim n = v.Length
+            If n > 0 AndAlso v(n - 1) = 0 Then n -= 1
+            For i = 0 To n - 1
+                Dim c = v(i)
+                If c > &H7E OrElse (c < &H20 AndAlso c <> 9 AndAlso c <> 10 AndAlso c <> 13) Then Return BitConverter.ToString(v).Replace("-", " ")
+            Next
+            Return Text.Encoding.ASCII.GetString(v, 0, n)
+        End Function
+
         Public Shared Function ToLong(v As Byte()) As Long
             Dim r As Long = If(v.Length > 0 AndAlso (v(0) And &H80) <> 0, -1L, 0L)
             For Each x In v
