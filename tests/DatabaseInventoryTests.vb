@@ -109,7 +109,7 @@ Public Class DatabaseInventoryTests
         Assert.True(db.AddOS(id1, New IATOperatingSystem(id1, "Debian", "12", "", "64", "/", D, -1), D))
         Assert.True(db.AddOS(id1, New IATOperatingSystem(id1, "Debian", "13", "", "64", "/", D, -1), D + 5))
         Dim oss = db.GetOs()
-        Assert.Equal({"Debian 13 " & id1, "Ubuntu 22.04 " & id2}, oss.Select(Function(o) o.NameOS & " " & o.VersionOS & " " & o.Id_Computer))
+        Assert.Equal({"Debian 13 PC1", "Ubuntu 22.04 PC2"}, oss.Select(Function(o) o.NameOS & " " & o.VersionOS & " " & o.Id_Computer))
         Assert.Equal("Ubuntu", db.GetOs("Id_Computer = " & id2).Single().NameOS)
     End Sub
 

@@ -181,7 +181,7 @@ Public Class ReportTests
     Public Sub OS_lists_each_computers_system_and_is_mailed()
         Dim r = New Report With {.PopulatedOS = db.GetOs()}
         Dim res = Run(Sub() r.docToPDF_OS(Admin))
-        Shows(res.Pdf, {store.Ids(1).ToString, "Debian GNU/Linux 12", "64", "12.5"}, {store.Ids(2).ToString, "Ubuntu 22.04 LTS", "64", "22.04"})
+        Shows(res.Pdf, {"PC-ALPHA1", "Debian GNU/Linux 12", "64", "12.5"}, {"PC-ALPHA2", "Ubuntu 22.04 LTS", "64", "22.04"})
         Assert.NotNull(res.Mail)
     End Sub
 
@@ -217,7 +217,7 @@ Public Class ReportTests
         db.AddReference(sams(0).Id, 4, Now.AddDays(-10), Now.AddDays(300), "C-3", "Vendor", "30", "0", "", "", True)
         db.AddReference(sams(1).Id, 1, Now.AddDays(-10), Now.AddDays(300), "C-4", "Vendor", "50", "0", "", "", False)
         ' A filter holding hidden text 142 takes the system branch: both computers' systems match, each
-        ' found by its id (no licence: 2 in use, 0 owned).
+        ' found by the computer name GetOs gives (no licence: 2 in use, 0 owned).
         db.AddSAM("NameOS <> '' AND '" & Text(142) & "' <> ''", "1", "Any system", "", "", "Device", "1", "", Text(143))
         Dim r = New Report With {.PopulatedSAM = db.GetSAM()}
         Dim res = Run(Sub() r.docToPDF_RepSAM(Admin))

@@ -33,7 +33,7 @@ Module Program
         Dim systems = db.GetOs()
         For Each computer In db.GetComputer()
             Console.WriteLine("computer {0}: {1} {2}, serial {3}", computer.Id, computer.Manufacturer, computer.Model, computer.Serial)
-            For Each os In systems.Where(Function(o) CLng(o.Id_Computer) = CLng(computer.Id))
+            For Each os In systems.Where(Function(o) o.Id_Computer = computer.ComputerName)
                 Console.WriteLine("  os: {0} {1}", os.NameOS, os.VersionOS)
             Next
         Next

@@ -1497,14 +1497,14 @@ Public Class Report
                 If sam.Mode = TextResources.GetText98() Then
 
                     For Each o In OStoUse
-                        Dim pco = db.GetComputer("Id = " & o.Id_Computer, True)
+                        Dim pco = db.GetComputer(TextResources.GetText153() & o.Id_Computer & TextResources.GetText154(), True)
                         Dim us = db.Get_Last_User_Used_a_Computer(pco(0).Id)
                         If Not useros.Contains(us) Then useros.Add(us)
 
                     Next
                 Else
                     For Each o In OStoUse
-                        Dim pco = db.GetComputer("Id = " & o.Id_Computer, True)
+                        Dim pco = db.GetComputer(TextResources.GetText153() & o.Id_Computer & TextResources.GetText154(), True)
 
                         If Not useros.Contains(pco(0).Id) Then useros.Add(pco(0).Id)
 
