@@ -235,7 +235,7 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
-    Public Sub GetChangesT_ListsByNameForEveryVersion()
+    Public Sub GetChangesT_GivesOneEntryPerName()
         ScanBoth()
         Scan(2, D2, False, Sw("Firefox", "2.0"))
         SetVersions()
@@ -244,8 +244,8 @@ Public Class DatabaseSoftwareTests
 
         Dim ff = db.GetChangesT(Nothing, True, 99999, "", pcs, "Firefox")
 
-        Assert.Equal({"1.0", "2.0"}, ff.Select(Function(c) c.VersioneSoftware.ToString()).OrderBy(Function(v) v))
-        Assert.All(ff, Sub(c) Assert.Equal("1,2", Ids(c.NewInstall)))
+        Assert.Equal("2.0", ff.Single().VersioneSoftware.ToString())    ' two versions of one name: one entry
+        Assert.Equal("1,2", Ids(ff(0).NewInstall))
         Assert.Equal("1,2", Ids(db.GetChangesT(Nothing, True, 99999, "", pcs, "Vim").Single().Removed))
     End Sub
 

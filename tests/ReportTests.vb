@@ -29,19 +29,23 @@ Public Class ReportStore
         db.SetConfig("", "30", "", "127.0.0.1", "18025", "", "", "7", "False", "reports@example.test", "False", "", "", "", "", "", "False", "example.test", "", "", "5", "", "")
         Inventory(db, 1, Day1, {"zlib1g", "openssl"})
         Inventory(db, 2, Day1, {"openssl"})
-        Inventory(db, 1, Day2, {"openssl", "curl"})
+        Inventory(db, 1, Day2, {"openssl", "curl", "libcurl4"})
         db.AddEvento("PC-ALPHA1", New Evento(Ids(1), "4624", "Security", "Audit Success", "An account logged on", "user1", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
         db.AddEvento("PC-ALPHA2", New Evento(Ids(2), "4625", "System", "Audit Failure", "An account failed to log on", "user2", "EXAMPLE", "", "logon", Day2, Now.ToString(), 0))
         ' The change report's states come from the version, licence and process settings that
         ' CheckStatusSoftwareT reads (no Database call writes them): curl and openssl allowed (new and
         ' currently installed), zlib1g licensed and not allowed (removed); none runs a scanned process.
         ' The print report counts approvals in a table named by one of its hidden texts, which the
-        ' store therefore lacks: it is made here under that name (curl approved on PC-ALPHA1).
+        ' store therefore lacks: it is made here under that name (curl approved on PC-ALPHA1). The SAM
+        ' report finds installed software through the table user, which no Database call fills: each
+        ' computer's user is kept there for the software of its last scan.
         Exec("INSERT INTO license (Id, Name) VALUES (1, 'L1')",
              "INSERT INTO version (id_software, status_license, allowed) SELECT Id, CASE Name WHEN 'zlib1g' THEN 1 ELSE 0 END, CASE Name WHEN 'zlib1g' THEN 0 ELSE 1 END FROM Software",
              "UPDATE Software SET ALLOW_PROCESS = (SELECT MIN(Id) FROM Process)",
              "CREATE TABLE " & Text(104) & " (Id INTEGER PRIMARY KEY, id_computer INTEGER, id_software INTEGER)",
-             "INSERT INTO " & Text(104) & " (id_computer, id_software) SELECT " & Ids(1) & ", Id FROM Software WHERE Name = 'curl'")
+             "INSERT INTO " & Text(104) & " (id_computer, id_software) SELECT " & Ids(1) & ", Id FROM Software WHERE Name = 'curl'",
+             "INSERT INTO user (Id_Computer, user_origin, user_ass, Id_Software) SELECT sp.Id_Computer, c.Computer_User, c.Computer_User, sp.Id_Software FROM SoftwarePc sp INNER JOIN Computer c ON c.Id = sp.Id_Computer" &
+             " WHERE sp.Date = (SELECT MAX(Date) FROM SoftwarePc l WHERE l.Id_Computer = sp.Id_Computer)")
         db.AddTabVar(Text(47), Text(65), "False") ' full recording (elabora_report reads it unchecked)
     End Sub
 
@@ -205,7 +209,7 @@ Public Class ReportTests
     ''' <summary>
     ''' Each licence entry counts only its own provisions: a valid one counts its quantity and cost,
     ''' an expired one without cost counts nothing, a not-counted one only its cost; owned is the
-    ''' quantity times the multiplier (nothing installed matches these filters: none in use).
+    ''' quantity times the multiplier (nothing installed matches the first two filters: none in use).
     ''' </summary>
     <Fact>
     Public Sub RepSAM_counts_each_entry_from_its_own_licences_and_is_mailed()
@@ -219,11 +223,15 @@ Public Class ReportTests
         ' A filter holding hidden text 142 takes the system branch: both computers' systems match, each
         ' found by the computer name GetOs gives (no licence: 2 in use, 0 owned).
         db.AddSAM("NameOS <> '' AND '" & Text(142) & "' <> ''", "1", "Any system", "", "", "Device", "1", "", Text(143))
+        ' openssl is installed on both computers (found through the table user): 2 in use, 1 owned.
+        db.AddSAM("Name = 'openssl'", "1", "Open SSL", "", "", "Device", "1", "", Text(143))
+        db.AddReference(db.GetSAM().Single(Function(x) x.Name = "Open SSL").Id, 1, Now.AddDays(-10), Now.AddDays(300), "C-5", "Vendor", "10", "0", "", "", False)
         Dim r = New Report With {.PopulatedSAM = db.GetSAM()}
         Dim res = Run(Sub() r.docToPDF_RepSAM(Admin))
         Shows(res.Pdf, {"Office suite", "Device", "130" & Text(151), "0" & Text(151), "0", "5", "5"},
                        {"Backup agent", "User", "50" & Text(151), "0" & Text(151), "0", "2", "2"},
-                       {"Any system", "Device", "0" & Text(151), "0" & Text(151), "2", "0", "-2"})
+                       {"Any system", "Device", "0" & Text(151), "0" & Text(151), "2", "0", "-2"},
+                       {"Open SSL", "Device", "10" & Text(151), "0" & Text(151), "2", "1", "-1"})
         Assert.NotNull(res.Mail)
     End Sub
 
@@ -249,6 +257,11 @@ Public Class ReportTests
         Assert.DoesNotMatch(Row("openssl"), removed.Pdf)
         Shows(installed.Pdf, {"curl", "Debian"}, {"openssl", "Debian"})
         Assert.DoesNotMatch(Row("zlib1g"), installed.Pdf)
+        ' One block per software name, whatever its versions (openssl 1.0.1 and 1.0.2) or longer names holding it (libcurl4).
+        For Each res In {added, installed}
+            Assert.Single(System.Text.RegularExpressions.Regex.Matches(res.Pdf, Row("openssl", "Debian")))
+            Assert.Single(System.Text.RegularExpressions.Regex.Matches(res.Pdf, Row("curl", "Debian")))
+        Next
         ' The progress entry is made once and ends at 100 (the run checked it in TabVar, not in Computer).
         Assert.Equal("100", db.GetTabVar(Text(47), Text(62), Nothing, Nothing, "").Single().Value)
     End Sub
