@@ -25,6 +25,11 @@ Public Class ReportStore
         ' The reports save to BaseDirectory & "Reports\" (a folder the set-up of the program makes); under
         ' the xunit runner BaseDirectory has no closing separator, so the folder sits beside bin/Debug.
         Directory.CreateDirectory(Reports)
+        ' The logo the reports draw beside the program (named by a hidden text): a grey strip, so that the header's
+        ' height does not follow the missing-image placeholder, whose text names the folder.
+        Dim logo = AppDomain.CurrentDomain.BaseDirectory & Text(20)
+        Directory.CreateDirectory(Path.GetDirectoryName(logo))
+        File.WriteAllBytes(logo, Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAABAAAAABCAIAAABYG7kIAAAADElEQVR4nGNoIBEAAExPGAEBW57CAAAAAElFTkSuQmCC"))
         Dim db = Open()
         db.SetConfig("", "30", "", "127.0.0.1", "18025", "", "", "7", "False", "reports@example.test", "False", "", "", "", "", "", "False", "example.test", "", "", "5", "", "")
         Inventory(db, 1, Day1, {"zlib1g", "openssl"})
