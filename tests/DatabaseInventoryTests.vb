@@ -95,6 +95,19 @@ Public Class DatabaseInventoryTests
     End Sub
 
     <Fact>
+    Public Sub ComputerWithQuoteInNameAndSerial_ScanDatesApprovalAndAlertRowAreFound()
+        Dim id = AddPc("BobPC", "SN'01")
+        StoreRows.ReadRows(db, "UPDATE Computer SET ComputerName = 'Bob''s PC'") ' as a host reports it
+        db.AddSoftwareAndProcessIfNotExists(D, id, New List(Of Software), New List(Of IATProcess) From {New IATProcess(id, "bash", 100, D)})
+        Assert.Equal({CStr(D)}, CType(db.GetDateProcess("Bob's PC"), List(Of String)))
+        db.UpdateNotApproved("SN'01", 2)
+        Assert.False(db.GetIfCompletlyApproved(db.GetComputer("Id = " & id, True).Single()))
+        db.AddTabVar("ALERT", "Bob's PC", "cpu")
+        Assert.True(db.RemoveAlertAudit("ALERT", CStr(id), "cpu"))
+        Assert.Equal(0, Count("TabVar", "Value = 'cpu'"))
+    End Sub
+
+    <Fact>
     Public Sub SetStatusPC_DisablesOneComputer()
         Dim id = AddPc("PC1")
         AddPc("PC2")
@@ -288,10 +301,10 @@ Public Class DatabaseInventoryTests
     Public Sub Alerts_AddUpdateGet()
         Assert.True(db.AddAlert("SMNP", "cpu", "q1", "noc@example.org", "", "1", "5", "10", "1"))
         Assert.True(db.AddAlert("SMNP", "disk", "q2", "noc@example.org", "", "1", "5", "10", "1"))
-        Assert.True(db.UpdateAlert("SMNP", "cpu", "q1b", "", "0", "6", "11", "0", "q1"))
+        Assert.True(db.UpdateAlert("SMNP", "cpu", "q1b", "Bob's", "0", "6", "11", "0", "q1"))
         Assert.Single(db.GetAlert("Name = 'cpu' AND Query = 'q1b' AND Enabled = '0' AND Reset = '11'"))
         ' Alert(Id, ObjectTM, Name, Recurrence, Concatenation, Email, Date, Query, Recover)
-        Assert.Equal({"1|SMNP|cpu|6||noc@example.org|0|q1b|0", "2|SMNP|disk|5||noc@example.org|0|q2|1"},
+        Assert.Equal({"1|SMNP|cpu|6|Bob's|noc@example.org|0|q1b|0", "2|SMNP|disk|5||noc@example.org|0|q2|1"},
                      db.GetAlert().Select(Function(a) String.Join("|", a.AlertId, a.ServiceName, a.ElementName, a.Severity, a.ModuleAlert, a.Caption, a.Timestamp, a.Message, a.Historique)))
     End Sub
 

@@ -110,6 +110,21 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
+    Public Sub GetFirstScanDate_OfASoftwareNameWithQuote()
+        Exec("INSERT INTO Software (Name, Version) VALUES ('O''Reilly Reader', '1');" &
+             "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Date) VALUES (1, 1, " & D2 & "), (1, 1, " & D1 & ")")
+        Assert.Equal(CStr(D1), db.GetFirstScanDateT(1, "O'Reilly Reader"))
+        Assert.Equal(CStr(D1), db.GetFirstScanDate(1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub GetSoftware_ARowItCannotReadIsAnError_NotAShorterList()
+        ScanBoth()
+        Exec("UPDATE Software SET Version = NULL WHERE Name = 'Vim'")
+        Assert.ThrowsAny(Of Exception)(Function() db.GetSoftware("", Nothing, Nothing, False))
+    End Sub
+
+    <Fact>
     Public Sub GetSoftwareLists_EveryVersionOrOneEntryPerName()
         ScanBoth()
         Scan(1, D2, False, Sw("Firefox", "2.0"))
@@ -302,12 +317,12 @@ Public Class DatabaseSoftwareTests
     <Fact>
     Public Sub ConsoleLog_WriteReadAndPurge()
         db.WriteConsoleLog("first 'quoted'", "SNMP", D1)
-        db.WriteConsoleLog("second", "SNMP", D2)
+        db.WriteConsoleLog("second", "Bob's SNMP", D2)
         Assert.Equal({"first 'quoted'", "second"}, CType(db.GetConsoleLog(), List(Of String)))
         db.GetConsoleLogPurge()                                         ' keeps the last 1000
         Assert.Equal(2, CType(db.GetConsoleLog(), List(Of String)).Count)
         Assert.Equal(1, db.PurgeDb(1, "ConsoleLog"))
-        Assert.Equal({"second|SNMP|1700086400"}, Exec("SELECT Message, Type, DatePc FROM ConsoleLog"))
+        Assert.Equal({"second|Bob's SNMP|1700086400"}, Exec("SELECT Message, Type, DatePc FROM ConsoleLog"))
     End Sub
 
     <Fact>

@@ -194,6 +194,21 @@ Public Class DatabaseStoreTests
     End Sub
 
     <Fact>
+    Public Sub Credentials_UserAndDescriptionWithQuote_AreSetUpdatedAndDeletedAsGiven()
+        Assert.True(db.SetCredential("O'Brien", Enc("one"), "ADMIN", "1", "Bob's PC"))
+        Assert.True(db.SetCredential("O'Brien", Enc("two"), "ADMIN", "1", "Bob's PC")) ' same login: updated
+        Assert.Equal({"O'Brien|Bob's PC|" & Enc("two")}, Rows("SELECT username || '|' || Description || '|' || credential FROM IAT_Credential"))
+        Assert.True(db.UpdateCredential("O'Brien", Enc("three"), "ADMIN", "0", "Bob's PC"))
+        Assert.Equal({Enc("three") & "|0"}, Rows("SELECT credential || '|' || Enable FROM IAT_Credential"))
+        Assert.True(db.DeleteCredentialByDesc("O'Brien", "ADMIN", "Bob's PC"))
+        Assert.Empty(Rows("SELECT ID FROM IAT_Credential"))
+
+        db.SetCredential("O'Brien", Enc("one"), "SSH", "1", "")
+        Assert.True(db.DeleteCredential("O'Brien", "SSH"))
+        Assert.Empty(Rows("SELECT ID FROM IAT_Credential"))
+    End Sub
+
+    <Fact>
     Public Sub LoginLists_SplitByWhatTheCredentialHolds()
         db.SetCredential("a", Enc("community-spa"), "T", "1", "1")
         db.SetCredential("b", Enc("plain"), "T", "0", "2")

@@ -10,14 +10,14 @@ Partial Public Class Database
         Dim res
         Dim resex As Integer
         Dim tb = TableList.Login
-        Dim identifiers As String = dictss_lib.CredentialKeyUser & username & dictss_lib.CredentialKeyType & Tpy & dictss_lib.CredentialKeyEnable & Enable & dictss_lib.CredentialKeyDescription & description & dictss_lib.CredentialKeyEnd
+        Dim identifiers As String = dictss_lib.CredentialKeyWhere
         Dim values As New Dictionary(Of String, Object) From {{dictss_lib.ColumnUsername, username}, {dictss_lib.ColumnPassword, Passwd}, {dictss_lib.ColumnType, Tpy}, {dictss_lib.ColumnEnable, Enable}, {dictss_lib.ColumnDescription, description}}
         resex = AlreadyExist(tb, identifiers, values, Nothing)
 
         If resex <= 0 Or resex = 999999 Then
-            res = Query(dictss_lib.CredentialInsertStart & username & dictss_lib.ValueSeparator & Passwd & dictss_lib.ValueSeparator & Tpy & dictss_lib.ValueSeparator & Enable & dictss_lib.ValueSeparator & description & dictss_lib.CredentialInsertEnd)
+            res = Query(dictss_lib.CredentialInsertSql, New Object() {username, Passwd, Tpy, Enable, description})
         Else
-            res = Query(dictss_lib.CredentialUpdateStart & username & dictss_lib.CredentialUpdateUserToPassword & Passwd & dictss_lib.CredentialUpdatePasswordToType & Tpy & dictss_lib.CredentialUpdateTypeToEnable & Enable & dictss_lib.CredentialUpdateEnableToUser & username & dictss_lib.CredentialUpdateUserToType & Tpy & dictss_lib.CredentialUpdateTypeToDescription & description & dictss_lib.QuoteEnd)
+            res = Query(dictss_lib.CredentialUpdateSql, New Object() {username, Passwd, Tpy, Enable, description})
         End If
 
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogCredentialSet, 0)
@@ -32,7 +32,7 @@ Partial Public Class Database
     Public Function UpdateCredential(username, Passwd, Tpy, Enable, Optional Description = "") As Boolean
 
         Dim res As Object
-        res = Query(dictss_lib.CredentialUpdateStart & username & dictss_lib.CredentialUpdateUserToPassword & Passwd & dictss_lib.CredentialUpdatePasswordToType & Tpy & dictss_lib.CredentialChangeTypeToEnable & Enable & dictss_lib.CredentialChangeEnableToDescription & Description & dictss_lib.CredentialChangeEnd)
+        res = Query(dictss_lib.CredentialChangeSql, New Object() {username, Passwd, Tpy, Enable, Description})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogCredentialUpdated, 0)
 
         If res Is Nothing Then
@@ -43,14 +43,14 @@ Partial Public Class Database
     End Function
     Public Function UpdatePurchaseDate(Purchasedate, id)
         Dim res As Boolean
-        res = Query(dictss_lib.PurchaseDateUpdateStart & Purchasedate & dictss_lib.IdCondition & id & dictss_lib.QuoteEnd)
+        res = Query(dictss_lib.PurchaseDateUpdateSql, New Object() {Purchasedate, id})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogPurchaseDateUpdated, 0)
 
         Return True
     End Function
     Public Function UpdateWarranty(Warranty, id)
         Dim res As Boolean
-        res = Query(dictss_lib.WarrantyUpdateStart & Warranty & dictss_lib.IdCondition & id & dictss_lib.QuoteEnd)
+        res = Query(dictss_lib.WarrantyUpdateSql, New Object() {Warranty, id})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogWarrantyUpdated, 0)
 
         Return True
@@ -60,7 +60,7 @@ Partial Public Class Database
     Public Function DeleteCredential(username, Tpy) As Boolean
         Dim res As Object
 
-        res = Query(dictss_lib.CredentialDeleteStart & username & dictss_lib.CredentialDeleteTypeCondition & Tpy & dictss_lib.QuoteEnd)
+        res = Query(dictss_lib.CredentialDeleteSql, New Object() {username, Tpy})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogCredentialDeleted, 0)
 
         If res Is Nothing Then
@@ -72,7 +72,7 @@ Partial Public Class Database
     Public Function DeleteCredentialByDesc(username, Tpy, description) As Boolean
         Dim res As Object
 
-        res = Query(dictss_lib.CredentialDeleteStart & username & dictss_lib.CredentialKeyType & Tpy & dictss_lib.CredentialKeyDescription & description & dictss_lib.QuoteEnd)
+        res = Query(dictss_lib.CredentialDeleteByDescSql, New Object() {username, Tpy, description})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogCredentialDeleted, 0)
 
         If res Is Nothing Then
@@ -85,7 +85,7 @@ Partial Public Class Database
     Public Function DeleteCredentialNoAudit(username As String, tpy As String) As Boolean
         Dim res As Object
 
-        res = Query(dictss_lib.CredentialDeleteStart + username + dictss_lib.CredentialDeleteTypeCondition + tpy + dictss_lib.QuoteEnd)
+        res = Query(dictss_lib.CredentialDeleteSql, New Object() {username, tpy})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogCredentialDeleted, 0)
 
         If res Is Nothing Then
@@ -98,13 +98,13 @@ Partial Public Class Database
 
         Dim sconsql As String = dictin_common.A
         If id.ToString.Length > 0 Then
-            sconsql = dictss_lib.ScheduleIdCondition + id + dictss_lib.QuoteEnd
+            sconsql = dictss_lib.ScheduleIdCondition
         End If
         Dim sql As String = dictss_lib.ScheduleSelect + sconsql
         If Not sql.Contains(dictss_lib.ScheduleSqlMarker) Then sql += dictss_lib.ScheduleSqlSuffix
         Dim schedul As SCHEDULE
         Dim lsl As New List(Of SCHEDULE)
-        Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(sql, New Dictionary(Of String, Object) From {{dictss_lib.ScheduleIdParameter, id}})
             Try
                 While reader.Read()
                     Dim scon = reader.Item(dictss_lib.ScheduleColumnScon)
@@ -124,13 +124,13 @@ Partial Public Class Database
     Public Function GetFirstScanDate(id_pc, id_SOFTWARE) As String
         Dim sql As String
         If Is_MSSQL Then
-            sql = dictss_lib.FirstScanMssqlSelect & id_pc & dictss_lib.FirstScanSoftwareIdCondition & id_SOFTWARE & dictss_lib.FirstScanMssqlEnd
+            sql = dictss_lib.FirstScanMssqlSelect & dictss_lib.FirstScanSoftwareIdCondition & dictss_lib.FirstScanMssqlEnd
         Else
-            sql = dictss_lib.FirstScanSelect & id_pc & dictss_lib.FirstScanSoftwareIdCondition & id_SOFTWARE & dictss_lib.FirstScanEnd
+            sql = dictss_lib.FirstScanSelect & dictss_lib.FirstScanSoftwareIdCondition & dictss_lib.FirstScanEnd
         End If
 
         Dim res As String = dictin_common.A
-        Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(sql, New Dictionary(Of String, Object) From {{dictss_lib.FirstScanComputerParameter, id_pc}, {dictss_lib.FirstScanSoftwareIdParameter, id_SOFTWARE}})
             Try
                 While reader.Read()
                     res = reader.Item(dictss_lib.FirstScanDateColumn)
@@ -146,13 +146,13 @@ Partial Public Class Database
 
         Dim sql As String
         If Is_MSSQL Then
-            sql = dictss_lib.FirstScanByNameMssqlSelect & id_pc & dictss_lib.FirstScanSoftwareNameCondition & SoftwareName & dictss_lib.FirstScanMssqlEnd
+            sql = dictss_lib.FirstScanByNameMssqlSelect & dictss_lib.FirstScanSoftwareNameCondition & dictss_lib.FirstScanMssqlEnd
         Else
-            sql = dictss_lib.FirstScanByNameSelect & id_pc & dictss_lib.FirstScanSoftwareNameCondition & SoftwareName & dictss_lib.FirstScanEnd
+            sql = dictss_lib.FirstScanByNameSelect & dictss_lib.FirstScanSoftwareNameCondition & dictss_lib.FirstScanEnd
         End If
 
         Dim res As String = dictin_common.A
-        Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(sql, New Dictionary(Of String, Object) From {{dictss_lib.FirstScanComputerParameter, id_pc}, {dictss_lib.FirstScanSoftwareNameParameter, SoftwareName}})
             Try
                 While reader.Read()
                     res = reader.Item(dictss_lib.FirstScanDateColumn)

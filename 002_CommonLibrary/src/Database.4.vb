@@ -171,9 +171,9 @@ Partial Public Class Database
     End Function
 
     Public Function GetOIDDescription(ByVal OID As String)
-        Dim query_string As String = qcg("s\O\Nd\Q\Sd") & OID & qcg("aT")
+        Dim query_string As String = qcg("s\O\Nd\Q\Sd")
         Dim description As String = qcg("U\Q\A\L")
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@Id"), OID}})
             While dr.Read
                 Try
                     description = dr(qcg("O\\"))
@@ -186,11 +186,11 @@ Partial Public Class Database
     End Function
 
     Public Function GetDateProcess(ByVal ComputerName) As Object
-        Dim query_string As String = qcg("s\`bc`a*") & ComputerName & qcg("LOI")
+        Dim query_string As String = qcg("s\`bc`a*") & qcg("LOI")
         Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
             While dr.Read
                 Try
                     dato = dr(qcg("`\IN"))
@@ -203,11 +203,11 @@ Partial Public Class Database
     End Function
 
     Public Function GetDateStartup(ByVal ComputerName) As Object
-        Dim query_string As String = qcg("s\IW\NW\AL") & ComputerName & qcg("LNQO")
+        Dim query_string As String = qcg("s\IW\NW\AL") & qcg("LNQO")
         Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
             While dr.Read
                 Try
                     dato = dr(qcg("`\IN"))
@@ -220,11 +220,11 @@ Partial Public Class Database
     End Function
 
     Public Function GetDateShare(ByVal ComputerName) As Object
-        Dim query_string As String = qcg("s\\Qa`N[@") & ComputerName & qcg("LNQO")
+        Dim query_string As String = qcg("s\\Qa`N[@") & qcg("LNQO")
         Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
             While dr.Read
                 Try
                     dato = dr(qcg("`\IN"))
@@ -237,11 +237,11 @@ Partial Public Class Database
     End Function
 
     Public Function GetDateSoftware(ByVal ComputerName) As Object
-        Dim query_string As String = qcg("s\Ia`\M_\N\IV") & ComputerName & qcg("LNQO")
+        Dim query_string As String = qcg("s\Ia`\M_\N\IV") & qcg("LNQO")
         Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
             While dr.Read
                 Try
                     dato = dr(qcg("`\IN"))
@@ -254,11 +254,11 @@ Partial Public Class Database
     End Function
 
     Public Function GetDateService(ByVal ComputerName) As Object
-        Dim query_string As String = qcg("s\OKQ[QaNK") & ComputerName & qcg("LNQO")
+        Dim query_string As String = qcg("s\OKQ[QaNK") & qcg("LNQO")
         Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
             While dr.Read
                 Try
                     dato = dr(qcg("`\IN"))
@@ -366,9 +366,9 @@ Partial Public Class Database
         Dim CompletlyApproved As Boolean = False
         Dim query_string As String
         Dim query_base As String = qcg("s\NaL@\_\K\O[[K\E_\UW)")
-        query_string = query_base & Pc.Serial & qcg("aT")
+        query_string = query_base
         Dim result As Integer
-        Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
+        Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@SerialNumber"), Pc.Serial}})
             While dr.Read
                 Try
                     result = dr(qcg("s\O\Na)"))
@@ -480,8 +480,8 @@ Partial Public Class Database
     End Function
 
     Public Function WriteConsoleLog(stringa As String, type As String, datePC As String)
-        Dim query_string As String = qcg("KQ]N[\I\K\ON`ONOK_CeEN`ON[@ee_%eee") & Escape(stringa) & qcg("ee_%eeN`ON[@ee_%eeR\GNaQd`iT`Ia\MdU") & type & qcg("UT`QIUeee_%eeR\GNaQd`iT``\G*eW]%_UeK)eW") & datePC & qcg("""""")
-        Return Query(query_string)
+        Dim query_string As String = qcg("KQ]N[\I\K\ON`ONOK_CeEN`ON[@ee_%eee")
+        Return Query(query_string, New Object() {stringa, type, datePC})
     End Function
 
     Public Function GetConsoleLogPurge()

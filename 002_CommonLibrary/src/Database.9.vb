@@ -66,7 +66,7 @@ Partial Public Class Database
           End If
         End While
       Catch ex As Exception
-
+        Throw
       End Try
     End Using
 
@@ -347,8 +347,20 @@ Partial Public Class Database
     ByVal Recover As Object,
     ByVal old_query As Object) As Boolean
 
-    Dim myre As Object = Me.Query(ux.Kp_2 & Escape(Query) & ux.KQ & Concatenation & ux.Kq_2 & Enabled & ux.KR & Recurrence & ux.Kr_2 & Reset & ux.KS & Recover & ux.Ks_2 & Escape(old_query) & ux.KT & ObjectTM & ux.hz & Escape(Name) & ux.aT
-                               )
+    Dim params As List(Of DbParameter) = New List(Of DbParameter)
+    AddParameters(params, New Dictionary(Of String, Object) From {
+                  {ux.KL, ObjectTM},
+                  {ux.GQ, Name},
+                  {ux.Kl_2, Query},
+                  {ux.Km_2, Concatenation},
+                  {ux.GT, Enabled},
+                  {ux.KN, Recurrence},
+                  {ux.Kn_2, Reset},
+                  {ux.KO_1, Recover},
+                  {ux.OldQuery, old_query}
+                })
+
+    Dim myre As Object = Me.Query(ux.Kp_2, params.ToArray)
     Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ux.Kt_2 & ObjectTM & ux.DB & Escape(Name), 0)
     If myre Is Nothing Then
       Return False
@@ -393,8 +405,7 @@ Partial Public Class Database
     Dim myComputer As Computer() = GetComputer(ux.Kx_2 & Escape(Field) & ux.aT, False)
 
     If myComputer.Count > 0 Then
-      myre = Me.Query(ux.KY & myComputer(0).ComputerName & ux.Ky_2 & Escape(Value) & ux.aT
-                   )
+      myre = Me.Query(ux.KY, New Object() {GetParameter(ux.Ku_2, myComputer(0).ComputerName), GetParameter(ux.KV, Value)})
     End If
     If myre Is Nothing Then
       Return False

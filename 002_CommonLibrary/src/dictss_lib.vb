@@ -15,6 +15,8 @@ Public Class dictss_lib
     Public Shared ReadOnly Property CredentialKeyEnable As String = "' AND Enable = '"
     Public Shared ReadOnly Property CredentialKeyDescription As String = "' AND Description = '"
     Public Shared ReadOnly Property CredentialKeyEnd As String = "'"
+    ' The same condition on the values passed with it (parameters named by the keys below).
+    Public Shared ReadOnly Property CredentialKeyWhere As String = "username = @username AND tpy = @tpy AND Enable = @Enable AND Description = @Description"
     ' Keys of the values passed with it (IAT_Credential columns).
     Public Shared ReadOnly Property ColumnUsername As String = "username"
     Public Shared ReadOnly Property ColumnPassword As String = "credential"
@@ -26,6 +28,8 @@ Public Class dictss_lib
     Public Shared ReadOnly Property CredentialInsertStart As String = "INSERT INTO IAT_Credential (username, credential, tpy, Enable, Description) VALUES ('"
     Public Shared ReadOnly Property ValueSeparator As String = "', '"
     Public Shared ReadOnly Property CredentialInsertEnd As String = "')"
+    ' The same with its values as parameters (Query names them @p0, @p1, ... in the order given).
+    Public Shared ReadOnly Property CredentialInsertSql As String = "INSERT INTO IAT_Credential (username, credential, tpy, Enable, Description) VALUES (@p0, @p1, @p2, @p3, @p4)"
 
     ' SetCredential update:
     ' UPDATE IAT_Credential SET username = 'u', credential = 'p', tpy = 't', Enable = 'e'
@@ -37,16 +41,23 @@ Public Class dictss_lib
     Public Shared ReadOnly Property CredentialUpdateEnableToUser As String = "' WHERE username = '"
     Public Shared ReadOnly Property CredentialUpdateUserToType As String = "' AND tpy = '"
     Public Shared ReadOnly Property CredentialUpdateTypeToDescription As String = "' AND Description = '"
+    ' The same with the values username, password, type, enable, description as parameters @p0 to @p4.
+    Public Shared ReadOnly Property CredentialUpdateSql As String = "UPDATE IAT_Credential SET username = @p0, credential = @p1, tpy = @p2, Enable = @p3 WHERE username = @p0 AND tpy = @p2 AND Description = @p4"
 
     ' UpdateCredential (the description names the credential):
     ' UPDATE IAT_Credential SET username = 'u', credential = 'p', tpy = 't', Enable = 'e' WHERE Description = 'd'
     Public Shared ReadOnly Property CredentialChangeTypeToEnable As String = "', Enable = '"
     Public Shared ReadOnly Property CredentialChangeEnableToDescription As String = "' WHERE Description = '"
     Public Shared ReadOnly Property CredentialChangeEnd As String = "'"
+    ' The same with the values username, password, type, enable, description as parameters @p0 to @p4.
+    Public Shared ReadOnly Property CredentialChangeSql As String = "UPDATE IAT_Credential SET username = @p0, credential = @p1, tpy = @p2, Enable = @p3 WHERE Description = @p4"
 
     ' DeleteCredential / DeleteCredentialByDesc / DeleteCredentialNoAudit.
     Public Shared ReadOnly Property CredentialDeleteStart As String = "DELETE FROM IAT_Credential WHERE username = '"
     Public Shared ReadOnly Property CredentialDeleteTypeCondition As String = "' AND tpy = '"
+    ' The same with username, type (and description) as parameters @p0, @p1 (, @p2).
+    Public Shared ReadOnly Property CredentialDeleteSql As String = "DELETE FROM IAT_Credential WHERE username = @p0 AND tpy = @p1"
+    Public Shared ReadOnly Property CredentialDeleteByDescSql As String = "DELETE FROM IAT_Credential WHERE username = @p0 AND tpy = @p1 AND Description = @p2"
 
     Public Shared ReadOnly Property LogCredentialSet As String = "Credential saved."
     Public Shared ReadOnly Property LogCredentialUpdated As String = "Credential updated."
@@ -56,12 +67,16 @@ Public Class dictss_lib
     Public Shared ReadOnly Property PurchaseDateUpdateStart As String = "UPDATE Computer SET PurchaseDate = '"
     Public Shared ReadOnly Property WarrantyUpdateStart As String = "UPDATE Computer SET Warranty = '"
     Public Shared ReadOnly Property IdCondition As String = "' WHERE Id = '"
+    ' The same with the value and the id as parameters @p0, @p1.
+    Public Shared ReadOnly Property PurchaseDateUpdateSql As String = "UPDATE Computer SET PurchaseDate = @p0 WHERE Id = @p1"
+    Public Shared ReadOnly Property WarrantyUpdateSql As String = "UPDATE Computer SET Warranty = @p0 WHERE Id = @p1"
     Public Shared ReadOnly Property LogPurchaseDateUpdated As String = "Purchase date updated."
     Public Shared ReadOnly Property LogWarrantyUpdated As String = "Warranty updated."
 
-    ' Getschedule: SELECT * FROM Schedule [WHERE Id = 'id'] ORDER BY Id
+    ' Getschedule: SELECT * FROM Schedule [WHERE Id = @Id] ORDER BY Id
     Public Shared ReadOnly Property ScheduleSelect As String = "SELECT * FROM Schedule"
-    Public Shared ReadOnly Property ScheduleIdCondition As String = " WHERE Id = '"
+    Public Shared ReadOnly Property ScheduleIdCondition As String = " WHERE Id = @Id"
+    Public Shared ReadOnly Property ScheduleIdParameter As String = "@Id"
     Public Shared ReadOnly Property ScheduleSqlMarker As String = "ORDER BY"
     Public Shared ReadOnly Property ScheduleSqlSuffix As String = " ORDER BY Id"
     ' SCHEDULE(Id, Destination, Type, Frequency, Day, Hour, Minute, Filter, Qta); an empty Qta becomes 250.
@@ -77,15 +92,18 @@ Public Class dictss_lib
     Public Shared ReadOnly Property LogScheduleError As String = "Error reading the schedules: "
 
     ' GetFirstScanDate / GetFirstScanDateT: earliest SoftwarePc date of a software on a computer
-    ' (ORDER BY 1 = the selected date column).
-    Public Shared ReadOnly Property FirstScanSelect As String = "SELECT Date AS FirstScanDate FROM SoftwarePc WHERE Id_Computer = '"
-    Public Shared ReadOnly Property FirstScanMssqlSelect As String = "SELECT TOP 1 Date AS FirstScanDate FROM SoftwarePc WHERE Id_Computer = '"
-    Public Shared ReadOnly Property FirstScanSoftwareIdCondition As String = "' AND Id_Software = '"
-    Public Shared ReadOnly Property FirstScanByNameSelect As String = "SELECT sp.Date AS FirstScanDate FROM SoftwarePc sp INNER JOIN Software s ON s.Id = sp.Id_Software WHERE sp.Id_Computer = '"
-    Public Shared ReadOnly Property FirstScanByNameMssqlSelect As String = "SELECT TOP 1 sp.Date AS FirstScanDate FROM SoftwarePc sp INNER JOIN Software s ON s.Id = sp.Id_Software WHERE sp.Id_Computer = '"
-    Public Shared ReadOnly Property FirstScanSoftwareNameCondition As String = "' AND s.Name = '"
-    Public Shared ReadOnly Property FirstScanEnd As String = "' ORDER BY 1 LIMIT 1"
-    Public Shared ReadOnly Property FirstScanMssqlEnd As String = "' ORDER BY 1"
+    ' (ORDER BY 1 = the selected date column); computer, software id and name are parameters.
+    Public Shared ReadOnly Property FirstScanSelect As String = "SELECT Date AS FirstScanDate FROM SoftwarePc WHERE Id_Computer = @Id_Computer"
+    Public Shared ReadOnly Property FirstScanMssqlSelect As String = "SELECT TOP 1 Date AS FirstScanDate FROM SoftwarePc WHERE Id_Computer = @Id_Computer"
+    Public Shared ReadOnly Property FirstScanSoftwareIdCondition As String = " AND Id_Software = @Id_Software"
+    Public Shared ReadOnly Property FirstScanByNameSelect As String = "SELECT sp.Date AS FirstScanDate FROM SoftwarePc sp INNER JOIN Software s ON s.Id = sp.Id_Software WHERE sp.Id_Computer = @Id_Computer"
+    Public Shared ReadOnly Property FirstScanByNameMssqlSelect As String = "SELECT TOP 1 sp.Date AS FirstScanDate FROM SoftwarePc sp INNER JOIN Software s ON s.Id = sp.Id_Software WHERE sp.Id_Computer = @Id_Computer"
+    Public Shared ReadOnly Property FirstScanSoftwareNameCondition As String = " AND s.Name = @Name"
+    Public Shared ReadOnly Property FirstScanEnd As String = " ORDER BY 1 LIMIT 1"
+    Public Shared ReadOnly Property FirstScanMssqlEnd As String = " ORDER BY 1"
+    Public Shared ReadOnly Property FirstScanComputerParameter As String = "@Id_Computer"
+    Public Shared ReadOnly Property FirstScanSoftwareIdParameter As String = "@Id_Software"
+    Public Shared ReadOnly Property FirstScanSoftwareNameParameter As String = "@Name"
     Public Shared ReadOnly Property FirstScanDateColumn As String = "FirstScanDate"
     Public Shared ReadOnly Property LogFirstScanError As String = "Error reading the first scan date: "
 
