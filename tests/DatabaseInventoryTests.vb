@@ -76,10 +76,20 @@ Public Class DatabaseInventoryTests
 
     <Fact>
     Public Sub AddComputer_WithoutSerial_IsMatchedByName()
+        AddPc("PCY", "")
         AddPc("PCX", "")
         AddPc("PCX", "", D + 5)
         Assert.Equal(1, Count("Computer", "ComputerName = 'PCX'"))
         Assert.Equal(1, Count("Computer", "ComputerName = 'PCX' AND DatePc = " & (D + 5)))
+        Assert.Equal(1, Count("Computer", "ComputerName = 'PCY' AND DatePc = " & D)) ' the other computer without serial is left as it was
+    End Sub
+
+    <Fact>
+    Public Sub GetComputer_LeavesOutARowItCannotRead()
+        AddPc("PC1")
+        AddPc("PC2")
+        db.QueryReaderStart("UPDATE Computer SET pass = 'x', Manufacturer = NULL WHERE ComputerName = 'PC2'").Dispose()
+        Assert.Equal({"PC1"}, db.GetComputer(Nothing, True).Select(Function(c) CStr(c.ComputerName)))
     End Sub
 
     <Fact>
@@ -233,6 +243,14 @@ Public Class DatabaseInventoryTests
     End Sub
 
     <Fact>
+    Public Sub ProcessCharts_CountAProcessPerScanDate()
+        db.QueryReaderStart($"INSERT INTO Process (Id_Computer, Name, DatePc) VALUES (1, 'bash', {D}), (1, 'sshd', {D}), (1, 'bash', {D + 60})").Dispose()
+        Dim t = ManagementDate.EpochToDateTime(D)
+        Assert.Equal({t & "|1", t.AddMinutes(1) & "|1"}, CType(db.GetDataChart_Process("bash"), List(Of Object())).Select(Function(r) r(0) & "|" & r(1)))
+        Assert.Equal({t & "|1"}, db.GetDataChart("Processus,sshd").Select(Function(p) p.Key & "|" & p.Value))
+    End Sub
+
+    <Fact>
     Public Sub Displays_ManufacturerCodeIsNamed_LastDisplayIsTheLatestScan()
         Dim id = AddPc("PC1")
         Assert.True(db.AddDisplay(id, "Old", "DEL", "SER1", "1280x1024", "19", D))
@@ -313,6 +331,7 @@ Public Class DatabaseInventoryTests
                      db.GetSyslog().Select(Function(x) String.Join("|", x.Host, x.Severity, x.Facility, x.Message, x.Identifier, x.DatePC)))
         Assert.Single(db.GetSyslog("Host = 'host1' AND Message = 'it''s down' AND Severity = '3'"))
         Assert.Single(db.GetSyslog(Nothing, "1"))
+        Assert.Single(db.GetSyslog(Nothing, 1))
         Assert.Equal({"host1", "host2"}, db.GetSyslogHost())
     End Sub
 
@@ -325,6 +344,7 @@ Public Class DatabaseInventoryTests
         Assert.Single(db.GetSyslogConfig("Description = 'ssh' AND Enabled = '0' AND RegEx = '^sshd\[' AND Template = '0'"))
         db.UpdateSyslogConfigColum("g9", "c3")
         Assert.Single(db.GetSyslogConfig("IdGroup = 'g9'"))
+        Assert.Equal(3, CInt(db.GetSyslogConfig(Nothing, 1).Single().Id)) ' the last one only
         ' SyslogConfig(Id, RegEx, DefaultSeverity, Enabled, Columns, Date, Description, IdGroup): Add stores no severity or date
         Assert.Equal({"3|^kernel||1|c3|0|kern|g9", "2|^cron||1|c2|0|cron|g2", "1|^sshd\[||0|c1|0|ssh|g1"},
                      db.GetSyslogConfig().Select(Function(x) String.Join("|", x.Id, x.RegEx, x.DefaultSeverity, x.Status, x.ColumnHeaders, x.Timestamp, x.Infos, x.MatchGroup)))

@@ -333,6 +333,18 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
+    Public Sub AddSoftwareIfNotExists_Persistence_ReplacesTodaysRows()
+        While Now.Millisecond > 500 ' the call works out the same stamps within this second
+            Threading.Thread.Sleep(20)
+        End While
+        Dim stamps = ManagementDate.DateTimeToEpoch(Now.Date) & ", " & ManagementDate.DateTimeToEpoch(Now.AddDays(1))
+        Exec("INSERT INTO SoftwarePc (Id_Computer, Id_Software, New, [Update]) VALUES (1, 1, " & stamps & ")")
+        Exec("INSERT INTO software_pc (Id_Computer, NomeSoftware, New, [Update]) VALUES (1, 'Old', " & stamps & ")")
+        db.AddSoftwareIfNotExists(1, D1, {Sw("Vim", "9.0")}, True, False)
+        Assert.Equal({"Vim"}, Exec("SELECT NomeSoftware FROM software_pc WHERE Id_Computer = 1"))
+    End Sub
+
+    <Fact>
     Public Sub AddDashboardIfNotExists_StoresEntriesGroupsOnceAndDetail()
         db.AddDashboardIfNotExists(New List(Of DASHBOARD) From {
             New DASHBOARD("PC1", 1, "NEW", D1), New DASHBOARD("PC2", 1, "REMOVED", D1),

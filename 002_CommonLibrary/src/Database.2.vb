@@ -82,7 +82,7 @@ Partial Public Class Database
                     Next
                 End If
             Else
-                Query("DELETE FROM software_pc Where Id_Computer='" & Id_Computer & "' and New='" & ManagementDate.DateTimeToEpoch(DateTime.Now.Date) & "' and Update='" & ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1)))
+                Query("DELETE FROM software_pc Where Id_Computer='" & Id_Computer & "' and New='" & ManagementDate.DateTimeToEpoch(DateTime.Now.Date) & "' and [Update]='" & ManagementDate.DateTimeToEpoch(DateTime.Now.AddDays(1)) & "'")
                 Try
                     For line As Integer = 0 To SoftwareRecived.Count - 1
                         xreturn = xreturn & AddSoftware_PC(Id_Computer, SoftwareRecived(line), data, xreturn, SoftwareAdvance)
@@ -198,6 +198,8 @@ Partial Public Class Database
                                       dr("PriorScan"), dr("ChangeDatePass"))
 
                         Catch ex As Exception
+                            Logger.Log(Logger.ErrorLevel.LOG_ERR, "EXCEPTION: GetComputer in " & query & vbCrLf & ex.Message, 0)
+                            Continue While
                         End Try
 
                     End If

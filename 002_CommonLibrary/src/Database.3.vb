@@ -24,7 +24,7 @@ Partial Public Class Database
         If type <> Nothing AndAlso type.Trim.Length > 0 Then
             group = " where " & Parameters.Oid.Machine.PROCESS & "='" & Replace(type, "'", "''") & "'"
         End If
-        sql = "SELECT count(*) as nb," & select_First & where & " as " & Parameters.Oid.Machine.Accueil_date & " FROM " & Parameters.Oid.Machine.TABLE & " " & field & group & " group by " & select_First & where & " order by " & where
+        sql = "SELECT count(*) as nb," & where & " as " & Parameters.Oid.Machine.Accueil_date & field & " FROM " & Parameters.Oid.Machine.TABLE & " " & group & " group by " & where & " order by " & where
         Dim listOfResult As New Dictionary(Of DateTime, Integer)
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             Try
@@ -52,10 +52,10 @@ Partial Public Class Database
         Dim sql As String
         If Is_MSSQL = True Then
             Dim where As String = " convert(DATE, " + Parameters.Oid.Machine.Accueil_date + ")"
-            sql = "SELECT count(*) AS CountProcess," + where + " AS Date Process FROM " + Parameters.Oid.Machine.TABLE + " " + group + " GROUP BY " + where + " ORDER BY " + where
+            sql = "SELECT count(*) AS nb," + where + " AS " + Parameters.Oid.Machine.Accueil_date + " FROM " + Parameters.Oid.Machine.TABLE + " " + group + " GROUP BY " + where + " ORDER BY " + where
         Else
             sql = "SELECT count(*) AS CountProcess," + Parameters.Oid.Machine.Accueil_date + ",Process FROM machine GROUP BY Processus,Date ORDER BY Date"
-            sql &= "SELECT count(*) as nb,datetime(" + Parameters.Oid.Machine.Accueil_date + ") as " + Parameters.Oid.Machine.Accueil_date + "," & Parameters.Oid.Machine.PROCESS & " FROM " & Parameters.Oid.Machine.TABLE & " group by datetime(" + Parameters.Oid.Machine.Accueil_date + ") order by datetime(" + Parameters.Oid.Machine.Accueil_date + ")"
+            sql = "SELECT count(*) as nb,datetime(" + Parameters.Oid.Machine.Accueil_date + ") as " + Parameters.Oid.Machine.Accueil_date + "," & Parameters.Oid.Machine.PROCESS & " FROM " & Parameters.Oid.Machine.TABLE & group & " group by datetime(" + Parameters.Oid.Machine.Accueil_date + ") order by datetime(" + Parameters.Oid.Machine.Accueil_date + ")"
         End If
 
         Dim listOfResult As New List(Of Object())
@@ -67,8 +67,8 @@ Partial Public Class Database
                     If Is_MSSQL Then
                         r(0) = reader.Item(Parameters.Oid.Machine.Accueil_date)
                     Else
-                        Dim date_str As Integer = reader.Item(Parameters.Oid.Machine.Accueil_date)
-                        Dim dateRep As Date = ManagementDate.EpochToDateTime(date_str)
+                        Dim date_str As String = reader.Item(Parameters.Oid.Machine.Accueil_date)
+                        Dim dateRep As Date = DateTime.ParseExact(date_str, Parameters.BDD.Format, System.Globalization.CultureInfo.InvariantCulture)
                         r(0) = dateRep
                     End If
                     Dim countValue As Object = reader.Item("nb")

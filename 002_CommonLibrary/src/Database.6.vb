@@ -275,7 +275,7 @@ Partial Public Class Database
             strSQL = ur.SQL_SELECT_COMPUTER_SHARE_1
         End If
         If (Is_MSSQL) Then
-            If where.ToString.ToUpper().Contains("FROM COMPUTER_DEVICE_SHARE") Then
+            If If(where, "").ToString.ToUpper().Contains("FROM COMPUTER_DEVICE_SHARE") Then
                 strSQL = ur.SQL_SELECT_COMPUTER_SERVICE_3 & limit & ur.SQL_SELECT_COMPUTER_SHARE_2
             Else
                 strSQL = ur.SQL_SELECT_COMPUTER_SHARE_3 & limit & ur.SQL_SELECT_COMPUTER_SHARE_4

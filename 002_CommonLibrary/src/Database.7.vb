@@ -11,10 +11,10 @@ Partial Public Class Database
             sql = PostgresStartupDate
         End If
 
-        If Is_MSSQL AndAlso where.ToString.ToUpper.Contains("CREATE ") Then
+        If Is_MSSQL AndAlso If(where, "").ToString.ToUpper.Contains("CREATE ") Then
             sql = PostgresAlterTableandInsertTable & limit & PostgresAlterTableandInsertTableendTable
         End If
-        If Is_MSSQL AndAlso Not where.ToString.ToUpper.Contains("CREATE ") Then
+        If Is_MSSQL AndAlso Not If(where, "").ToString.ToUpper.Contains("CREATE ") Then
             sql = PostgresAlterTable & limit & PostgresAlterTableaddColumn
         End If
 
@@ -53,10 +53,10 @@ Partial Public Class Database
         If Not Is_MSSQL Then
             sql = SqlitePrinterDate
         End If
-        If Is_MSSQL AndAlso where.ToString.ToUpper.Contains("CREATE ") Then
+        If Is_MSSQL AndAlso If(where, "").ToString.ToUpper.Contains("CREATE ") Then
             sql = PostgresAlterTableandInsertTable & limit & BootDate
         End If
-        If Is_MSSQL AndAlso Not where.ToString.ToUpper.Contains("CREATE ") Then
+        If Is_MSSQL AndAlso Not If(where, "").ToString.ToUpper.Contains("CREATE ") Then
             sql = PostgresAlterTable & limit & PrinterDate
         End If
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
@@ -219,7 +219,7 @@ Partial Public Class Database
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
             sql = sql & WhereClause & where
         End If
-        If top <> Nothing AndAlso (top.Trim.Length > 0 And top > 0) Then
+        If top <> Nothing AndAlso (top.ToString.Trim.Length > 0 And top > 0) Then
             sql = sql.Replace(SqliteOrderBy, SqlTop & top & SyslogTopOrderBy)
         End If
         If order <> Nothing And order = DESC Then
@@ -262,7 +262,7 @@ Partial Public Class Database
         If where <> Nothing AndAlso where.Trim.Length > 0 Then
             sql = sql & WhereClause & where
         End If
-        If top <> Nothing AndAlso (top.Trim.Length > 0 And top > 0) Then
+        If top <> Nothing AndAlso (top.ToString.Trim.Length > 0 And top > 0) Then
             sql = sql.Replace(SqliteOrderBy, SqlTop & top & SyslogConfigTopOrderBy)
         End If
         Dim syslogconfigs As List(Of DataType.SyslogConfig) = New List(Of DataType.SyslogConfig)
