@@ -254,6 +254,34 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
+    Public Sub GetChanges_WithoutSoftwareGivesEachSoftwareItsOwnState()
+        ScanBoth()
+        SetVersions()
+        Dim pcs = db.GetComputer("", True)
+        Dim byId As List(Of ReportSoftware) = db.GetChanges(Nothing, True, 99999, "", pcs)
+        Dim byName As List(Of ReportSoftware) = db.GetChangesT(Nothing, True, 99999, "", pcs)
+
+        For Each l In {byId, byName}
+            Assert.Equal("1,2", Ids(l.Single(Function(s) CStr(s.NomeSoftware) = "Firefox").NewInstall))
+            Assert.Empty(l.Single(Function(s) CStr(s.NomeSoftware) = "Firefox").Removed)
+            Assert.Equal("1,2", Ids(l.Single(Function(s) CStr(s.NomeSoftware) = "Vim").Removed))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GetChanges_SoftwareWithoutProcessOrVersionRowIsChecked()
+        ScanBoth()
+        Exec("INSERT INTO version (id_software, status_license, allowed) VALUES (1, 0, 1)")    ' no process row; Vim has no version row
+        Dim pcs = db.GetComputer("", True)
+
+        Dim ff As List(Of ReportSoftware) = db.GetChanges(Nothing, True, 99999, "", pcs, 1)
+
+        Assert.Equal("1,2", Ids(ff.Single().NewInstall))
+        Assert.Equal("1,2", Ids(db.GetChangesT(Nothing, True, 99999, "", pcs, "Firefox").Single().NewInstall))
+        Assert.Empty(db.GetChangesT(Nothing, True, 99999, "", pcs, "Vim").Single().NewInstall)
+    End Sub
+
+    <Fact>
     Public Sub CheckIfSoftwareIsInstalled_OneKeyPerComputerAndSoftware()
         ScanBoth()
         Scan(1, D2, False, Sw("Firefox", "1.0"))                      ' the same pair again
@@ -351,6 +379,7 @@ Public Class DatabaseSoftwareTests
 
         Assert.Equal("PC1|4647|Security|admin|explorer.exe|2026-01-01",
                      String.Join("|", {ev.Id_Computer, ev.IdEvent, ev.Type, ev.Description, ev.UserName, ev.Datepc}.Select(Function(v) aes.AES_Decrypt(v, db.pippa))))
+        Assert.Equal(msg, aes.AES_Decrypt(ev.Message, db.pippa))                              ' stored as passed in, encrypted once
         Assert.Null(db.Convert_event_to_new("PC1", "Security - ", "", ""))
     End Sub
 

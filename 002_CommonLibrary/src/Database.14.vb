@@ -468,6 +468,7 @@ Partial Public Class Database
                 End While
 
                 For Each CS In ComputerSoftware
+                    id_software = CS.Id_Software
                     For Each pc As ITAssetTool.DataType.Computer In ComputerList
 
                         Dim tot As Integer = CType(GetSoftwareNotApproved(pc.Id), List(Of String)).Count
@@ -633,6 +634,7 @@ Partial Public Class Database
                 End While
 
                 For Each CS In ComputerSoftware
+                    If String.IsNullOrEmpty(softwareNameX) Then strSoft = CS.Id_Software
                     For Each pc As ITAssetTool.DataType.Computer In ComputerList
 
                         If Not Is_MSSQL() Then

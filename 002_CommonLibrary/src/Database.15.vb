@@ -23,7 +23,7 @@ Partial Public Class Database
         ' the SQL Server branch builds one from MSSQL_parameters.
         If Is_MSSQL = False Then
 
-            sql.Append("select ID_computer, id_software from v_software_versions where CHECKEXIST =1 ")
+            sql.Append("select ID_computer, id_software, CHECKEXIST from v_software_versions where CHECKEXIST =1 ")
             Dim connectionstring As String = GetConnectionString(Nothing, Nothing, False)
 
             Dim _Connection As New SQLiteConnection(connectionstring)
@@ -34,13 +34,12 @@ Partial Public Class Database
             _dataadapter.Fill(_DataSet)
             Dim rows() As DataRow = _DataSet.Tables(0).Select()
             For Each row As DataRow In rows
-                If True Then ' the WHERE keeps only CHECKEXIST = 1 rows; the column itself is not selected
+                If (row.Item("CHECKEXIST") = 1) Then
                     _computerId = row.Item("ID_computer")
                     _softwareId = row.Item("id_software")
-                    ' Unlike the SQL Server branch, this Add has no ContainsKey guard and sits
-                    ' outside any Try, so a repeated pair raises the dictionary's duplicate-key
-                    ' exception out of the method.
-                    dict_res.Add(CStr(_computerId) & "_" & CStr(_softwareId), 1)
+                    ' As in the SQL Server branch, a repeated pair is skipped, so each key holds
+                    ' the value 1 exactly once.
+                    If Not dict_res.ContainsKey(CStr(_computerId) & "_" & CStr(_softwareId)) Then dict_res.Add(CStr(_computerId) & "_" & CStr(_softwareId), 1)
                 End If
             Next
             _Connection.Close()
@@ -49,7 +48,7 @@ Partial Public Class Database
             ' The Using block disposes Conn1 on every exit path, including when Fill or a row
             ' conversion throws.
             Using Conn1 As New SqlConnection(ConnectionString)
-                sql.AppendLine("select ID_computer, id_software from v_software_versions where CHECKEXIST = 1")
+                sql.AppendLine("select ID_computer, id_software, CHECKEXIST from v_software_versions where CHECKEXIST = 1")
 
                 Dim _DataSet As New DataSet
                 Dim _dataadapter As New SqlDataAdapter(sql.ToString, Conn1)
@@ -90,7 +89,7 @@ Partial Public Class Database
     End Function
 
     ''' <summary>
-    ''' For one software id (0 by default), pairs every computer with that software and attaches its
+    ''' For one software id (0 by default: every software), pairs every computer with that software and attaches its
     ''' process, version, license and exclusion data. It then adds suffixed flag keys per computer
     ''' to a string dictionary. cn must be a SQLiteConnection or SqlConnection that matches
     ''' Is_MSSQL, because the CType conversion below fails on any other type.
@@ -115,8 +114,8 @@ Partial Public Class Database
             ' exclusion row exists, leaving those columns NULL.
             sqlben.Append(" from computer,software  left join process on process.id=software.ALLOW_PROCESS  left join version on version.id_software=software.id  left join ")
             ' The id is an Integer, so the appended text is a plain number. With the default 0,
-            ' the filter is software.id = 0.
-            sqlben.Append(" license on version.status_license=license.id left join r_exclude_computer_software on (computer.id = r_exclude_computer_software.id_computer and software.ID = r_exclude_computer_software.id_software) where software.id=" & id_softwareDaVerificare & " ")
+            ' every software is kept.
+            sqlben.Append(" license on version.status_license=license.id left join r_exclude_computer_software on (computer.id = r_exclude_computer_software.id_computer and software.ID = r_exclude_computer_software.id_software) where (software.id=" & id_softwareDaVerificare & " or " & id_softwareDaVerificare & "=0) ")
             ' GROUP BY collapses a software's several versions to one row per computer/software
             ' pair; in SQLite the ungrouped columns then come from an arbitrary row of the group.
             sqlben.Append(" Group by computer.id,software.ID ORDER BY computer.id; ")
@@ -130,7 +129,7 @@ Partial Public Class Database
             sqlben.Append(" r_exclude_computer_software.id_computer As es_id_computer,")
             sqlben.Append(" r_exclude_computer_software.include  As es_include")
             sqlben.Append(" from computer,software  left join process on process.id=software.ALLOW_PROCESS  left join version on version.id_software=software.id  left join ")
-            sqlben.Append(" license on version.status_license=license.id left join r_exclude_computer_software on (computer.id = r_exclude_computer_software.id_computer and software.ID = r_exclude_computer_software.id_software) where software.id=" & id_softwareDaVerificare & " ")
+            sqlben.Append(" license on version.status_license=license.id left join r_exclude_computer_software on (computer.id = r_exclude_computer_software.id_computer and software.ID = r_exclude_computer_software.id_software) where (software.id=" & id_softwareDaVerificare & " or " & id_softwareDaVerificare & "=0) ")
             sqlben.Append(" Group by computer.id,software.ID ORDER BY computer.id; ")
 
         Else ' NO DETTAGLI
@@ -141,7 +140,7 @@ Partial Public Class Database
             sqlben.Append(" r_exclude_computer_software.id_computer As es_id_computer,")
             sqlben.Append(" r_exclude_computer_software.include  As es_include, software.ALLOW_RUN  ")
             sqlben.Append(" from computer,software  left join process on process.id=software.ALLOW_PROCESS  left join version on version.id_software=software.id  left join ")
-            sqlben.Append(" license on version.status_license=license.id left join r_exclude_computer_software on (computer.id = r_exclude_computer_software.id_computer and software.ID = r_exclude_computer_software.id_software) where software.id=" & id_softwareDaVerificare & " ")
+            sqlben.Append(" license on version.status_license=license.id left join r_exclude_computer_software on (computer.id = r_exclude_computer_software.id_computer and software.ID = r_exclude_computer_software.id_software) where (software.id=" & id_softwareDaVerificare & " or " & id_softwareDaVerificare & "=0) ")
             sqlben.Append(" Group by computer.id,software.ID ORDER BY computer.id; ")
         End If
 
@@ -187,9 +186,10 @@ Partial Public Class Database
             _version_status_license = CStr(row.Item("version_status_license"))
             ' _ALLOW_RUN reads version.allowed, _CHECKEXIST reads software.always_installed and
             ' _CHECKITALYCONSISTENCY reads process.allowed_scan.
-            _ALLOW_RUN = CStr(row.Item("allowed"))
+            ' A missing version or process row (NULL from the left join) counts as 0.
+            _ALLOW_RUN = CStr(If(IsDBNull(row.Item("allowed")), 0, row.Item("allowed")))
             _CHECKEXIST = CInt(row.Item("always_installed"))
-            _CHECKITALYCONSISTENCY = CInt(row.Item("allowed_scan"))
+            _CHECKITALYCONSISTENCY = CInt(If(IsDBNull(row.Item("allowed_scan")), 0, row.Item("allowed_scan")))
 
             ' SEGNALAZIONE VERSIONE IMMEDIATA
             If _ALLOW_RUN = 1 Then
@@ -299,10 +299,10 @@ Partial Public Class Database
             Dim _version_status_license = Convert.ToBoolean(row.Item("version_status_license"))
             ' The local names differ from CheckStatusSoftware: _CHECKITALYCONSISTENCY reads
             ' version.allowed and _ALLOW_RUN reads process.allowed_scan, so the flags follow the
-            ' same columns as there.
-            Dim _CHECKITALYCONSISTENCY = Convert.ToBoolean(row.Item("allowed"))
+            ' same columns as there. A missing version or process row (NULL) counts as False.
+            Dim _CHECKITALYCONSISTENCY = Convert.ToBoolean(If(IsDBNull(row.Item("allowed")), 0, row.Item("allowed")))
             Dim _CHECKEXIST = Convert.ToBoolean(row.Item("always_installed"))
-            Dim _ALLOW_RUN = Convert.ToBoolean(row.Item("allowed_scan"))
+            Dim _ALLOW_RUN = Convert.ToBoolean(If(IsDBNull(row.Item("allowed_scan")), 0, row.Item("allowed_scan")))
 
             ' SEGNALAZIONE VERSIONE IMMEDIATA
             If (_CHECKITALYCONSISTENCY AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVS")))) Then

@@ -192,7 +192,7 @@ Partial Public Class Database
                                 Dim enc_Email_Primary As String = " "
                                 Dim enc_Email_Secondary As String = " "
                                 Dim enc_GSM As String = " "
-                                Dim date_modified As Date
+                                Dim date_modified As String = " "
                                 Dim updateQuery As String = ""
 
                                 ' c counts the rows added to updateQuery since the last flush;
@@ -204,58 +204,64 @@ Partial Public Class Database
                                 Using reader7 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
                                     Try
                                         While reader7.Read()
+                                            ' A failing row (a null column, a value that does not decrypt) is skipped
+                                            ' alone; the loop goes on and the final flush below still runs.
+                                            Try
 
-                                            enc_Password = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Username = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Secret = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Name = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Address = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Phone = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Email_Contact = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Email_Primary = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_Email_Secondary = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            enc_GSM = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                            date_modified = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Password = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Username = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Secret = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Name = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Address = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Phone = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Email_Contact = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Email_Primary = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_Email_Secondary = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                enc_GSM = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                date_modified = AES.AES_Decrypt_old(reader7(" "), pippa)
 
-                                            enc_Password = AES.AES_Encrypt(enc_Password, pippa)
-                                            enc_Username = AES.AES_Encrypt(enc_Username, pippa)
-                                            enc_Secret = AES.AES_Encrypt(enc_Secret, pippa)
-                                            enc_Name = AES.AES_Encrypt(enc_Name, pippa)
-                                            enc_Address = AES.AES_Encrypt(enc_Address, pippa)
-                                            enc_Phone = AES.AES_Encrypt(enc_Phone, pippa)
-                                            enc_Email_Contact = AES.AES_Encrypt(enc_Email_Contact, pippa)
-                                            enc_Email_Primary = AES.AES_Encrypt(enc_Email_Primary, pippa)
-                                            enc_Email_Secondary = AES.AES_Encrypt(enc_Email_Secondary, pippa)
-                                            enc_GSM = AES.AES_Encrypt(enc_GSM, pippa)
-                                            date_modified = AES.AES_Encrypt(date_modified, pippa)
+                                                enc_Password = AES.AES_Encrypt(enc_Password, pippa)
+                                                enc_Username = AES.AES_Encrypt(enc_Username, pippa)
+                                                enc_Secret = AES.AES_Encrypt(enc_Secret, pippa)
+                                                enc_Name = AES.AES_Encrypt(enc_Name, pippa)
+                                                enc_Address = AES.AES_Encrypt(enc_Address, pippa)
+                                                enc_Phone = AES.AES_Encrypt(enc_Phone, pippa)
+                                                enc_Email_Contact = AES.AES_Encrypt(enc_Email_Contact, pippa)
+                                                enc_Email_Primary = AES.AES_Encrypt(enc_Email_Primary, pippa)
+                                                enc_Email_Secondary = AES.AES_Encrypt(enc_Email_Secondary, pippa)
+                                                enc_GSM = AES.AES_Encrypt(enc_GSM, pippa)
+                                                date_modified = AES.AES_Encrypt(date_modified, pippa)
 
-                                            ' A row whose re-encrypted password comes out empty is
-                                            ' not added to updateQuery and so is never written by
-                                            ' FastUpdate.
-                                            If enc_Password.Length > 0 Then
-                                                Try
-                                                    c += 1
-                                                    ' Each kept row appends one statement fragment that
-                                                    ' carries all eleven new values; nothing is sent
-                                                    ' until the batch is flushed.
-                                                    updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
+                                                ' A row whose re-encrypted password comes out empty is
+                                                ' not added to updateQuery and so is never written by
+                                                ' FastUpdate.
+                                                If enc_Password.Length > 0 Then
+                                                    Try
+                                                        c += 1
+                                                        ' Each kept row appends one statement fragment that
+                                                        ' carries all eleven new values; nothing is sent
+                                                        ' until the batch is flushed.
+                                                        updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
 
 
-                                                    ' Flushing every 500 rows bounds the size of each
-                                                    ' FastUpdate call. With 1,234 kept rows the flushes
-                                                    ' carry 500 and 500 rows, and the final call after
-                                                    ' the loop carries the last 234.
-                                                    If c = 500 Then
-                                                        FastUpdate(updateQuery)
-                                                        ' After a flush the batch restarts from a single
-                                                        ' space and the counter goes back to zero.
-                                                        updateQuery = " "
-                                                        c = 0
-                                                    End If
-                                                Catch ex As Exception
+                                                        ' Flushing every 500 rows bounds the size of each
+                                                        ' FastUpdate call. With 1,234 kept rows the flushes
+                                                        ' carry 500 and 500 rows, and the final call after
+                                                        ' the loop carries the last 234.
+                                                        If c = 500 Then
+                                                            FastUpdate(updateQuery)
+                                                            ' After a flush the batch restarts from a single
+                                                            ' space and the counter goes back to zero.
+                                                            updateQuery = " "
+                                                            c = 0
+                                                        End If
+                                                    Catch ex As Exception
 
-                                                End Try
-                                            End If
+                                                    End Try
+                                                End If
+                                            Catch ex As Exception
+
+                                            End Try
                                         End While
                                     
                                         ' Sends whatever is left after the last full batch, even
@@ -276,36 +282,42 @@ Partial Public Class Database
                                 Using reader6 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
                                     Try
                                         While reader6.Read()
+                                            ' A failing row (a null column) is skipped
+                                            ' alone; the loop goes on and the final flush below still runs.
+                                            Try
 
-                                            enc_Password = reader6(" ")
-                                            enc_Username = reader6(" ")
-                                            enc_Secret = reader6(" ")
-                                            enc_Name = reader6(" ")
-                                            enc_Address = reader6(" ")
-                                            enc_Phone = reader6(" ")
-                                            enc_Email_Contact = reader6(" ")
-                                            enc_Email_Primary = reader6(" ")
-                                            enc_Email_Secondary = Escape(reader6(" "))
-                                            enc_GSM = reader6(" ")
-                                            date_modified = reader6(" ")
+                                                enc_Password = reader6(" ")
+                                                enc_Username = reader6(" ")
+                                                enc_Secret = reader6(" ")
+                                                enc_Name = reader6(" ")
+                                                enc_Address = reader6(" ")
+                                                enc_Phone = reader6(" ")
+                                                enc_Email_Contact = reader6(" ")
+                                                enc_Email_Primary = reader6(" ")
+                                                enc_Email_Secondary = Escape(reader6(" "))
+                                                enc_GSM = reader6(" ")
+                                                date_modified = reader6(" ")
 
-                                            ' Same rule as the first pass: an empty password skips
-                                            ' the row, and the batch is flushed every 500 rows.
-                                            If enc_Password.Length > 0 Then
-                                                Try
-                                                    c += 1
-                                                    updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
+                                                ' Same rule as the first pass: an empty password skips
+                                                ' the row, and the batch is flushed every 500 rows.
+                                                If enc_Password.Length > 0 Then
+                                                    Try
+                                                        c += 1
+                                                        updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
 
 
-                                                    If c = 500 Then
-                                                        FastUpdate(updateQuery)
-                                                        updateQuery = " "
-                                                        c = 0
-                                                    End If
-                                                Catch ex As Exception
+                                                        If c = 500 Then
+                                                            FastUpdate(updateQuery)
+                                                            updateQuery = " "
+                                                            c = 0
+                                                        End If
+                                                    Catch ex As Exception
 
-                                                End Try
-                                            End If
+                                                    End Try
+                                                End If
+                                            Catch ex As Exception
+
+                                            End Try
                                         End While
                                   
                                         ' Final flush for the second pass, sending the rows left
@@ -429,9 +441,9 @@ Partial Public Class Database
 
                             End If
 
-                            ' res2 and secvalue3 are declared once, outside the loop, and are not
-                            ' reset on each pass. When the query for some i returns no row, they
-                            ' still hold the values read for an earlier i.
+                            ' res2 and secvalue3 are declared once, outside the loop, and reset on
+                            ' each pass, so an i whose query returns no row is skipped instead of
+                            ' taking the values read for an earlier i.
                             Dim res2 As String = " "
                             Dim secvalue3 As String = " "
                             ' Numbered entries 1 to 50 are handled one at a time, each through its
@@ -441,6 +453,8 @@ Partial Public Class Database
                                 ' check below; whether anything is rewritten then depends on res2
                                 ' and secvalue3.
                                 res = " "
+                                res2 = " "
+                                secvalue3 = " "
                                 query2 = " " + i.ToString + " "
 
                                 Using reader6 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
@@ -545,49 +559,55 @@ Partial Public Class Database
                                     Using reader7 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
                                         Try
                                             While reader7.Read()
+                                                ' A failing row (a null column, a value that does not decrypt) is skipped
+                                                ' alone; the loop goes on and the final flush below still runs.
+                                                Try
 
-                                                enc_Password = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Username = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Secret = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Name = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Address = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Phone = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Email_Contact = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Email_Primary = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_Email_Secondary = AES.AES_Decrypt_old(reader7(" "), pippa)
-                                                enc_GSM = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Password = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Username = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Secret = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Name = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Address = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Phone = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Email_Contact = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Email_Primary = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_Email_Secondary = AES.AES_Decrypt_old(reader7(" "), pippa)
+                                                    enc_GSM = AES.AES_Decrypt_old(reader7(" "), pippa)
 
-                                                enc_Password = AES.AES_Encrypt(enc_Password, pippa)
-                                                enc_Username = AES.AES_Encrypt(enc_Username, pippa)
-                                                enc_Secret = AES.AES_Encrypt(enc_Secret, pippa)
-                                                enc_Name = AES.AES_Encrypt(enc_Name, pippa)
-                                                enc_Address = AES.AES_Encrypt(enc_Address, pippa)
-                                                enc_Phone = AES.AES_Encrypt(enc_Phone, pippa)
-                                                enc_Email_Contact = AES.AES_Encrypt(enc_Email_Contact, pippa)
-                                                enc_Email_Primary = AES.AES_Encrypt(enc_Email_Primary, pippa)
-                                                enc_Email_Secondary = AES.AES_Encrypt(enc_Email_Secondary, pippa)
-                                                enc_GSM = AES.AES_Encrypt(enc_GSM, pippa)
-
-
-                                                ' Rows with an empty re-encrypted password are
-                                                ' skipped. With 600 kept rows, FastUpdate is called
-                                                ' with 250 and 250 rows, and the final call after
-                                                ' the loop sends the last 100.
-                                                If enc_Password.Length > 0 Then
-                                                    Try
-                                                        c += 1
-                                                        updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " "
+                                                    enc_Password = AES.AES_Encrypt(enc_Password, pippa)
+                                                    enc_Username = AES.AES_Encrypt(enc_Username, pippa)
+                                                    enc_Secret = AES.AES_Encrypt(enc_Secret, pippa)
+                                                    enc_Name = AES.AES_Encrypt(enc_Name, pippa)
+                                                    enc_Address = AES.AES_Encrypt(enc_Address, pippa)
+                                                    enc_Phone = AES.AES_Encrypt(enc_Phone, pippa)
+                                                    enc_Email_Contact = AES.AES_Encrypt(enc_Email_Contact, pippa)
+                                                    enc_Email_Primary = AES.AES_Encrypt(enc_Email_Primary, pippa)
+                                                    enc_Email_Secondary = AES.AES_Encrypt(enc_Email_Secondary, pippa)
+                                                    enc_GSM = AES.AES_Encrypt(enc_GSM, pippa)
 
 
-                                                        If c = 250 Then
-                                                            FastUpdate(updateQuery)
-                                                            updateQuery = " "
-                                                            c = 0
-                                                        End If
-                                                    Catch ex As Exception
+                                                    ' Rows with an empty re-encrypted password are
+                                                    ' skipped. With 600 kept rows, FastUpdate is called
+                                                    ' with 250 and 250 rows, and the final call after
+                                                    ' the loop sends the last 100.
+                                                    If enc_Password.Length > 0 Then
+                                                        Try
+                                                            c += 1
+                                                            updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " "
 
-                                                    End Try
-                                                End If
+
+                                                            If c = 250 Then
+                                                                FastUpdate(updateQuery)
+                                                                updateQuery = " "
+                                                                c = 0
+                                                            End If
+                                                        Catch ex As Exception
+
+                                                        End Try
+                                                    End If
+                                                Catch ex As Exception
+
+                                                End Try
                                             End While
                                        
                                             ' Final flush of the rows left after the last full
@@ -701,6 +721,8 @@ Partial Public Class Database
                                 ' to 50, where the SQL Server loop covers 1 to 50.
                                 For i As Integer = 0 To 50 Step 1
                                     res = " "
+                                    res2 = " "
+                                    secvalue3 = " "
                                     query2 = " " + i.ToString + " "
 
                                     Using reader6 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)

@@ -922,9 +922,9 @@ Partial Public Class Database
             Process_ = AES.AES_Encrypt(Process_, pippa)
             Nome_Evento = AES.AES_Encrypt(Nome_Evento, pippa)
 
-            ' Message and Data are encrypted from the parameter values as they were passed in. The
-            ' rows decrypted above are never written back into Message.
-            Message = AES.AES_Encrypt(Message, pippa)
+            ' Message arrives already encrypted with pippa (the branches above decrypt it), so it
+            ' is stored as passed in; Data is encrypted from the value passed in. The rows
+            ' decrypted above are never written back into Message.
             Data = AES.AES_Encrypt(Data, pippa)
 
 
