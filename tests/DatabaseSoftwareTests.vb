@@ -150,6 +150,30 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
+    Public Sub ChangeApprovedSoftware_ByNameTogglesEachVersionOnItsOwn()
+        ScanBoth()
+        Scan(1, D2, False, Sw("Firefox", "2.0"))                      ' Firefox: ids 1 and 3
+        db.ChangeApprovedSoftware(Pc("S1"), "1")
+        db.ChangeApprovedSoftware(Pc("S1"), "Firefox")                ' 1 withdrawn, 3 approved
+        Assert.Equal({"1|1", "3|0"}, Exec("SELECT Id_Software, Removed FROM SoftwarePcT ORDER BY Id"))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeApprovedSoftware_RefusedWriteIsReportedAndNotCounted()
+        ScanBoth()
+        Exec("UPDATE Computer SET NotApproved = 5")
+        db.ChangeApprovedSoftware(Pc("S1"), "1")
+        db.ChangeApprovedSoftwareT(Pc("S1"), "Vim")
+        Exec("CREATE TRIGGER refuse_ins BEFORE INSERT ON SoftwarePcT BEGIN SELECT RAISE(ABORT, 'refused'); END;" &
+             "CREATE TRIGGER refuse_upd BEFORE UPDATE ON SoftwarePcT BEGIN SELECT RAISE(ABORT, 'refused'); END;")
+
+        Assert.False(db.ChangeApprovedSoftware(Pc("S1"), "1"))        ' withdrawals refused
+        Assert.False(db.ChangeApprovedSoftwareT(Pc("S1"), "Vim"))
+        db.ChangeApprovedSoftware(Pc("S1"), "2")                        ' approval refused
+        Assert.Equal({"3"}, Exec("SELECT NotApproved FROM Computer WHERE Id = 1"))
+    End Sub
+
+    <Fact>
     Public Sub MassApproval_ApprovesEverySoftwareAndItsRemovalOnEveryComputer()
         ScanBoth()
         db.AddTabVar("SERVICE", "MASS_APPROVAL", "1")
@@ -300,6 +324,13 @@ Public Class DatabaseSoftwareTests
     End Sub
 
     <Fact>
+    Public Sub IsNewSoftwareAndProcess_AnUnreadableCountIsNotNew()
+        Exec("ALTER TABLE Software RENAME TO sw; ALTER TABLE Process RENAME TO pr")
+        Assert.False(db.IsNewSoftware(Sw("Firefox", "1.0")))
+        Assert.False(db.IsNewProcess("bash"))
+    End Sub
+
+    <Fact>
     Public Sub ConsoleLog_WriteReadAndPurge()
         db.WriteConsoleLog("first 'quoted'", "SNMP", D1)
         db.WriteConsoleLog("second", "SNMP", D2)
@@ -320,6 +351,22 @@ Public Class DatabaseSoftwareTests
         db.PurgeDb(2, "IAT_Credential")
         Assert.Equal({"b", "c"}, Exec("SELECT username FROM IAT_Credential ORDER BY ID"))
         Assert.Null(db.PurgeSOFTWARE(1))                                ' SQL Server only
+    End Sub
+
+    <Fact>
+    Public Sub PurgeArchive_DeletesArchivesOlderThanTheKeptMonths()
+        Dim folder = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Database).Assembly.Location), "data")
+        Dim ages = {1, 2, 13, 36}
+        Dim names = ages.Select(Function(m) IO.Path.Combine(folder, "Archivio_" & Date.Now.AddMonths(-m).ToString("ddMMyyyy") & ".zip")).ToList()
+        IO.Directory.CreateDirectory(folder)
+        Try
+            names.ForEach(Sub(n) IO.File.WriteAllText(n, ""))
+            db.AddTabVar("ARCHIVE", "MONTHKEEP", "3")
+            db.PurgeArchive()
+            Assert.Equal({True, True, False, False}, names.Select(Function(n) IO.File.Exists(n)))
+        Finally
+            names.ForEach(Sub(n) IO.File.Delete(n))
+        End Try
     End Sub
 
     <Fact>

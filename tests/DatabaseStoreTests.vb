@@ -255,6 +255,28 @@ Public Class DatabaseStoreTests
         Assert.Equal("8080", db.GetConfig().ServerPort)
     End Sub
 
+    ' FastUpdate (private): the batched writes of the store's re-encryption.
+    Private Sub FastUpdate(sql As String)
+        Try
+            GetType(Database).GetMethod("FastUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(db, {sql})
+        Catch ex As Reflection.TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FastUpdate_WritesABatch_AndReportsARefusedWrite()
+        FastUpdate("UPDATE Config SET ServerPort = '1'; UPDATE Config SET ServerPort = ServerPort || '2'")
+        Assert.Equal({"12"}, Rows("SELECT ServerPort FROM Config"))
+        Dim before = Rows("SELECT ServerPort || '|' || MaxDayToKeep FROM Config")
+
+        Exec("CREATE TRIGGER refuse_config BEFORE UPDATE ON Config BEGIN SELECT RAISE(ABORT, 'refused'); END;")
+        Assert.ThrowsAny(Of Exception)(Sub() FastUpdate("UPDATE Config SET ServerPort = '3'"))
+        Assert.ThrowsAny(Of Exception)(Sub() FastUpdate("UPDATE Config SET MaxDayToKeep = '4'; UPDATE Config SET ServerPort = '3'"))
+        Exec("DROP TRIGGER refuse_config")
+        Assert.Equal(before, Rows("SELECT ServerPort || '|' || MaxDayToKeep FROM Config"))
+    End Sub
+
     <Fact>
     Public Sub SamAndReferences_AddReadUpdateDelete()
         Assert.True(db.AddSAM("Office%", "1", "Office", "Windows", "suite", "Licence", "1", "2", "Device"))

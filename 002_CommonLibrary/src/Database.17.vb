@@ -112,7 +112,7 @@ Partial Public Class Database
         If Is_MSSQL = True Then
             Dim newwhere As String = where
             head = ur.ux.QM()
-            where = newwhere.ToString.Replace(ur.ux.ec(), head)
+            where = If(newwhere <> Nothing, ur.ux.Df() + newwhere.Replace(ur.ux.ec(), head), ur.ux.A())
             Sql = ur.ux.Qm_2() + head + ur.ux.QN_1() & where & ur.ux.Qn_2() & head & ur.ux.QO_1()
 
         Else
@@ -293,11 +293,11 @@ Partial Public Class Database
                 If DateAndTime.Now.Year > year Then
                     If month > DateAndTime.Now.Month Then
 
-                        If month - DateAndTime.Now.Month > MonthKeep Then
+                        If 12 * (DateAndTime.Now.Year - year) + DateAndTime.Now.Month - month > MonthKeep Then
                             My.Computer.FileSystem.DeleteFile(File)
                             Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qI() & File, 0)
                         End If
-                        If month - DateAndTime.Now.Month = MonthKeep Then
+                        If 12 * (DateAndTime.Now.Year - year) + DateAndTime.Now.Month - month = MonthKeep Then
                             If day < DateAndTime.Now.Day Then
                                 My.Computer.FileSystem.DeleteFile(File)
                                 Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qI() & File, 0)
@@ -305,18 +305,18 @@ Partial Public Class Database
                         End If
 
                     Else
-                        If DateAndTime.Now.Month - month > MonthKeep Then
+                        If 12 * (DateAndTime.Now.Year - year) + DateAndTime.Now.Month - month > MonthKeep Then
                             My.Computer.FileSystem.DeleteFile(File)
                             Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qI() & File, 0)
                         End If
-                        If DateAndTime.Now.Month - month = MonthKeep Then
+                        If 12 * (DateAndTime.Now.Year - year) + DateAndTime.Now.Month - month = MonthKeep Then
                             If day < DateAndTime.Now.Day Then
                                 My.Computer.FileSystem.DeleteFile(File)
                                 Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qI() & File, 0)
                             End If
                         End If
                     End If
-                    If 12 - DateAndTime.Now.Month - month > MonthKeep Then
+                    If 12 * (DateAndTime.Now.Year - year) + DateAndTime.Now.Month - month > MonthKeep AndAlso My.Computer.FileSystem.FileExists(File) Then
                         My.Computer.FileSystem.DeleteFile(File)
                         Logger.Log(Logger.ErrorLevel.LOG_INFO, ur.ux.qI() & File, 0)
                     End If

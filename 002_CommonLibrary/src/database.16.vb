@@ -24,13 +24,14 @@ Partial Public Class Database
         For Each id_new_software In ListaSoftware
 
             Dim sRem As String = Nothing
+            trovatosw = Nothing
 
             If Removed = True Then
 
                 sRem = NOT_OPERATOR
 
             End If
-            Dim selectQuery As String = [SELECT] & C_ID + F_COMPUTER_HAS_SOFTWARE + WHERE & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & [AND] & ITAssetTool.Parser.REMOVED & EQUAL & BL_NO + AutoCloseStringa
+            Dim selectQuery As String = [SELECT] & C_ID + F_COMPUTER_HAS_SOFTWARE + WHERE & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_new_software) & [AND] & ITAssetTool.Parser.REMOVED & EQUAL & BL_NO + AutoCloseStringa
 
             Using dr = QueryReaderStart(selectQuery)
                 While dr.Read
@@ -54,13 +55,13 @@ Partial Public Class Database
 
                     AddParameters(parameters, New Dictionary(Of String, Object) From {
                         {CType(COMPUTER_ID, String), computer.Id},
-                        {CType(SOFTWARE_ID, String), sRem & id_software},
+                        {CType(SOFTWARE_ID, String), sRem & id_new_software},
                         {CType(APPROVATO, String), BL_NO},
                         {CType(DATAORA, String), ManagementDate.DateTimeToEpoch(Now)}
                     })
 
-                    Query(INS_COMPUTER_HAS_SW, parameters.ToArray)
-                    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, SOFTWARE_CHANGED & computer.Id & WithParam & id_software, 0)
+                    If Query(INS_COMPUTER_HAS_SW, parameters.ToArray) Is Nothing Then Return False
+                    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, SOFTWARE_CHANGED & computer.Id & WithParam & id_new_software, 0)
                     UpdateNotApproved(computer.Hostname, -1)
                     Connessione.Close()
 
@@ -76,8 +77,8 @@ Partial Public Class Database
                         Thread.Sleep(10000)
                     End If
 
-                    Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & AutoCloseStringa)
-                    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, REAPPROVED & computer.Id & WithParam & id_software, 0)
+                    If Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_new_software) & AutoCloseStringa) Is Nothing Then Return False
+                    Logger.Log(Logger.ErrorLevel.LOG_DEBUG, REAPPROVED & computer.Id & WithParam & id_new_software, 0)
                     UpdateNotApproved(computer.Hostname, 1)
                     Connessione.Close()
 
@@ -86,7 +87,8 @@ Partial Public Class Database
             Catch ex As Exception
 
                 MsgBox(ERROR_NO_SW_ASSOCIANDO)
-                Logger.Log(Logger.ErrorLevel.LOG_DEBUG, CENTRAL_ERROR_UPDATE_SOFTWARE & computer.Id & WithParam & id_software, 0)
+                Logger.Log(Logger.ErrorLevel.LOG_DEBUG, CENTRAL_ERROR_UPDATE_SOFTWARE & computer.Id & WithParam & id_new_software, 0)
+                Return False
 
             End Try
 
@@ -207,7 +209,7 @@ Partial Public Class Database
                     {CType(DATAORA, String), ManagementDate.DateTimeToEpoch(Now)}
                 })
 
-                Query(INS_COMPUTER_HAS_SW, parameters.ToArray)
+                If Query(INS_COMPUTER_HAS_SW, parameters.ToArray) Is Nothing Then Return False
                 Logger.Log(Logger.ErrorLevel.LOG_DEBUG, SOFTWARE_CHANGED & computer.Id & WithParam & id_software, 0)
                 UpdateNotApproved(computer.Hostname, -1)
                 Connessione.Close()
@@ -224,7 +226,7 @@ Partial Public Class Database
                     Thread.Sleep(10000)
                 End If
 
-                Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & AutoCloseStringa)
+                If Query(UP_COMPUTER_HAS_SW & COMPUTER_ID & EQUAL & computer.Id & [AND] & SOFTWARE_ID & EQUAL & sRem & Escape(id_software) & AutoCloseStringa) Is Nothing Then Return False
                 Logger.Log(Logger.ErrorLevel.LOG_DEBUG, REAPPROVED & computer.Id & WithParam & id_software, 0)
                 UpdateNotApproved(computer.Hostname, 1)
                 Connessione.Close()
@@ -235,6 +237,7 @@ Partial Public Class Database
 
             MsgBox(ERROR_NO_SW_ASSOCIANDO)
             Logger.Log(Logger.ErrorLevel.LOG_DEBUG, CENTRAL_ERROR_UPDATE_SOFTWARE & computer.Id & WithParam & id_software, 0)
+            Return False
 
         End Try
         If trovatosw Is Nothing Then
@@ -281,7 +284,7 @@ Partial Public Class Database
                 Dim listStr = Trim(queryText).ToString.Split(";")
                 If listStr.Length > 1 Then
                     If Not Is_MSSQL Then
-                        query1 = "START" & SPACE & "TRANSACTION" & SPACE
+                        query1 = "BEGIN" & SPACE & "TRANSACTION;" & SPACE
                         query1 = query1 & queryText
                         query1 = query1 & "; COMMIT;"
                         FastQuery.CommandText = query1
@@ -311,6 +314,7 @@ Partial Public Class Database
                                 Console.WriteLine(Now & " -- -- ERRORE TRANSAZIONE DEFINITIVA ")
                                 Logger.Log(Logger.ErrorLevel.LOG_DEBUG, "ERRORE: " & query1, 0)
                                 Logger.Log(Logger.ErrorLevel.LOG_DEBUG, "ERRORE: " & ex.ToString, 0)
+                                Throw
                             End Try
                         End Try
                     End If
@@ -318,9 +322,11 @@ Partial Public Class Database
 
                     Try
                         Dim result = Query(queryText)
+                        If result Is Nothing Then Throw New DataException(queryText)
 
                     Catch ex As Exception
                         Console.WriteLine("PREDEFINITA")
+                        Throw
                     End Try
 
                 End If
@@ -329,6 +335,8 @@ Partial Public Class Database
         Catch ex As Exception
 
             Console.WriteLine(Now & " -- -- ERRORE TRANSAZIONE2 ")
+            Connessione.Close()
+            Throw
 
         End Try
     End Sub
@@ -416,6 +424,7 @@ Partial Public Class Database
                 End While
             Catch ex As Exception
                 Console.WriteLine(Now & ERR_UPDATING_SW)
+                Return False
             End Try
         End Using
 
@@ -439,6 +448,7 @@ Partial Public Class Database
                     count = Dr(CAPITAL_ID)
                 End While
             Catch ex As Exception
+                Return False
             End Try
         End Using
 

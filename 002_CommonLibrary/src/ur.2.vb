@@ -54,7 +54,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property qM_3 As String = "DELETE FROM Process WHERE Id_Computer = "
         Public Shared ReadOnly Property qm_4 As String = "DELETE FROM COMPUTER_OS WHERE Id_Computer = "
         Public Shared ReadOnly Property qN As String = "DELETE FROM COMPUTER_SERVICE WHERE Id_Computer = "
-        Public Shared ReadOnly Property QN_1 As String = " AS ProcessDate FROM dbo.Process p WHERE "
+        Public Shared ReadOnly Property QN_1 As String = " AS ProcessDate FROM dbo.Process p"
         Public Shared ReadOnly Property Qn_2 As String = " GROUP BY p.Name, p.Id_Computer, "
         Public Shared ReadOnly Property qn_4 As String = "DELETE FROM COMPUTER_DEVICE_SHARE WHERE Id_Computer = "
         Public Shared ReadOnly Property Qo As String = "SELECT DISTINCT Name, Id_Computer FROM (SELECT p.Name AS Name, p.Id_Computer AS Id_Computer, strftime('%m/%d/%Y', p.DatePc, 'unixepoch') AS ProcessDate FROM Process p GROUP BY p.Name, p.Id_Computer, ProcessDate) AS t"
