@@ -88,6 +88,7 @@ Public Class SearcherTests
 
     <Fact>
     Public Sub PhysicalDisks_RemoteInGigabytes()
+        ' The card reader has no Size: the first query fails on it and the fallback lists the drives anew.
         Dim disks = Lst(Of PhysicalDisk)(Searcher.GetDiskPhisical_new(Remote, "admin", "pw", "CONTOSO"))
         Assert.Equal({"465.76", "931.51"}, disks.Select(Function(d) d.Size))
     End Sub
@@ -274,10 +275,15 @@ Public Class SearcherTests
         LogEntry(4634, "alice")
         LogEntry(4647, "alice")
         LogEntry(4625, "mallory")
-        ' Two admins: alice's logon and first logoff are kept, mallory's logon is not; failed logons are kept for all.
+        LogEntry(4624, "ITadmin", "10", "PC-IT")
+        LogEntry(551, "ITadmin")
+        LogEntry(551, "mallory")
+        ' Two admins: alice's logon and first logoff are kept, mallory's logon is not; failed logons and 551 logoffs
+        ' are kept for all, each once.
         Dim ev = Lst(Of Evento)(Searcher.read_event("alice,ITadmin", "WIN-DESK01"))
         Dim machine = Environment.MachineName.Split("."c)(0)
-        Assert.Equal({"PC-ALICE|LogOnRDP4624", machine & "|Loggeoff4634", "WIN-DESK01|FailedLoginRDP4625"}, ev.Select(Function(e) e.Id_Computer & "|" & e.Source))
+        Assert.Equal({"PC-ALICE|LogOnRDP4624", machine & "|Loggeoff4634", "WIN-DESK01|FailedLoginRDP4625", "PC-IT|LogOnRDP4624",
+                      machine & "|Loggeoff551", machine & "|Loggeoff551"}, ev.Select(Function(e) e.Id_Computer & "|" & e.Source))
     End Sub
 
     Private Shared Sub LogEntry(id As Integer, user As String, Optional logonType As String = "", Optional station As String = "")
@@ -316,6 +322,20 @@ Public Class SearcherTests
     End Sub
 
     <Fact>
+    Public Sub Moniker_LaptopIsNotebook()
+        ' A laptop on AC power: its battery reports status 2, its enclosure chassis type 10 (notebook).
+        Dim laptop = Path.Combine(Fx.Dir, "wmi-laptop.txt")
+        Directory.CreateDirectory(Fx.Dir)
+        File.WriteAllLines(laptop, {"[root\cimv2:Win32_Battery]", "DeviceID = 1234Contoso", "BatteryStatus:int = 2", "[root\cimv2:Win32_SystemEnclosure]", "ChassisTypes:uint16[] = 10"})
+        WmiStub.WmiRepository.DataFile = laptop : WmiStub.WmiRepository.Reset()
+        Try
+            Assert.Equal({True, True}, {Searcher.GetNotebook(), Searcher.GetNotebook_new(Remote, "admin", "pw", "CONTOSO")})
+        Finally
+            WmiStub.WmiRepository.DataFile = Nothing : WmiStub.WmiRepository.Reset()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Moniker_ProcessorsLocalAndRemote()
         For Each cpus In {Lst(Of Processor)(Searcher.GetProcessor()), Lst(Of Processor)(Searcher.GetProcessor_new(Remote, "admin", "pw", "CONTOSO"))}
             Assert.Equal({"CPU0|GenuineIntel"}, cpus.Select(Function(c) c.Id_Processor & "|" & c.Name))
@@ -327,14 +347,15 @@ Public Class SearcherTests
         For Each vols In {Lst(Of Disk)(Searcher.GetDisk()), Lst(Of Disk)(Searcher.GetDisk_new(Local, "admin", "pw", "CONTOSO"))}
             Assert.Equal({"6A2B9C1D|499460567040", "4C3D2E1F|1000202039296"}, vols.Select(Function(d) d.Label & "|" & d.Size))
         Next
+        ' Over the fallback query, as the card reader has no Size.
         Assert.Equal({"465.76", "931.51"}, Lst(Of PhysicalDisk)(Searcher.GetDiskPhysical()).Select(Function(d) d.Size))
     End Sub
 
     <Fact>
-    Public Sub Moniker_VideoAndShares_ReadPropertiesTheirClassesLack()
-        ' GetVideo reads DriverName/Manufacturer (not in Win32_VideoController), GetShare DriverName/Available (not in Win32_Share).
-        Assert.Throws(Of MissingMemberException)(Function() Searcher.GetVideo())
-        Assert.Throws(Of MissingMemberException)(Function() Searcher.GetShare())
+    Public Sub Moniker_VideoAndShares()
+        Dim v = Lst(Of Video)(Searcher.GetVideo()).Single()
+        Assert.Equal({"Intel(R) UHD Graphics 630", 1073741824UL, "27.20.100.9664", #6/9/2021#}, {v.Name, v.Ram, v.DriverVersion, v.DriverDate})
+        Assert.Equal({"C:\Users", "C:\Windows"}, Lst(Of Share)(Searcher.GetShare()).Select(Function(x) x.Folder))
     End Sub
 
     <Fact>
@@ -353,10 +374,10 @@ Public Class SearcherTests
 
     <Fact>
     Public Sub IsAD_WhenOwnAddressIsTheDnsServer()
-        ' True only when the first DNS server is this host's address or 127.0.0.1.
-        Dim first = File.ReadAllLines("/etc/resolv.conf").Select(Function(l) l.Trim().Split(" "c)).FirstOrDefault(Function(p) p(0) = "nameserver")
+        ' True when any DNS server is this host's address or 127.0.0.1.
+        Dim servers = File.ReadAllLines("/etc/resolv.conf").Select(Function(l) l.Trim().Split(" "c)).Where(Function(p) p(0) = "nameserver")
         Dim own = Net.Dns.GetHostByName(Net.Dns.GetHostName()).AddressList(0).ToString()
-        Assert.Equal(first IsNot Nothing AndAlso (first(1) = own OrElse first(1) = "127.0.0.1"), Searcher.IS_AD())
+        Assert.Equal(servers.Any(Function(p) p(1) = own OrElse p(1) = "127.0.0.1"), Searcher.IS_AD())
     End Sub
 
 End Class

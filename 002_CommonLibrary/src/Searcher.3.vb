@@ -265,10 +265,11 @@ Partial Public Class Searcher
                                         End If
                                     Next
                                     ' The first logoff for a user is kept and later ones are
-                                    ' dropped, whatever their instance ID.
+                                    ' dropped, whatever their instance ID; a 551 entry is added by
+                                    ' the 551 block below, which records every 551 entry once.
                                     If Not loggedoff Then
                                         userledlist.Add(usertocheck)
-                                        all_events.Add(evento1)
+                                        If evento.InstanceId <> 551 Then all_events.Add(evento1)
                                     End If
                                 End If
 
@@ -277,9 +278,8 @@ Partial Public Class Searcher
 
                         End If
 
-                        ' A 551 entry that mentions an admin also reaches the general 551 block
-                        ' below and may also get a record from the logoff branch above, so it can
-                        ' be added two or three times.
+                        ' A 551 entry that mentions an admin is recorded here; the general 551
+                        ' block below records the others.
                         If evento.InstanceId = 551 Then
                             Dim evento1 As ITAssetTool.DataType.Evento = Nothing
                             Dim t As String = evento.MachineName
@@ -392,9 +392,9 @@ Partial Public Class Searcher
 
                         End Try
                     End If
-                    ' Runs for every 551 entry in the time window, with or without an admin name
-                    ' in its message.
-                    If evento.InstanceId = 551 Then
+                    ' Runs for every 551 entry in the time window without an admin name in its
+                    ' message (the block above records those with one).
+                    If evento.InstanceId = 551 And Not veramente Then
                         Dim evento1 As ITAssetTool.DataType.Evento = Nothing
                         Dim t As String = evento.MachineName
                         Try

@@ -99,7 +99,7 @@ Partial Public Class Searcher
             Dim ysplitStr = ystr.Split("."c)
             Dim yCulture As New Globalization.CultureInfo(k.C)
             Dim yfech = Date.ParseExact(ysplitStr(0), k.D, yCulture)
-            yMemory = New Video(0, mo.DriverName, mo.Manufacturer, mo.Name, yfech, Date.Now)
+            yMemory = New Video(0, mo.AdapterRAM, mo.DriverVersion, mo.Name, yfech, Date.Now)
             yMemoryList.Add(yMemory)
         Next
         Return yMemoryList
@@ -216,7 +216,7 @@ Partial Public Class Searcher
 
     ''' <summary>
     ''' Each Win32_Share instance becomes a Share with id 0 and the current time, built from its
-    ''' DriverName, Available and Type values. No Try is used, so any failure ends the call.
+    ''' Name, Type and Path values. No Try is used, so any failure ends the call.
     ''' </summary>
     Public Shared Function GetShare()
 
@@ -230,7 +230,7 @@ Partial Public Class Searcher
 
 
         For Each mo As Object In moCollection
-            yResource = New Share(0, mo.DriverName, mo.Available, mo.Type, Date.Now)
+            yResource = New Share(0, mo.Name, mo.Type, mo.Path, Date.Now)
             yResourceList.Add(yResource)
         Next
 

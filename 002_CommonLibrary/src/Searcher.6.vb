@@ -240,8 +240,8 @@ Partial Public Class Searcher : Implements IDisposable
 
     ''' <summary>
     ''' Only the local machine is checked. The result is True at the first Win32_Battery row whose
-    ''' BatteryStatus equals 12. Other statuses, no battery rows, or rows whose status cannot be
-    ''' read all give False.
+    ''' BatteryStatus is one of the values Windows reports for a battery (1 to 11). No battery
+    ''' rows, or rows whose status cannot be read, give False.
     ''' </summary>
     Public Shared Function GetNotebook()
         Dim localPc = ROOT.cimv2.f()
@@ -249,7 +249,7 @@ Partial Public Class Searcher : Implements IDisposable
         Dim objColl As Object = objPC.ExecQuery(ROOT.WmiQuery.Win32_Battery())
         For Each objItm In objColl
             Try
-                If objItm.BatteryStatus = 12 Then
+                If objItm.BatteryStatus >= 1 And objItm.BatteryStatus <= 11 Then
                     Return True
                 End If
             Catch ex As Exception

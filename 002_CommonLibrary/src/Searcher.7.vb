@@ -9,10 +9,10 @@ Partial Public Class Searcher
     Implements IDisposable
 
     ''' <summary>
-    ''' Returns True as soon as any object from query ur.ux.BK on the Wmi connection reports
-    ''' ChassisTypes equal to 12, and False otherwise. A failure while connecting or querying is not
-    ''' caught and reaches the caller. An error while reading one object's ChassisTypes is swallowed
-    ''' and the loop moves on.
+    ''' Returns True as soon as any object from query ur.ux.BK on the Wmi connection lists among its
+    ''' ChassisTypes a portable code (8 portable, 9 laptop, 10 notebook, 14 sub notebook), and False
+    ''' otherwise. A failure while connecting or querying is not caught and reaches the caller. An
+    ''' error while reading one object's ChassisTypes is swallowed and the loop moves on.
     ''' </summary>
     Public Shared Function GetNotebook_new(Host As String, user As String, password As String, dominio As String)
         Dim key As String
@@ -37,7 +37,9 @@ Partial Public Class Searcher
         Dim valores = Task.ExecQuery(ur.ux.BK)
         For Each tabla In valores
             Try
-                If tabla.ChassisTypes = 12 Then Return True
+                For Each chassis In tabla.ChassisTypes
+                    If chassis = 8 Or chassis = 9 Or chassis = 10 Or chassis = 14 Then Return True
+                Next
             Catch ex As Exception
             End Try
         Next
@@ -76,6 +78,8 @@ Partial Public Class Searcher
             Return disks
         Catch ex As Exception
             Try
+                ' The fallback lists the drives again, so those the first query added are dropped.
+                disks.Clear()
                 Dim key As String
                 Dim item As Object
                 key = ur.ux.f_2
@@ -87,7 +91,7 @@ Partial Public Class Searcher
                                     item.InterfaceType,
                                     item.Model,
                                     item.MediaType,
-                                    Math.Round(item.Size / 1024 / 1024 / 100, 2).ToString, Date.Now)
+                                    Math.Round(item.Size / 1024 / 1024 / 1024, 2).ToString, Date.Now)
                     If disk.Size > 0 Then
                         disks.Add(disk)
                     End If
@@ -159,6 +163,7 @@ Partial Public Class Searcher
 
         Catch ex As Exception
             Try
+                disks.Clear()
                 If Dns.GetHostName.ToUpper = Host.ToUpper Then
                     dictionary = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bw)
                 Else
@@ -174,7 +179,7 @@ Partial Public Class Searcher
                                     item.InterfaceType,
                                     item.Model,
                                     item.MediaType,
-                                    Math.Round(item.Size / 1024 / 1024 / 100, 2).ToString, Date.Now)
+                                    Math.Round(item.Size / 1024 / 1024 / 1024, 2).ToString, Date.Now)
                     If disk.Size > 0 Then
                         disks.Add(disk)
                     End If

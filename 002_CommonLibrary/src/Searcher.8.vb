@@ -28,8 +28,8 @@ Partial Public Class Searcher
             password = Search.DefaultText
         End If
 
-        ' Only the credential branch names the display namespace and passes the domain, behind
-        ' Search.AuthorityPrefix, as the authority; the other branch connects to the host alone.
+        ' Both branches name the display namespace; only the credential branch passes the domain,
+        ' behind Search.AuthorityPrefix, as the authority.
         Dim objWMIDisplay = If(user = Search.DefaultText,
             objWMIService.ConnectServer(Host, Search.DisplayNamespace),
             objWMIService.ConnectServer(Host, Search.DisplayNamespace, user, password, Search.ConnectLocale, Search.AuthorityPrefix & dominio))

@@ -43,7 +43,6 @@ Partial Public Class Searcher
                         Return True
 
                     End If
-                    Return False
 
                 Next
             End If
