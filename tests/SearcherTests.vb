@@ -130,9 +130,10 @@ Public Class SearcherTests
 
     <Fact>
     Public Sub Network_AdaptersWithIpv4AndDns()
+        ' The Hyper-V adapter has an address but neither gateway nor DNS servers (both NULL): it is listed too.
         For Each nets In {Lst(Of Network)(Searcher.GetNetwork_New(Remote, "admin", "pw", "CONTOSO")), Lst(Of Network)(Searcher.GetNetwork())}
-            Assert.Equal({"192.168.10.25", "192.168.20.31"}, nets.Select(Function(n) n.IPAddress))
-            Assert.Equal({"192.168.10.1;8.8.8.8", "192.168.20.1"}, nets.Select(Function(n) n.DNS))
+            Assert.Equal({"192.168.10.25", "192.168.20.31", "172.20.16.1"}, nets.Select(Function(n) n.IPAddress))
+            Assert.Equal({"192.168.10.1;8.8.8.8", "192.168.20.1", ""}, nets.Select(Function(n) n.DNS))
         Next
     End Sub
 
@@ -167,8 +168,11 @@ Public Class SearcherTests
 
     <Fact>
     Public Sub Startup_WmiCommandsThenRunKey()
-        Dim names = Lst(Of Startup)(Searcher.GetStartup()).Select(Function(s) CStr(s.Name)).ToList()
-        Assert.Equal({"OneDrive", "SecurityHealth", "RtkAudUService"}, names)
+        Dim rows = Lst(Of Startup)(Searcher.GetStartup())
+        Assert.Equal({"OneDrive", "SecurityHealth", "RtkAudUService"}, rows.Select(Function(s) CStr(s.Name)))
+        ' A Run key row carries its fields in the WMI rows' slots: caption = value name, command = value data.
+        Dim run = rows(1)
+        Assert.Equal({"SecurityHealth", "%windir%\system32\SecurityHealthSystray.exe", "HKEY LOCAL MACHINE"}, {run.Caption, run.Command, run.Location})
     End Sub
 
     ' ---- software, Office, antivirus, install date ----
@@ -227,7 +231,8 @@ Public Class SearcherTests
 
     <Fact>
     Public Sub Groups_MembersAndAdministratorCheck()
-        Assert.Equal({"Administrators@Administrator", "Administrators@alice"}, Searcher.GetLocalGroupMembers(Remote))
+        ' Member name, then the member's domain.
+        Assert.Equal({"Administrator@WIN-DESK01", "alice@WIN-DESK01"}, Searcher.GetLocalGroupMembers(Remote))
         Assert.Equal({"True", "False"}, {Searcher.GetAdministrators_local(Remote, "admin", "pw", "CONTOSO", "alice"),
                                          Searcher.GetAdministrators_local(Remote, "admin", "pw", "CONTOSO", "mallory")})
     End Sub

@@ -29,8 +29,9 @@ Partial Public Class Searcher
         Dim mo As ManagementObject
         Dim statusnow As DateTime = DateTime.Now
         For Each mo In moReturn
-            ' An adapter whose address, gateway, subnet or DNS property is Nothing throws when the
-            ' For Each reads it. The empty Catch then drops that adapter silently.
+            ' An adapter whose address or subnet property is Nothing throws when the For Each reads
+            ' it. The empty Catch then drops that adapter silently. A gateway or DNS property that
+            ' is Nothing (none set) leaves its string empty.
             Try
                 sCaption = "" : sDescription = "" : sIPAddress = "" : sMacAddress = ""
 
@@ -45,12 +46,14 @@ Partial Public Class Searcher
 
                 ' Despite its name, sCaption holds the first default gateway that contains
                 ' NET.ipv4. It is passed to the constructor in the gateway position.
-                For Each str As Object In CType(mo(MSO.Network_DefaultIPGateway), Array)
-                    If str.ToString.Contains(NET.ipv4) Then
-                        sCaption = str
-                        Exit For
-                    End If
-                Next
+                If IsArray(mo(MSO.Network_DefaultIPGateway)) Then
+                    For Each str As Object In CType(mo(MSO.Network_DefaultIPGateway), Array)
+                        If str.ToString.Contains(NET.ipv4) Then
+                            sCaption = str
+                            Exit For
+                        End If
+                    Next
+                End If
 
                 ' In the same way, sDescription holds the first subnet entry that contains
                 ' NET.ipv4.
@@ -65,13 +68,15 @@ Partial Public Class Searcher
                 ' sMacAddress collects every DNS server in search order, joined by
                 ' DELIMETER_NETWORK. For servers a and b it becomes "a" & DELIMETER_NETWORK & "b".
                 ' With no servers it stays empty.
-                For Each s In CType(mo(MSO.Network_DNSServerSearchOrder), Array)
-                    If sMacAddress.Length = 0 Then
-                        sMacAddress = s
-                    Else
-                        sMacAddress = sMacAddress & DELIMETER_NETWORK & s
-                    End If
-                Next
+                If IsArray(mo(MSO.Network_DNSServerSearchOrder)) Then
+                    For Each s In CType(mo(MSO.Network_DNSServerSearchOrder), Array)
+                        If sMacAddress.Length = 0 Then
+                            sMacAddress = s
+                        Else
+                            sMacAddress = sMacAddress & DELIMETER_NETWORK & s
+                        End If
+                    Next
+                End If
 
 
                 ' Caption, description, MAC and DHCP flag come straight from the WMI object. The
@@ -234,9 +239,11 @@ Partial Public Class Searcher
                     Try
                         Dim pHandle As New IntPtr(0)
                         ' The token that LogonUser fills into pHandle is what the WindowsIdentity
-                        ' below impersonates. The remote registry read then runs under that user.
-                        LogonUser(key_User, dominio, key_Password, 9, 3, pHandle)
-                        Using impersonatedUser As WindowsImpersonationContext = New WindowsIdentity(pHandle).Impersonate()
+                        ' below impersonates. The remote registry read then runs under that user,
+                        ' or under the caller's own identity when the logon fails; the token is
+                        ' closed after the read.
+                        Dim logon As Boolean = LogonUser(key_User, dominio, key_Password, 9, 3, pHandle)
+                        Using impersonatedUser As WindowsImpersonationContext = If(logon, New WindowsIdentity(pHandle), WindowsIdentity.GetCurrent()).Impersonate()
                             Try
                                 Dim remote = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry32)
                                 Using subKey As RegistryKey = remote.OpenSubKey(registryclouds)
@@ -249,6 +256,7 @@ Partial Public Class Searcher
                             End Try
 
                         End Using
+                        CloseHandle(pHandle)
                     Catch ex As Exception
                     End Try
                 End If

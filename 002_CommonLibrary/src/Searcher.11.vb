@@ -144,12 +144,11 @@ Partial Public Class Searcher
                 Using key As RegistryKey = Regkey.OpenSubKey(registro)
                     For Each subKeyName As String In key.GetSubKeyNames()
                         Try
-                            ' Subkey names come from Regkey's 64-bit view, but each value is read
-                            ' through Registry.LocalMachine.
-                            Dim nombre As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                            Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
-                            Dim fechainstall As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                            Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
+                            ' Subkey names and values both come from Regkey's 64-bit view.
+                            Dim nombre As Object = Regkey.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
+                            Dim version As Object = Regkey.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
+                            Dim fechainstall As Object = Regkey.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
+                            Dim eliminar As Object = Regkey.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
                             nombre = TrimNulls(nombre)
                             version = TrimNulls(version)
                             fechainstall = TrimNulls(fechainstall)
@@ -214,10 +213,11 @@ Partial Public Class Searcher
         Using key As RegistryKey = Regkey32.OpenSubKey(registro)
             For Each subKeyName As String In key.GetSubKeyNames()
                 Try
-                    Dim nombre As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
-                    Dim version As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
-                    Dim fechainstall As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
-                    Dim eliminar As Object = Registry.LocalMachine.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
+                    ' Values are read through the same 32-bit view as the subkey names.
+                    Dim nombre As Object = Regkey32.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Ci())
+                    Dim version As Object = Regkey32.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CJ_1())
+                    Dim fechainstall As Object = Regkey32.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.Cj())
+                    Dim eliminar As Object = Regkey32.OpenSubKey(registro).OpenSubKey(subKeyName).GetValue(ur.ux.CK_1())
 
                     nombre = TrimNulls(nombre)
                     version = TrimNulls(version)

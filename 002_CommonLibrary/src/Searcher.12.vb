@@ -47,10 +47,11 @@ Partial Public Class Searcher
 
 
         ' Token receives the handle filled by LogonUser and backs impersonatedUser for every Using
-        ' block below. Both are released at the end of the method.
+        ' block below. Both are released at the end of the method. When the logon fails (no or
+        ' wrong credentials), impersonatedUser is the caller's own identity.
         Dim Token As New IntPtr(0)
-        LogonUser(u, dominio, p, 9, 3, Token)
-        Dim impersonatedUser = New System.Security.Principal.WindowsIdentity(Token)
+        Dim logon As Boolean = LogonUser(u, dominio, p, 9, 3, Token)
+        Dim impersonatedUser = If(logon, New System.Security.Principal.WindowsIdentity(Token), System.Security.Principal.WindowsIdentity.GetCurrent())
         ' Only the PrivilegeValue of the last returned row survives the loop. If no rows come
         ' back, Oper keeps its initial ux.A and the three 64-bit scans are skipped.
         Dim RItems = objectoWMI.ExecQuery(ux.Cl_2)
@@ -126,12 +127,9 @@ Partial Public Class Searcher
 
                                     End If
                                 Catch ex As Exception
-                                    ' An exception for any one subkey discards everything gathered
-                                    ' so far, including earlier subkeys, and returns an empty
-                                    ' list.
+                                    ' An exception for any one subkey skips only that subkey; the
+                                    ' entries gathered so far are kept.
                                     Console.WriteLine(ex.ToString)
-                                    items.Clear()
-                                    Return items
                                 End Try
                             Next
                         End If
@@ -142,9 +140,8 @@ Partial Public Class Searcher
 
             End Using
 
-            ' This second 64-bit HKLM scan reads key ux.CL. Unlike the first scan, a failure
-            ' opening the key here also clears items and returns an empty list, losing the first
-            ' scan's entries.
+            ' This second 64-bit HKLM scan reads key ux.CL. As in the first scan, a failure
+            ' opening the key ends only this scan, and the first scan's entries are kept.
             Using (impersonatedUser.Impersonate)
 
                 Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
@@ -185,72 +182,70 @@ Partial Public Class Searcher
                                 End If
                             Catch ex As Exception
                                 Console.WriteLine(ex.ToString)
-                                items.Clear()
-                                Return items
                             End Try
 
                         Next
                     End Using
                 Catch ex As Exception
-                    items.Clear()
-                    Return items
                 End Try
             End Using
 
             Using (impersonatedUser.Impersonate)
+                Try
 
-                ' This third scan reads the remote current-user hive through the 64-bit view. The
-                ' OpenRemoteBaseKey call has no Try, so a failure here propagates to the caller.
-                Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, Host, RegistryView.Registry64)
-                strValueDisplayversion = ux.CI_1
+                    ' This third scan reads the remote current-user hive through the 64-bit view. As
+                    ' in the first scan, a failure opening it (a remote current-user hive is not
+                    ' served) is swallowed and the method carries on to the next scan.
+                    Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, Host, RegistryView.Registry64)
+                    strValueDisplayversion = ux.CI_1
 
-                Using regKey = rk.OpenSubKey(strValueDisplayversion)
+                    Using regKey = rk.OpenSubKey(strValueDisplayversion)
 
 
-                    ' TypeOf ... Is evaluates to False for Nothing, so a missing key skips the
-                    ' loop instead of throwing.
-                    If TypeOf regKey Is RegistryKey Then
-                        For Each subKeyName In regKey.GetSubKeyNames
-                            Try
-                                Dim tmpName = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Ci)
-                                Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ_1)
-                                Dim tmpUninstall As String = ux.A
-                                If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
-                                Dim tmpPublisher As String = ux.A
-                                If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1)
-                                tmpName = TrimNulls(tmpName)
-                                tmpVersion = TrimNulls(tmpVersion)
-                                tmpUninstall = TrimNulls(tmpUninstall)
-                                tmpPublisher = TrimNulls(tmpPublisher)
-                                If tmpVersion Is Nothing And tmpPublisher = ux.A Then
-                                    'Skip it
-                                Else
-                                    If tmpVersion = Nothing Then
-                                        tmpVersion = ux.Ck
-                                    End If
-                                    'Add row
-                                    If Not tmpName Is Nothing Then
+                        ' TypeOf ... Is evaluates to False for Nothing, so a missing key skips the
+                        ' loop instead of throwing.
+                        If TypeOf regKey Is RegistryKey Then
+                            For Each subKeyName In regKey.GetSubKeyNames
+                                Try
+                                    Dim tmpName = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Ci)
+                                    Dim tmpVersion = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CJ_1)
+                                    Dim tmpUninstall As String = ux.A
+                                    If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj) Is Nothing Then tmpUninstall = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.Cj)
+                                    Dim tmpPublisher As String = ux.A
+                                    If Not rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1) Is Nothing Then tmpPublisher = rk.OpenSubKey(strValueDisplayversion).OpenSubKey(subKeyName).GetValue(ux.CK_1)
+                                    tmpName = TrimNulls(tmpName)
+                                    tmpVersion = TrimNulls(tmpVersion)
+                                    tmpUninstall = TrimNulls(tmpUninstall)
+                                    tmpPublisher = TrimNulls(tmpPublisher)
+                                    If tmpVersion Is Nothing And tmpPublisher = ux.A Then
+                                        'Skip it
+                                    Else
+                                        If tmpVersion = Nothing Then
+                                            tmpVersion = ux.Ck
+                                        End If
+                                        'Add row
+                                        If Not tmpName Is Nothing Then
 
-                                        OS = New Software(tmpName, tmpVersion, tmpPublisher, tmpUninstall, 1)
-                                        If AlreadyConteinedSoftware(items, OS) = False Then
-                                            items.Add(OS)
+                                            OS = New Software(tmpName, tmpVersion, tmpPublisher, tmpUninstall, 1)
+                                            If AlreadyConteinedSoftware(items, OS) = False Then
+                                                items.Add(OS)
+                                            End If
+
                                         End If
 
                                     End If
-
-                                End If
-                            Catch ex As Exception
-                                ' Unlike the two HKLM scans above, a failure here is not logged,
-                                ' but it still empties the list and returns.
-                                items.Clear()
-                                Return items
-                            End Try
+                                Catch ex As Exception
+                                    ' Unlike the two HKLM scans above, a failure here is not logged;
+                                    ' only that subkey is skipped.
+                                End Try
 
 
-                        Next
-                    End If
+                            Next
+                        End If
 
-                End Using
+                    End Using
+                Catch ex As Exception
+                End Try
             End Using
         End If
 
@@ -293,8 +288,6 @@ Partial Public Class Searcher
                         End If
 
                     Catch ex As Exception
-                        items.Clear()
-                        Return items
                     End Try
 
 
@@ -305,8 +298,8 @@ Partial Public Class Searcher
 
         End Using
 
-        ' This releases the logon handle and the identity built on it. It is reached only when all
-        ' scans completed without returning early.
+        ' This releases the logon handle and the identity built on it. It is reached unless a scan
+        ' throws out of the method.
         CloseHandle(Token)
         impersonatedUser.Dispose()
 
@@ -404,9 +397,9 @@ Partial Public Class Searcher
         End If
         Dim Token As New IntPtr(0)
         ' As in GetSoftware_new2, LogonUser receives the original u and p, not the possibly
-        ' blanked user and password.
-        LogonUser(u, dominio, p, 9, 3, Token)
-        Dim impersonatedUser = New System.Security.Principal.WindowsIdentity(Token)
+        ' blanked user and password. When the logon fails, the caller's own identity is used.
+        Dim logon As Boolean = LogonUser(u, dominio, p, 9, 3, Token)
+        Dim impersonatedUser = If(logon, New System.Security.Principal.WindowsIdentity(Token), System.Security.Principal.WindowsIdentity.GetCurrent())
 
         Dim v As String
         v = 0
@@ -482,8 +475,8 @@ Partial Public Class Searcher
             password = ux.A
         End If
         Dim Token As New IntPtr(0)
-        LogonUser(u, dominio, p, 9, 3, Token)
-        Dim impersonatedUser = New System.Security.Principal.WindowsIdentity(Token)
+        Dim logon As Boolean = LogonUser(u, dominio, p, 9, 3, Token)
+        Dim impersonatedUser = If(logon, New System.Security.Principal.WindowsIdentity(Token), System.Security.Principal.WindowsIdentity.GetCurrent())
 
         Dim v As String
         v = 0

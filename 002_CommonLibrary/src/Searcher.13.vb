@@ -121,11 +121,11 @@ Partial Public Class Searcher
                     ' Each reference string is split on Virgola. The first two pieces are read,
                     ' and any piece without Uguale is used whole, because IndexOf returns -1 and
                     ' Substring(0) keeps everything.
-                    GroupComponentSplit = PartComponent.Split(CommonLibrary.ConstTokens.Virgola)
-                    PartComponentSplit = GroupComponent.Split(CommonLibrary.ConstTokens.Virgola)
+                    GroupComponentSplit = GroupComponent.Split(CommonLibrary.ConstTokens.Virgola)
+                    PartComponentSplit = PartComponent.Split(CommonLibrary.ConstTokens.Virgola)
                     Dim component = GroupComponentSplit(0).Substring(GroupComponentSplit(0).IndexOf(CommonLibrary.ConstTokens.Uguale) + 1).Replace(CommonLibrary.VariousConst.VirgoletteDopp, CommonLibrary.VariousConst.Vuoto)
                     GroupComponentName = PartComponentSplit(0).Substring(PartComponentSplit(0).IndexOf(CommonLibrary.ConstTokens.Uguale) + 1).Replace(CommonLibrary.VariousConst.VirgoletteDopp, CommonLibrary.VariousConst.Vuoto)
-                    PartComponentDomain = GroupComponentSplit(1).Substring(GroupComponentSplit(1).IndexOf(CommonLibrary.ConstTokens.Uguale) + 1).Replace(CommonLibrary.VariousConst.VirgoletteDopp, CommonLibrary.VariousConst.Vuoto)
+                    PartComponentDomain = PartComponentSplit(0).Substring(PartComponentSplit(0).IndexOf(CommonLibrary.ConstTokens.Uguale) + 1).Replace(CommonLibrary.VariousConst.VirgoletteDopp, CommonLibrary.VariousConst.Vuoto)
                     PartComponentName = PartComponentSplit(1).Substring(PartComponentSplit(1).IndexOf(CommonLibrary.ConstTokens.Uguale) + 1).Replace(CommonLibrary.VariousConst.VirgoletteDopp, CommonLibrary.VariousConst.Vuoto)
 
                     ' A membership is added only when both the first piece of the Part value and

@@ -38,7 +38,7 @@ Partial Public Class Searcher
         For Each NetObj In meu_pcwmi
             ' Any exception while reading one adapter is swallowed, so that adapter is simply left
             ' out. An adapter with no IP configuration has null address arrays, and enumerating
-            ' them throws here.
+            ' them throws here. A null gateway or DNS list (none set) leaves that text empty.
             Try
                 Dim ip As String = ""
                 Dim mascara As String = ""
@@ -56,21 +56,25 @@ Partial Public Class Searcher
                         Exit For
                     End If
                 Next
-                For Each x As Object In NetObj.DefaultIPgateway
-                    If x.ToString.Contains(".") Then
-                        gw = x
-                        Exit For
-                    End If
-                Next
-                For Each y As Object In NetObj.DNSServerSearchOrder
-                    If dns.Length = 0 Then
-                        dns = y
+                If IsArray(NetObj.DefaultIPgateway) Then
+                    For Each x As Object In NetObj.DefaultIPgateway
+                        If x.ToString.Contains(".") Then
+                            gw = x
+                            Exit For
+                        End If
+                    Next
+                End If
+                If IsArray(NetObj.DNSServerSearchOrder) Then
+                    For Each y As Object In NetObj.DNSServerSearchOrder
+                        If dns.Length = 0 Then
+                            dns = y
 
-                    Else
-                        dns = dns & ";" & y
-                    End If
+                        Else
+                            dns = dns & ";" & y
+                        End If
 
-                Next
+                    Next
+                End If
 
                 Dim net = New Network(NetObj.ServiceName, NetObj.MACAddress, NetObj.Description, ip, mascara, gw, dns, NetObj.DHCPEnabled)
                 objetos.Add(net)
@@ -93,7 +97,7 @@ Partial Public Class Searcher
         ' A local read returns the raw CurVer value without the name mapping that the remote
         ' branch applies.
         If host.Length = 0 Then
-            rk = rk.OpenSubKey("Word.Application" + "\CurVer", True)
+            rk = rk.OpenSubKey("Word.Application" + "\CurVer", False)
             If rk IsNot Nothing Then
                 OfficeVersion = rk.GetValue("")
             End If
@@ -111,15 +115,16 @@ Partial Public Class Searcher
 
             ' The original user and password are saved before any blanking and used here. Registry
             ' access to the remote host runs under this logon token rather than the WMI
-            ' connection.
+            ' connection. When the logon fails (no or wrong credentials) the read runs under the
+            ' caller's own identity, as the WMI connection does without credentials.
             Dim adminToken As IntPtr = New IntPtr(0)
-            LogonUser(_userName, dominio, _userPassword, 9, 3, adminToken)
+            Dim logon As Boolean = LogonUser(_userName, dominio, _userPassword, 9, 3, adminToken)
             ' Impersonation lasts only for the Using block. The thread reverts to its own identity
-            ' when the block ends.
-            Using idonrsa_prosess = New WindowsIdentity(adminToken).Impersonate
+            ' when the block ends, and the logon token is then closed.
+            Using idonrsa_prosess = If(logon, New WindowsIdentity(adminToken), WindowsIdentity.GetCurrent).Impersonate
                 Try
                     ' Uses the 32-bit view of the remote HKEY_CLASSES_ROOT.
-                    Using Key As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.ClassesRoot, host, RegistryView.Registry32).OpenSubKey("Word.Application" + "\CurVer", True)
+                    Using Key As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.ClassesRoot, host, RegistryView.Registry32).OpenSubKey("Word.Application" + "\CurVer", False)
                         If Key IsNot Nothing Then
                             OfficeVersion = Key.GetValue("")
                             ' The checks run in sequence, so the last matching Contains wins. A
@@ -145,6 +150,7 @@ Partial Public Class Searcher
                 Catch ex As Exception
                 End Try
             End Using
+            CloseHandle(adminToken)
         End If
 
         Return OfficeVersion
@@ -261,13 +267,15 @@ Partial Public Class Searcher
         End If
         computador = If(user = "", MEU_PC.ConnectServer(Host), MEU_PC.ConnectServer(Host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
 
+        ' When the logon fails (no or wrong credentials) the registry is read under the caller's
+        ' own identity, as the WMI connection does without credentials.
         Dim adminToken As IntPtr = New IntPtr(0)
-        LogonUser(_userName, dominio, _userPassword, 9, 3, adminToken)
-        Using idonrsa_prosess = New WindowsIdentity(adminToken).Impersonate
-            ' Reads the 64-bit view of the remote HKEY_LOCAL_MACHINE.
-            Dim RegistryMachine = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
-            Dim Registry = "Software\Microsoft\Windows\CurrentVersion\Run"
+        Dim logon As Boolean = LogonUser(_userName, dominio, _userPassword, 9, 3, adminToken)
+        Using idonrsa_prosess = If(logon, New WindowsIdentity(adminToken), WindowsIdentity.GetCurrent).Impersonate
             Try
+                ' Reads the 64-bit view of the remote HKEY_LOCAL_MACHINE.
+                Dim RegistryMachine = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
+                Dim Registry = "Software\Microsoft\Windows\CurrentVersion\Run"
 
                 ' If the Run key cannot be opened, the exception is caught and only the WMI
                 ' entries are returned. The same happens if the remote registry is unreachable.
@@ -278,9 +286,10 @@ Partial Public Class Searcher
                         Dim command As String = it.GetValue(v)
                         Dim l = "HKEY LOCAL MACHINE"
                         Dim id = v
-                        ' Each value name is used as the setting id, the name and the location
-                        ' argument. The value data is the command.
-                        Start = New Startup(Nothing, v, name, id, command, l, user, DateTime.Now)
+                        ' Each value name is used as the setting id, the name and the caption,
+                        ' in the order of the WMI rows above. The value data is the command and
+                        ' the hive text the location.
+                        Start = New Startup(Nothing, v, name, l, id, command, user, DateTime.Now)
                         If Start.Name IsNot Nothing Then
                             startupList.Add(Start)
                         End If
@@ -290,6 +299,7 @@ Partial Public Class Searcher
             Catch ex As Exception
             End Try
         End Using
+        CloseHandle(adminToken)
         Return startupList
     End Function
     ''' <summary>
@@ -334,8 +344,8 @@ Partial Public Class Searcher
                     Dim l = "HKEY LOCAL MACHINE"
                     Dim id = v
                     ' Registry entries get an empty user because the HKLM Run key is not tied to
-                    ' any one account.
-                    Start = New Startup(Nothing, v, name, id, command, l, "", DateTime.Now)
+                    ' any one account. Caption, command and location follow the WMI rows' order.
+                    Start = New Startup(Nothing, v, name, l, id, command, "", DateTime.Now)
                     If Start.Name IsNot Nothing Then
                         startupList.Add(Start)
                     End If
