@@ -469,7 +469,7 @@ Public Class DatabaseSoftwareTests
     Public Sub ProcessX_DigitsOrIdsByName()
         ScanBoth()
         Scan(2, D2, False, Sw("Firefox", "2.0"))
-        Assert.Equal({3, 0, 5}, db.ProcessX("305"))
+        Assert.Equal({305}, db.ProcessX("305"))
         Assert.Equal({1, 3}, db.ProcessX("Firefox").OrderBy(Function(i) i))
         Assert.Equal({3, 1}.OrderBy(Function(i) i), db.ProcessXPCT("Firefox", 2).OrderBy(Function(i) i))
         Assert.Equal({1}, db.ProcessXPCT("Firefox", 1))

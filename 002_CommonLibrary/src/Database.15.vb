@@ -466,7 +466,7 @@ Partial Public Class Database
         Return out
     End Function
     ''' <summary>
-    ''' A numeric input is split into its digits, so "305" gives [3, 0, 5]. Any other input is
+    ''' A numeric input is the one id it names, so "305" gives [305]. Any other input is
     ''' looked up by name with the GetIdbyName query on the shared connection, and every returned id
     ''' is collected.
     ''' </summary>
@@ -474,9 +474,7 @@ Partial Public Class Database
         Dim digitList As New List(Of Integer)()
 
         If IsNumeric(inputString) Then
-            For Each ch As Char In inputString
-                digitList.Add(Convert.ToInt32(ch.ToString()))
-            Next
+            digitList.Add(inputString)
             Return digitList
         Else
             Try
