@@ -350,6 +350,15 @@ Public Class DatabaseInventoryTests
     End Sub
 
     <Fact>
+    Public Sub Events_GroupedAndLimited_OneRowPerGroup()
+        For Each host In {"pc1", "pc1", "pc2"}
+            db.AddEvento(host, New Evento(0, "4624", "Security", "Logon", "logon ok", "bob", "CORP", "Kerberos", "text", D, "2024-01-02 03:04:05", 0))
+        Next
+        Assert.Equal(2, db.GetEvento(Nothing, "ComputerName", 5).Length)
+        Assert.Equal(2, db.GetEventoUnencrypted(Nothing, "ComputerName", 5).Length)
+    End Sub
+
+    <Fact>
     Public Sub GetEvento_DecryptsRowsWhoseDateIsEncrypted()
         Dim aes As New AES_Encryptor()
         Dim enc = Function(s As String) aes.AES_Encrypt(s, db.pippa)
@@ -382,6 +391,21 @@ Public Class DatabaseInventoryTests
         Assert.Equal("4800", db.Convert_event_to_new_Unencrypted("pc01", "A_4800", Message(New Dictionary(Of Integer, String)), D).IdEvent) ' unknown code
         Assert.Null(db.Convert_event_to_new_Unencrypted("pc01", "A_ ", "", D))
         Assert.Throws(Of IndexOutOfRangeException)(Sub() db.Convert_event_to_new_Unencrypted("pc01", "4624", "", D))
+    End Sub
+#End Region
+
+#Region "Users"
+    <Fact>
+    Public Sub Users_GroupedByName_AndReadWithoutTheView()
+        db.AddUser(1, "bob", "CORP", "Users", "10.0.0.1", D)
+        db.AddUser(2, "bob", "CORP", "Users", "10.0.0.2", D + 1)
+        db.AddUser(2, "eve", "CORP", "Admins", "10.0.0.2", D + 2, "2024-01-01", "True")
+        Assert.Equal({"eve", "bob"}, db.GetUser(Nothing, "user").Select(Function(u) u.Username))
+        Dim all = db.GetUser_NO_VISTA()
+        Assert.Equal({"2|eve|CORP|Admins|10.0.0.2|2024-01-01|True", "2|bob|CORP|Users|10.0.0.2||", "1|bob|CORP|Users|10.0.0.1||"},
+                     all.Select(Function(u) String.Join("|", u.Id_Computer, u.Username, u.Domain, u.DomainRole, u.IP, u.LastPasswdSet, u.Enabled)))
+        Assert.Equal({"eve"}, db.GetUser_NO_VISTA("user = 'eve'").Select(Function(u) u.Username))
+        Assert.Equal(2, db.GetUser_NO_VISTA(Nothing, "user").Length)
     End Sub
 #End Region
 

@@ -107,6 +107,7 @@ Public Class DatabaseSoftwareTests
         Scan(1, D1, False, Sw("Tom's Tool", "1"))
         Scan(1, D2, False, Sw("Tom's Tool", "1"))
         Assert.Equal({"Tom's Tool"}, Exec("SELECT Name FROM Software"))
+        Assert.Equal({"1|1700000000", "1|1700086400"}, Exec("SELECT Id_Software, Date FROM SoftwarePc ORDER BY Id")) ' the catalog row is found again
     End Sub
 
     <Fact>
@@ -117,6 +118,9 @@ Public Class DatabaseSoftwareTests
         Assert.Equal({"1:Firefox 1.0", "2:Vim 9.0", "3:Firefox 2.0"}, all)
         Assert.Equal({"1:Firefox", "2:Vim"}, db.GetSoftwareT("", Nothing, Nothing, False).Select(Function(x) x.Id & ":" & x.NomeSoftware.ToString()))
         Assert.Equal({"1:Firefox"}, db.GetSoftwareT("Name LIKE 'F%'", Nothing, Nothing, False).Select(Function(x) x.Id & ":" & x.NomeSoftware.ToString()))
+        Assert.Equal({"2:Vim"}, db.GetSoftwareT("", "Id DESC", "1", False).Select(Function(x) x.Id & ":" & x.NomeSoftware.ToString()))
+        ' by name: every version of the names the filter picks
+        Assert.Equal({"1:1.0", "3:2.0"}, db.GetSoftwareT("Version = '1.0' AND Name = 'Firefox'", "Id", Nothing, True).Select(Function(x) x.Id & ":" & x.VersioneSoftware.ToString()))
     End Sub
 
     <Fact>
@@ -278,6 +282,14 @@ Public Class DatabaseSoftwareTests
         Assert.Empty(db.GetNewProcess(New Database.GetNewProcessOptions With {.ProcessDate = Date.Now.Date.AddDays(-3)}))
         Assert.Equal(2, db.GetPcOfProcess("Name = 'NetworkManager'").Count)
         Assert.Equal(3, db.GetPcOfProcess().Count)
+    End Sub
+
+    <Fact>
+    Public Sub GetProcess_FilteredByColumnValues()
+        Exec("INSERT INTO Process (Id_Computer, Name, Memory, DatePc) VALUES (1, 'bash', 10, 5), (2, 'bash', 20, 5), (2, 'sshd', 30, 5)")
+        Dim procs = db.GetProcess(New Dictionary(Of String, Object) From {{"Id_Computer", 2}, {"Name", "bash"}})
+        Assert.Equal({"2|bash|20"}, procs.Select(Function(p) String.Join("|", p.Id_Computer, p.NameProcess, p.MemoryProcess)))
+        Assert.Equal(3, db.GetProcess().Length)
     End Sub
 
     <Fact>

@@ -207,6 +207,16 @@ Public Class DatabaseStoreTests
     End Sub
 
     <Fact>
+    Public Sub SnmpLoginLists_RowWithoutValueDoesNotHideLaterRows()
+        Exec("INSERT INTO IAT_Credential (username, tpy) VALUES ('empty', NULL)")
+        db.SetCredential("v2", Enc("x"), Enc("SNMP v1/v2c"), "1", "1")
+        db.SetCredential("v3", Enc("x"), Enc("SNMP v3"), "1", "2")
+        Assert.Equal({"v2"}, CType(db.GetLoginAuthSNMPV12(), List(Of String)))
+        Assert.Equal({"v3"}, CType(db.GetLoginAuthSNMPV3(), List(Of String)))
+        Assert.Equal({"v2", "v3"}, CType(db.GetLoginAuthSNMP(), List(Of String)))
+    End Sub
+
+    <Fact>
     Public Sub Login_AcceptsTheRightPassword_AndRewritesAnOldFormLogin()
         db.SetCredential("admin", Enc("adminpw"), "ADMIN", "1", "")
 

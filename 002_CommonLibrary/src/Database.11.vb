@@ -71,7 +71,7 @@ Partial Public Class Database
             If Not Is_MSSQL() Then
                 LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
                 If GroupBY <> Nothing Then
-                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln_2 & LIMITstr
+                    sqlQuery = sqlQuery + ur.ux.ln_2 & LIMITstr
                 Else
                     sqlQuery = sqlQuery + ur.ux.lO + LIMITstr
                 End If
@@ -173,7 +173,7 @@ Partial Public Class Database
             If Not Is_MSSQL() Then
                 LIMITstr = ur.ux.IW & LIMIT & ur.ux.gb
                 If GroupBY <> Nothing Then
-                    sqlQuery = sqlQuery + ur.ux.lg & GroupBY & ur.ux.ln_2 & LIMITstr
+                    sqlQuery = sqlQuery + ur.ux.ln_2 & LIMITstr
                 Else
                     sqlQuery = sqlQuery + ur.ux.lO + LIMITstr
                 End If

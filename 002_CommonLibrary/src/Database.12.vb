@@ -84,7 +84,7 @@ Partial Public Class Database
     End If
 
     If GroupBY <> Nothing AndAlso GroupBY.Trim.Length > 0 AndAlso Not Me.Is_MSSQL Then
-      Sql = Sql & " GROUP BY" & GroupBY
+      Sql = Sql & " GROUP BY " & GroupBY
     End If
 
     If Not Sql.ToString.ToLower.Contains("order") AndAlso ORDER Is Nothing Then
@@ -135,16 +135,16 @@ Partial Public Class Database
 
 
     Dim Sql As String = ""
-    Sql = "select `ora`,`host`,`data_input`,`actual`,`infstart`, `infStop` from (select `id`,`ora`,`numero`,`host`,`user`,`data_input`,`infstart`,`infStop`,`indir_ip`,`tscnt`,`evento`,`dettag`,`matricola`,`livello`,`sottolivello`,`categoria`,`Tipo_Prc`,`update`,`manufacture`,`model`,`serial`,`uuid`,`date_create`,`os_name`,`__insert_date`,`__update_date`,`__insert_session`,`__update_session`, actual from IAT_User as IAT_User"
+    Sql = "select `ID`,`user`,`ora`,`host`,`data_input`,`actual`,`infstart`, `infStop`,`__insert_date`,`__update_date`,`MAC_PC`,`infEnd` from (select `id`,`ora`,`numero`,`host`,`user`,`data_input`,`infstart`,`infStop`,`indir_ip`,`tscnt`,`evento`,`dettag`,`matricola`,`livello`,`sottolivello`,`categoria`,`Tipo_Prc`,`update`,`manufacture`,`model`,`serial`,`uuid`,`date_create`,`os_name`,`__insert_date`,`__update_date`,`__insert_session`,`__update_session`, actual, `MAC_PC`, `infEnd` from IAT_User as IAT_User"
 
     If where <> Nothing AndAlso where.Trim.Length > 0 Then
       Sql = Sql & " WHERE " & ManagementDate.KeyObject(where, " OR ", False)
 
     End If
     If GroupBY <> Nothing AndAlso (GroupBY.Trim.Length > 0 And Not Me.Is_MSSQL) Then
-      Sql = Sql & " GROUP BY" & GroupBY
+      Sql = Sql & " GROUP BY " & GroupBY
     End If
-    Sql = Sql & " ORDER BY infEnd  DESC"
+    Sql = Sql & ") AS T ORDER BY infEnd  DESC"
 
 
     Dim result_user As IATUser

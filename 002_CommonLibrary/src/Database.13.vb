@@ -30,9 +30,9 @@ Partial Public Class Database
                     Dim caption = contenutores.Item(AppStrings.CaptionField)
                     Dim valore1 = contenutores.Item(AppStrings.ValueField)
                     ' The match is a substring test on the whole decrypted text, so the tag may
-                    ' sit anywhere in it. A value that fails to decrypt throws and ends the loop
-                    ' at that row.
-                    If AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpV12Tag) Then
+                    ' sit anywhere in it. Rows with an empty or DBNull value are skipped before
+                    ' decryption; a value that fails to decrypt throws and ends the loop at that row.
+                    If valore1.ToString.Length > 0 AndAlso AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpV12Tag) Then
 
                         risultati.Add(caption)
                     End If
@@ -64,7 +64,7 @@ Partial Public Class Database
                     Dim valore1 = contenutores.Item(AppStrings.ValueField)
                     ' Each row is decrypted again on every call. No plaintext is kept between this
                     ' method and the other Get methods.
-                    If AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpV3Tag) Then
+                    If valore1.ToString.Length > 0 AndAlso AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpV3Tag) Then
 
                         risultati.Add(caption)
                     End If
@@ -92,7 +92,7 @@ Partial Public Class Database
                 Do While contenutores.Read
                     Dim caption = contenutores.Item(AppStrings.CaptionField)
                     Dim valore1 = contenutores.Item(AppStrings.ValueField)
-                    If AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpTag) Then
+                    If valore1.ToString.Length > 0 AndAlso AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpTag) Then
 
                         risultati.Add(caption)
                     End If

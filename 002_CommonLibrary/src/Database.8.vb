@@ -162,20 +162,20 @@ Partial Public Class Database
 		Dim strWhere As String = ""
 		Dim Query As String = ""
 
-		If where <> Nothing AndAlso where.Keys.Count > 0 Then
-			strWhere = ManagementDate.vk(CStr(where), Nothing, False)
+		If where IsNot Nothing AndAlso where.Keys.Count > 0 Then
+			strWhere = String.Join(" AND ", CType(where, Dictionary(Of String, Object)).Keys.Select(Function(k) k & " = @" & k))
 		End If
 
 
 		list = New ArrayList()
 
 		If Not Is_MSSQL Then Query = "SELECT * FROM Process"
-		If Is_MSSQL Then Query = "SELECT TOP(" & limit & ") * FROM [Process] (NOLOCK)"
-		If where <> Nothing AndAlso where.Keys.Count > 0 Then Query &= " WHERE " & strWhere
+		If Is_MSSQL Then Query = "SELECT " & If(limit > 0, "TOP(" & limit & ") ", "") & "* FROM [Process] (NOLOCK)"
+		If where IsNot Nothing AndAlso where.Keys.Count > 0 Then Query &= " WHERE " & strWhere
 		If limit > 0 And Not Is_MSSQL Then Query &= " LIMIT " & limit
 
 		' create the query
-		Using Reader = QueryReaderStart(Query, Nothing)
+		Using Reader = QueryReaderStart(Query, where)
 			Try
 				While Reader.Read()
 					Dim s = New IATProcess(
@@ -197,8 +197,8 @@ Partial Public Class Database
 
 	Public Function AddSoftware(Id_Computer As Long, software As Software, DatePC As Integer,
 								query_result As String) As String
-		Return AddSoftware(Id_Computer, Escape(software.NomeSoftware), Escape(software.VersioneSoftware),
-					  Escape(software.Vendor), Escape(software.RegID), DatePC, query_result)
+		Return AddSoftware(Id_Computer, software.NomeSoftware, software.VersioneSoftware,
+					  software.Vendor, software.RegID, DatePC, query_result)
 	End Function
 
 	Private Function AddSoftware(Id_Computer, NameSoftware, VersionSoftware, Vendor, InstallLocation, DatePC,
@@ -214,9 +214,9 @@ Partial Public Class Database
 
 		If CInt(AlreadyExist(table, ColumnFilter, where, Nothing)) <= 0 Then
 			If Not Is_MSSQL Then
-				result = result & "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES ('" & NameSoftware & "', '" & VersionSoftware & "', '" & Vendor & "', " & 1 & ", " & DatePC & ");"
+				result = result & "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES ('" & Escape(NameSoftware) & "', '" & Escape(VersionSoftware) & "', '" & Escape(Vendor) & "', " & 1 & ", " & DatePC & ");"
 			Else
-				Dim PC_software As String = "VALUES (" & Escape(NameSoftware) & ", " & Escape(VersionSoftware) & ", " & Escape(Vendor) & ", " & 1 & ", " & DatePC & ");"
+				Dim PC_software As String = "INSERT INTO Software (Name, Version, Vendor, Hide, Date) VALUES ('" & Escape(NameSoftware) & "', '" & Escape(VersionSoftware) & "', '" & Escape(Vendor) & "', " & 1 & ", " & DatePC & ");"
 				If Not Query_result.ToString.Contains(PC_software) Then result &= PC_software
 			End If
 		End If
@@ -227,8 +227,8 @@ Partial Public Class Database
 
 	Public Function AddSoftware_PC(Id_Computer As Long, software As Software, DatePC As Integer,
 							Query_result As String, SoftwareAdvance As Boolean) As String
-		Return AddSoftware_PC(Id_Computer, Escape(software.NomeSoftware), Escape(software.VersioneSoftware),
-					  Escape(software.Vendor), Escape(software.RegID), DatePC, Query_result, SoftwareAdvance)
+		Return AddSoftware_PC(Id_Computer, software.NomeSoftware, software.VersioneSoftware,
+					  software.Vendor, software.RegID, DatePC, Query_result, SoftwareAdvance)
 	End Function
 
 
@@ -275,7 +275,7 @@ Partial Public Class Database
 				where.Add(RowsNameTable.Software.Vendor, Vendor)
 
 				Id_Software = CInt(AlreadyExist(table, ColumnFilter, where, Nothing))
-				Dim PC_software As String = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Advance, Date) VALUES (" & Id_Computer & ", " & Id_Software & ", '" & RegID & "', " & DatePC & ");"
+				Dim PC_software As String = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Advance, Date) VALUES (" & Id_Computer & ", " & Id_Software & ", '" & Escape(RegID) & "', " & DatePC & ");"
 				If Not Query_result.ToString.Contains(PC_software) Then
 					result &= PC_software
 					Logger.Log(Logger.ErrorLevel.LOG_DEBUG, "Add software for Computer n." & Id_Computer & ": " & NameSoftware & ";", 0)
@@ -290,8 +290,8 @@ Partial Public Class Database
 			Dim software_sw As String = String.Empty
 			ColumnFilter = RowsNameTable.Software.Id_Software & ";"
 
-			PC_software = "INSERT INTO software_pc (Id_Computer, NomeSoftware, Vendor, Version, New) VALUES (" & Id_Computer & ", '" & NameSoftware & "', '" & Vendor & "', '" & VersionSoftware & "', " & DatePC & ");"
-			If Id_Software > 0 Then software_sw = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Advance, Date) VALUES (" & Id_Computer & ", " & Id_Software & ", '" & RegID & "', " & DatePC & ");"
+			PC_software = "INSERT INTO software_pc (Id_Computer, NomeSoftware, Vendor, Version, New) VALUES (" & Id_Computer & ", '" & Escape(NameSoftware) & "', '" & Escape(Vendor) & "', '" & Escape(VersionSoftware) & "', " & DatePC & ");"
+			If Id_Software > 0 Then software_sw = "INSERT INTO SoftwarePc (Id_Computer, Id_Software, Advance, Date) VALUES (" & Id_Computer & ", " & Id_Software & ", '" & Escape(RegID) & "', " & DatePC & ");"
 
 			If Not Query_result.ToString.Contains(software_sw) Then
 				result &= software_sw
@@ -311,15 +311,16 @@ Partial Public Class Database
 		Optional QueryByName As Boolean = False) As Software()
 		Dim Query As String
 		Dim strTop As String = String.Empty
+		Dim strLimit As String = String.Empty
 		If Is_MSSQL Then
 			strTop = If(String.IsNullOrWhiteSpace(limit), String.Empty, "TOP(" & limit & ")")
 		Else
-			strTop = If(String.IsNullOrWhiteSpace(limit), String.Empty, "LIMIT " & limit & ")")
+			strLimit = If(String.IsNullOrWhiteSpace(limit), String.Empty, " LIMIT " & limit)
 		End If
 
 		If QueryByName Then
-			Query = "SELECT " & strTop & " * FROM Software WHERE Name=("
-			If Not String.IsNullOrWhiteSpace(where) Then Query &= " WHERE " & ManagementDate.vk(where, Nothing, False) & ")"
+			Query = "SELECT " & strTop & " * FROM Software WHERE Name IN (SELECT Name FROM Software"
+			If Not String.IsNullOrWhiteSpace(where) Then Query &= " WHERE " & ManagementDate.vk(where, Nothing, False)
 			Query &= ")"
 		Else
 			Query = "SELECT " & strTop & " * FROM Software WHERE Id IN (SELECT MIN(Id) FROM Software"
@@ -329,6 +330,7 @@ Partial Public Class Database
 
 
 		If Not String.IsNullOrWhiteSpace(order) Then Query &= " ORDER BY " & order
+		Query &= strLimit
 		Dim ltData As New List(Of Software)
 		' get the list
 		Using reader = QueryReaderStart(Query, Nothing)
