@@ -106,8 +106,7 @@ Public Class DatabaseInventoryTests
 
     <Fact>
     Public Sub ComputerWithQuoteInNameAndSerial_ScanDatesApprovalAndAlertRowAreFound()
-        Dim id = AddPc("BobPC", "SN'01")
-        StoreRows.ReadRows(db, "UPDATE Computer SET ComputerName = 'Bob''s PC'") ' as a host reports it
+        Dim id = AddPc("Bob's PC", "SN'01")
         db.AddSoftwareAndProcessIfNotExists(D, id, New List(Of Software), New List(Of IATProcess) From {New IATProcess(id, "bash", 100, D)})
         Assert.Equal({CStr(D)}, CType(db.GetDateProcess("Bob's PC"), List(Of String)))
         db.UpdateNotApproved("SN'01", 2)
