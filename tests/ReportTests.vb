@@ -215,6 +215,8 @@ Public Class ReportTests
     ''' Each licence entry counts only its own provisions: a valid one counts its quantity and cost,
     ''' an expired one without cost counts nothing, a not-counted one only its cost; owned is the
     ''' quantity times the multiplier (nothing installed matches the first two filters: none in use).
+    ''' A processor-type entry counts the processors of each computer once; a system entry without
+    ''' multiplier shows its computers in use.
     ''' </summary>
     <Fact>
     Public Sub RepSAM_counts_each_entry_from_its_own_licences_and_is_mailed()
@@ -231,12 +233,23 @@ Public Class ReportTests
         ' openssl is installed on both computers (found through the table user): 2 in use, 1 owned.
         db.AddSAM("Name = 'openssl'", "1", "Open SSL", "", "", "Device", "1", "", Text(143))
         db.AddReference(db.GetSAM().Single(Function(x) x.Name = "Open SSL").Id, 1, Now.AddDays(-10), Now.AddDays(300), "C-5", "Vendor", "10", "0", "", "", False)
+        ' The same system filter without multiplier: 2 in use, no licence.
+        db.AddSAM("NameOS <> '' AND '" & Text(142) & "' <> ''", "1", "Unmultiplied OS", "", "", "Device", "", "", Text(143))
+        ' Processors (hidden type 146) of the computers with openssl 1.0.1 (PC-ALPHA1: 2) and 1.0.2 (PC-ALPHA2: 1): 3 in use;
+        ' one licence of 4 cores.
+        db.AddProcessor(store.Ids(1), "CPU0", "Xeon", "", "x64", "", "", "", "", store.Day2)
+        db.AddProcessor(store.Ids(1), "CPU1", "Xeon", "", "x64", "", "", "", "", store.Day2)
+        db.AddProcessor(store.Ids(2), "CPU0", "Xeon", "", "x64", "", "", "", "", store.Day1)
+        db.AddSAM("Name = 'openssl'", "1", "CPU licence", "", "", Text(146), "1", "4", Text(143))
+        db.AddReference(db.GetSAM().Single(Function(x) x.Name = "CPU licence").Id, 1, Now.AddDays(-10), Now.AddDays(300), "C-6", "Vendor", "0", "0", "", "", False)
         Dim r = New Report With {.PopulatedSAM = db.GetSAM()}
         Dim res = Run(Sub() r.docToPDF_RepSAM(Admin))
         Shows(res.Pdf, {"Office suite", "Device", "130" & Text(151), "0" & Text(151), "0", "5", "5"},
                        {"Backup agent", "User", "50" & Text(151), "0" & Text(151), "0", "2", "2"},
                        {"Any system", "Device", "0" & Text(151), "0" & Text(151), "2", "0", "-2"},
-                       {"Open SSL", "Device", "10" & Text(151), "0" & Text(151), "2", "1", "-1"})
+                       {"Open SSL", "Device", "10" & Text(151), "0" & Text(151), "2", "1", "-1"},
+                       {"Unmultiplied OS", "Device", "0" & Text(151), "0" & Text(151), "2", "0"},
+                       {"CPU licence", Text(146), "0" & Text(151), "0" & Text(151), "3", "4", "1"})
         Assert.NotNull(res.Mail)
     End Sub
 

@@ -1301,8 +1301,7 @@ Public Class Report
         row.Cells(5).AddParagraph().AddFormattedText(TextResources.GetText140(), TextFormat.Bold)
         row.Cells(6).AddParagraph().AddFormattedText(TextResources.GetText141(), TextFormat.Bold)
 
-        ' newin, precount and premount are reset per entry below. count is declared once for the
-        ' whole report.
+        ' newin, precount and premount are reset per entry below, count per software item.
         Dim newin As Integer = 0
         Dim newsft As Integer
         Dim precount As Decimal = 0
@@ -1327,6 +1326,7 @@ Public Class Report
                 premount = 0
                 Dim obj As Object = Nothing
                 For Each Software As ITAssetTool.DataType.Software In mySoftware
+                    count = 0
                     ' GetText143 mode counts computers. Other modes count users.
                     If sam.Mode = TextResources.GetText143() Then
 
@@ -1536,10 +1536,10 @@ Public Class Report
                     totali = newsft * mult
                     meno = TextResources.GetText149() & totali - piu
                 Else
-                    mult = sam.Multiplier
-                    ' Without a multiplier, in use shows newin, which this branch reset to 0, and
-                    ' the remainder shows GetText150.
-                    piu = TextResources.GetText149() & newin
+                    If Not sam.Multiplier = TextResources.GetText0() Then mult = sam.Multiplier
+                    ' Without a multiplier, in use is the size of the same list, and the remainder
+                    ' shows GetText150.
+                    piu = TextResources.GetText149() & useros.Count
                     totali = TextResources.GetText150()
                     meno = TextResources.GetText150()
                 End If
