@@ -141,6 +141,35 @@ Public Class SnmpScanTests
         End Try
     End Sub
 
+    ' An agent of its own that drops every SNMPv3 packet (127.0.0.1:16264, disableSNMPv3): the v2c scan asks nothing over v3.
+    <Fact>
+    Public Sub V2cScanOfAnAgentWithoutV3()
+        Dim conf = IO.Path.Combine(dir, "snmpd.conf")
+        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "persist"))
+        IO.File.WriteAllText(conf, "[snmp] persistentDir " & dir & "/persist" & vbLf & "[snmp] disableSNMPv3 yes" & vbLf &
+            "agentaddress udp:127.0.0.1:16264" & vbLf & "rocommunity v2-only 127.0.0.1" & vbLf & "sysName v2agent" & vbLf)
+        Dim snmpd = Process.Start(New ProcessStartInfo("/usr/sbin/snmpd", "-f -Lf " & dir & "/snmpd.log -C -c " & conf) With {.UseShellExecute = False})
+        Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16264")
+        Try
+            Threading.Thread.Sleep(1500)
+            Assert.True(Scan("v2-only", SnmpVersion.Ver2))
+            Assert.Equal("V2AGENT", Rows("SELECT Name FROM Smnp_Oid").Single()("Name"))
+        Finally
+            Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
+            snmpd.Kill()
+            snmpd.WaitForExit()
+        End Try
+    End Sub
+
+    ' The scan loop's range helper: an address converts to its number; a malformed one throws instead of giving 0.
+    <Fact>
+    Public Sub RangeAddressConvertsOrThrows()
+        Dim toInt = Module1.GetMethod("ToInt", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Assert.Equal(167772165L, toInt.Invoke(Nothing, New Object() {"10.0.0.5"}))
+        Dim ex = Assert.Throws(Of Reflection.TargetInvocationException)(Sub() toInt.Invoke(Nothing, New Object() {"10.0.0.300"}))
+        Assert.IsType(Of FormatException)(ex.InnerException)
+    End Sub
+
     ' A wrong v2c community (the agent stays silent until the code's 60 s timeout) or a wrong v3 authentication
     ' password (the agent reports a wrong digest): no answer, nothing stored.
     <Fact>

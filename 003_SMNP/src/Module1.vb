@@ -187,6 +187,7 @@ Module Module1
 
         Catch ex As Exception
             Console.WriteLine(StringTable.GetString18() & ex.Message)
+            Thread.Sleep(TimeSpan.FromMinutes(config.Pooling_minutes))
             GoTo 20
 
 
@@ -1454,6 +1455,7 @@ Module Module1
         If Not poller_occupato Then
 
             poller_occupato = True
+            Try
 
             Dim Arr As List(Of TabVar) = New List(Of TabVar)
             Arr = ActiveDatabase.GetTabVar(StringTable.GetString149(), StringTable.GetString150(), Nothing, Nothing)
@@ -1721,7 +1723,7 @@ Module Module1
                                                 'Work out users -------------
 
 
-                                                ActiveDatabase.AddUser(CompId, user2.Username, user2.Domain, user2.DomainRole, user2.IP, id_computer, user2.LastPasswdSet, True)
+                                                If user2 IsNot Nothing Then ActiveDatabase.AddUser(CompId, user2.Username, user2.Domain, user2.DomainRole, user2.IP, id_computer, user2.LastPasswdSet, True)
                                                 If RuberoUserList.Count > 1 Then
                                                     ActiveDatabase.AddConnected(compu, id_computer)
                                                 End If
@@ -1969,7 +1971,9 @@ GetOutVi:
 
 
             Next Range
-            poller_occupato = False
+            Finally
+                poller_occupato = False
+            End Try
 
         End If
 
@@ -2068,9 +2072,7 @@ GetOutVi:
     Private Function PullMibV2V1(requestOid, version, host, community)
 
         Dim dizzionario As New Dictionary(Of SnmpSharpNet.Oid, String)
-        Dim x = Lextm.SharpSnmpLib.Messaging.Messenger.GetNextDiscovery(SnmpType.GetRequestPdu)
         Try
-            Dim report = x.GetResponse(60000, New System.Net.IPEndPoint(Net.IPAddress.Parse(host), 161))
 
             For Each item2 In requestOid
                 Dim variables = New List(Of Variable)
@@ -2831,7 +2833,7 @@ GetOutVi:
             reversedIPAsUInt = CLng(BitConverter.ToUInt32(BitConverter.GetBytes(reversedIP), 0))
 
         Catch ex As Exception
-
+            Throw
         End Try
         Return reversedIPAsUInt
     End Function
