@@ -187,7 +187,6 @@ Module Module1
 
         Catch ex As Exception
             Console.WriteLine(StringTable.GetString18() & ex.Message)
-            Thread.Sleep(TimeSpan.FromMinutes(config.Pooling_minutes))
             GoTo 20
 
 
@@ -1971,6 +1970,8 @@ GetOutVi:
 
 
             Next Range
+            Catch ex As Exception
+                Console.WriteLine(StringTable.GetString18() & ex.Message)
             Finally
                 poller_occupato = False
             End Try
