@@ -263,11 +263,11 @@ Public Class SearcherTests
         ' Window from one day (and some hours) before 2024-06-01 12:00.
         Dim lastdate = CStr(ManagementDate.DateTimeToEpoch(#6/1/2024 12:00:00 PM#))
         Dim all = Lst(Of Evento)(Searcher.read_event_new("alice", Remote, "admin", "pw", "CONTOSO", lastdate, False))
-        Assert.Equal({"WIN-DESK01|LogOnRDP4624", "WIN-DESK01|FailedLoginRDP4625", "WIN-DESK01|UserCreationRDP4720", "WIN-DESK01|Loggeoff4647"},
+        Assert.Equal({"WIN-DESK01|LogOnRDP4624", "WIN-DESK01|FailedLoginRDP4625", "WIN-DESK01|UserCreationRDP4720", "WIN-DESK01|Loggeoff551"},
                      all.Select(Function(e) e.Id_Computer & "|" & e.Source))
         ' Selective: only records naming one of the admins (mallory's failed logon is left out).
         Dim mine = Lst(Of Evento)(Searcher.read_event_new("bob,alice", Remote, "admin", "pw", "CONTOSO", lastdate, True))
-        Assert.Equal({"LogOnRDP4624", "UserCreationRDP4720", "Loggeoff4647"}, mine.Select(Function(e) e.Source))
+        Assert.Equal({"LogOnRDP4624", "UserCreationRDP4720", "Loggeoff551"}, mine.Select(Function(e) e.Source))
         ' No lastdate: the last two days only.
         Assert.Empty(Lst(Of Evento)(Searcher.read_event_new("alice", Remote, "admin", "pw", "CONTOSO", "", False)))
     End Sub

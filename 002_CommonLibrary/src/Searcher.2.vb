@@ -504,7 +504,8 @@ Partial Public Class Searcher
                   If resp = False Then
                     evehistoryset.Add(userx)
 
-                    lista.Add(usercierre)
+                    ' A 551 is recorded once, by the 551 block below.
+                    If CallByName(objitem, ur.ux.T(), CallType.Get) <> 551 Then lista.Add(usercierre)
 
                   End If
                 End If
@@ -608,8 +609,8 @@ Partial Public Class Searcher
         End If
 
 
-        ' A 551 record is handled here in addition to the sign-out block, so it can add a second
-        ' event. This one uses the text before the first "." of the ur.ux.aI() property as its
+        ' A 551 record is added here, not by the sign-out block, which only marks its user as
+        ' signed out. This one uses the text before the first "." of the ur.ux.aI() property as its
         ' first argument.
         If CallByName(objitem, ur.ux.T(), CallType.Get) = 551 Then
           Dim eve As Evento = Nothing
