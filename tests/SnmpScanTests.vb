@@ -110,20 +110,25 @@ Public Class SnmpScanTests
         Next
     End Sub
 
+    ' Starts Debian snmpd on 127.0.0.1:port with the given configuration lines and points the scan at it.
+    Private Function StartOwnAgent(port As Integer, config As String) As Process
+        Dim conf = IO.Path.Combine(dir, "snmpd.conf")
+        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "persist"))
+        IO.File.WriteAllText(conf, "[snmp] persistentDir " & dir & "/persist" & vbLf & "agentaddress udp:127.0.0.1:" & port & vbLf & config)
+        Dim snmpd = Process.Start(New ProcessStartInfo("/usr/sbin/snmpd", "-f -Lf " & dir & "/snmpd.log -C -c " & conf) With {.UseShellExecute = False})
+        Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", CStr(port))
+        Threading.Thread.Sleep(1500)
+        Return snmpd
+    End Function
+
     ' An agent of its own (Debian snmpd on 127.0.0.1:16263, own community and v3 user) whose second interface has the
     ' MAC address AE:61:5F:D1:92:90, bytes that are no text. A v1 scan stores the values after the system group (as v2c
     ' does); the MAC comes as its bytes in hex both over v1 (SnmpSharpNet's AsnType) and over v3 (SharpSnmpLib's OctetString).
     <Fact>
     Public Sub V1ScanAndBinaryValuesOfAnAgentOfItsOwn()
-        Dim conf = IO.Path.Combine(dir, "snmpd.conf")
-        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "persist"))
-        IO.File.WriteAllText(conf, "[snmp] persistentDir " & dir & "/persist" & vbLf & "agentaddress udp:127.0.0.1:16263" & vbLf &
-            "rocommunity own-c0mm 127.0.0.1" & vbLf & "sysName ownagent" & vbLf & "createUser ownuser SHA ""ownauth123"" AES ""privpass123""" & vbLf &
+        Dim snmpd = StartOwnAgent(16263, "rocommunity own-c0mm 127.0.0.1" & vbLf & "sysName ownagent" & vbLf & "createUser ownuser SHA ""ownauth123"" AES ""privpass123""" & vbLf &
             "rouser ownuser priv" & vbLf & "override .1.3.6.1.2.1.2.2.1.6.2 octet_str 0xAE615FD19290" & vbLf)
-        Dim snmpd = Process.Start(New ProcessStartInfo("/usr/sbin/snmpd", "-f -Lf " & dir & "/snmpd.log -C -c " & conf) With {.UseShellExecute = False})
-        Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16263")
         Try
-            Threading.Thread.Sleep(1500)
             Assert.True(Scan("own-c0mm", SnmpVersion.Ver1))
             Assert.Equal("OWNAGENT", Rows("SELECT Name FROM Smnp_Oid").Single()("Name"))
             Dim v = Values()
@@ -144,14 +149,8 @@ Public Class SnmpScanTests
     ' An agent of its own that drops every SNMPv3 packet (127.0.0.1:16264, disableSNMPv3): the v2c scan asks nothing over v3.
     <Fact>
     Public Sub V2cScanOfAnAgentWithoutV3()
-        Dim conf = IO.Path.Combine(dir, "snmpd.conf")
-        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "persist"))
-        IO.File.WriteAllText(conf, "[snmp] persistentDir " & dir & "/persist" & vbLf & "[snmp] disableSNMPv3 yes" & vbLf &
-            "agentaddress udp:127.0.0.1:16264" & vbLf & "rocommunity v2-only 127.0.0.1" & vbLf & "sysName v2agent" & vbLf)
-        Dim snmpd = Process.Start(New ProcessStartInfo("/usr/sbin/snmpd", "-f -Lf " & dir & "/snmpd.log -C -c " & conf) With {.UseShellExecute = False})
-        Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16264")
+        Dim snmpd = StartOwnAgent(16264, "[snmp] disableSNMPv3 yes" & vbLf & "rocommunity v2-only 127.0.0.1" & vbLf & "sysName v2agent" & vbLf)
         Try
-            Threading.Thread.Sleep(1500)
             Assert.True(Scan("v2-only", SnmpVersion.Ver2))
             Assert.Equal("V2AGENT", Rows("SELECT Name FROM Smnp_Oid").Single()("Name"))
         Finally
