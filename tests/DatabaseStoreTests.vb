@@ -273,11 +273,15 @@ Public Class DatabaseStoreTests
     <Fact>
     Public Sub RefusedWrite_IsReportedAsFailure()
         Exec("CREATE TRIGGER refuse_exclusion BEFORE INSERT ON exclusion BEGIN SELECT RAISE(ABORT, 'refused'); END;" &
-             "CREATE TRIGGER refuse_config BEFORE UPDATE ON Config BEGIN SELECT RAISE(ABORT, 'refused'); END;")
+             "CREATE TRIGGER refuse_config BEFORE UPDATE ON Config BEGIN SELECT RAISE(ABORT, 'refused'); END;" &
+             "INSERT INTO Computer (Id, ComputerName) VALUES (1, 'PC1');" &
+             "CREATE TRIGGER refuse_computer BEFORE UPDATE ON Computer BEGIN SELECT RAISE(ABORT, 'refused'); END;")
 
         Assert.False(db.AddExclusion("KB%", "1", "Windows", "0"))
         Assert.False(SetConfigWith("", Enc("pw"), ""))
         Assert.Equal("8080", db.GetConfig().ServerPort)
+        Assert.False(db.UpdateWarranty("3", 1))
+        Assert.False(db.UpdatePurchaseDate("1700000000", 1))
     End Sub
 
     ' FastUpdate (private): the batched writes of the store's re-encryption.

@@ -2,7 +2,7 @@
 ''' Strings of Database.13: creation of the store (SQLite file or SQL Server catalog), SQL Server
 ''' connection string parts, the first configuration and its defaults, the login list queries,
 ''' and messages. The SQLite connection string itself comes from Database.GetConnectionString.
-''' Table and column names follow /work/coord/SCHEMA.md.
+''' Table and column names follow the store's schema (Create_Table).
 ''' </summary>
 Public Class AppStrings
 

@@ -46,14 +46,14 @@ Partial Public Class Database
         res = Query(dictss_lib.PurchaseDateUpdateSql, New Object() {Purchasedate, id})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogPurchaseDateUpdated, 0)
 
-        Return True
+        Return res
     End Function
     Public Function UpdateWarranty(Warranty, id)
         Dim res As Boolean
         res = Query(dictss_lib.WarrantyUpdateSql, New Object() {Warranty, id})
         Logger.Log(Logger.ErrorLevel.LOG_INFO, dictss_lib.LogWarrantyUpdated, 0)
 
-        Return True
+        Return res
     End Function
 
 

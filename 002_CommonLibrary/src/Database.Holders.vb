@@ -1,5 +1,5 @@
-' Bare string names of Database.7, Database.22 and Database.4 (qcg). Values follow
-' /work/coord/SCHEMA.md and are worked out from the call sites.
+' Bare string names of Database.7, Database.22 and Database.4 (qcg). Values follow the
+' store's schema (Create_Table) and are worked out from the call sites.
 
 Partial Public Class Database
 

@@ -1,4 +1,4 @@
-' String holders used by the Database partial class. Values follow /work/coord/SCHEMA.md
+' String holders used by the Database partial class. Values follow the store's schema
 ' (table and column names of the SQLite store) and are worked out from the call sites.
 
 ''' <summary>Reader keys of Database.GetStartup (table Startup).</summary>

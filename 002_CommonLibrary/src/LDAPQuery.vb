@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Strings of Database.12 (logins and credentials), which reaches them as bare names through
-''' its `Imports CommonLibrary.LDAPQuery`. Table and column names follow /work/coord/SCHEMA.md
+''' its `Imports CommonLibrary.LDAPQuery`. Table and column names follow the store's schema
 ''' (IAT_Credential). A file-level import outranks the project-level Microsoft.VisualBasic import,
 ''' so `val` here wins over Conversion.Val inside Database.12 only.
 ''' </summary>

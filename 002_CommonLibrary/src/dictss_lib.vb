@@ -1,21 +1,11 @@
 ''' <summary>
 ''' Strings of Database.19: credentials, purchase date and warranty, schedules, first scan date,
-''' uninstall command and the database version table. Table and column names follow
-''' /work/coord/SCHEMA.md (IAT_Credential, Computer, Schedule, SoftwarePc, Software, DbVersion).
+''' uninstall command and the database version table (tables IAT_Credential, Computer, Schedule,
+''' SoftwarePc, Software, DbVersion).
 ''' </summary>
 Public Class dictss_lib
 
-    ' Shared closing quote of the WHERE fragments built by concatenation.
-    Public Shared ReadOnly Property QuoteEnd As String = "'"
-
-    ' SetCredential: AlreadyExist where-fragment
-    ' username = 'u' AND tpy = 't' AND Enable = 'e' AND Description = 'd'
-    Public Shared ReadOnly Property CredentialKeyUser As String = "username = '"
-    Public Shared ReadOnly Property CredentialKeyType As String = "' AND tpy = '"
-    Public Shared ReadOnly Property CredentialKeyEnable As String = "' AND Enable = '"
-    Public Shared ReadOnly Property CredentialKeyDescription As String = "' AND Description = '"
-    Public Shared ReadOnly Property CredentialKeyEnd As String = "'"
-    ' The same condition on the values passed with it (parameters named by the keys below).
+    ' SetCredential: AlreadyExist where-fragment, on the values passed with it (parameters named by the keys below).
     Public Shared ReadOnly Property CredentialKeyWhere As String = "username = @username AND tpy = @tpy AND Enable = @Enable AND Description = @Description"
     ' Keys of the values passed with it (IAT_Credential columns).
     Public Shared ReadOnly Property ColumnUsername As String = "username"
@@ -24,38 +14,18 @@ Public Class dictss_lib
     Public Shared ReadOnly Property ColumnEnable As String = "Enable"
     Public Shared ReadOnly Property ColumnDescription As String = "Description"
 
-    ' INSERT INTO IAT_Credential (...) VALUES ('u', 'p', 't', 'e', 'd')
-    Public Shared ReadOnly Property CredentialInsertStart As String = "INSERT INTO IAT_Credential (username, credential, tpy, Enable, Description) VALUES ('"
-    Public Shared ReadOnly Property ValueSeparator As String = "', '"
-    Public Shared ReadOnly Property CredentialInsertEnd As String = "')"
-    ' The same with its values as parameters (Query names them @p0, @p1, ... in the order given).
+    ' SetCredential insert, its values as parameters (Query names them @p0, @p1, ... in the order given).
     Public Shared ReadOnly Property CredentialInsertSql As String = "INSERT INTO IAT_Credential (username, credential, tpy, Enable, Description) VALUES (@p0, @p1, @p2, @p3, @p4)"
 
-    ' SetCredential update:
-    ' UPDATE IAT_Credential SET username = 'u', credential = 'p', tpy = 't', Enable = 'e'
-    '   WHERE username = 'u' AND tpy = 't' AND Description = 'd'
-    Public Shared ReadOnly Property CredentialUpdateStart As String = "UPDATE IAT_Credential SET username = '"
-    Public Shared ReadOnly Property CredentialUpdateUserToPassword As String = "', credential = '"
-    Public Shared ReadOnly Property CredentialUpdatePasswordToType As String = "', tpy = '"
-    Public Shared ReadOnly Property CredentialUpdateTypeToEnable As String = "', Enable = '"
-    Public Shared ReadOnly Property CredentialUpdateEnableToUser As String = "' WHERE username = '"
-    Public Shared ReadOnly Property CredentialUpdateUserToType As String = "' AND tpy = '"
-    Public Shared ReadOnly Property CredentialUpdateTypeToDescription As String = "' AND Description = '"
-    ' The same with the values username, password, type, enable, description as parameters @p0 to @p4.
+    ' SetCredential update, the values username, password, type, enable, description as parameters @p0 to @p4.
     Public Shared ReadOnly Property CredentialUpdateSql As String = "UPDATE IAT_Credential SET username = @p0, credential = @p1, tpy = @p2, Enable = @p3 WHERE username = @p0 AND tpy = @p2 AND Description = @p4"
 
-    ' UpdateCredential (the description names the credential):
-    ' UPDATE IAT_Credential SET username = 'u', credential = 'p', tpy = 't', Enable = 'e' WHERE Description = 'd'
-    Public Shared ReadOnly Property CredentialChangeTypeToEnable As String = "', Enable = '"
-    Public Shared ReadOnly Property CredentialChangeEnableToDescription As String = "' WHERE Description = '"
-    Public Shared ReadOnly Property CredentialChangeEnd As String = "'"
-    ' The same with the values username, password, type, enable, description as parameters @p0 to @p4.
+    ' UpdateCredential (the description names the credential), the values username, password, type, enable,
+    ' description as parameters @p0 to @p4.
     Public Shared ReadOnly Property CredentialChangeSql As String = "UPDATE IAT_Credential SET username = @p0, credential = @p1, tpy = @p2, Enable = @p3 WHERE Description = @p4"
 
-    ' DeleteCredential / DeleteCredentialByDesc / DeleteCredentialNoAudit.
-    Public Shared ReadOnly Property CredentialDeleteStart As String = "DELETE FROM IAT_Credential WHERE username = '"
-    Public Shared ReadOnly Property CredentialDeleteTypeCondition As String = "' AND tpy = '"
-    ' The same with username, type (and description) as parameters @p0, @p1 (, @p2).
+    ' DeleteCredential / DeleteCredentialNoAudit, DeleteCredentialByDesc: username, type (and description) as
+    ' parameters @p0, @p1 (, @p2).
     Public Shared ReadOnly Property CredentialDeleteSql As String = "DELETE FROM IAT_Credential WHERE username = @p0 AND tpy = @p1"
     Public Shared ReadOnly Property CredentialDeleteByDescSql As String = "DELETE FROM IAT_Credential WHERE username = @p0 AND tpy = @p1 AND Description = @p2"
 
@@ -63,11 +33,7 @@ Public Class dictss_lib
     Public Shared ReadOnly Property LogCredentialUpdated As String = "Credential updated."
     Public Shared ReadOnly Property LogCredentialDeleted As String = "Credential deleted."
 
-    ' UpdatePurchaseDate / UpdateWarranty: UPDATE Computer SET X = 'v' WHERE Id = 'id'
-    Public Shared ReadOnly Property PurchaseDateUpdateStart As String = "UPDATE Computer SET PurchaseDate = '"
-    Public Shared ReadOnly Property WarrantyUpdateStart As String = "UPDATE Computer SET Warranty = '"
-    Public Shared ReadOnly Property IdCondition As String = "' WHERE Id = '"
-    ' The same with the value and the id as parameters @p0, @p1.
+    ' UpdatePurchaseDate / UpdateWarranty: the value and the id as parameters @p0, @p1.
     Public Shared ReadOnly Property PurchaseDateUpdateSql As String = "UPDATE Computer SET PurchaseDate = @p0 WHERE Id = @p1"
     Public Shared ReadOnly Property WarrantyUpdateSql As String = "UPDATE Computer SET Warranty = @p0 WHERE Id = @p1"
     Public Shared ReadOnly Property LogPurchaseDateUpdated As String = "Purchase date updated."

@@ -1,7 +1,7 @@
 ' String values of the SMNP console program (Module1.vb), one function per string it uses.
 ' Each value is worked out from what Module1 does with it: console messages, Linux shell commands run over SSH
 ' and the keys its Parse* functions look for in their output, SNMP OIDs, SQL fragments and TabVar codes of the store,
-' the key-derivation parts (fixed in /work/coord/PLAN.md). Plain values: nothing here is encoded.
+' the key-derivation parts (the same key as Database's). Plain values: nothing here is encoded.
 Namespace Global.Localization
 
     Public Class StringTable
