@@ -235,12 +235,6 @@ Partial Public Class Database
                 Return "SELECT Message AS Name FROM ConsoleLog ORDER BY Id"
             Case "KQ]N[\I\K\ON`ONOK_CeEN`ON[@ee_%eee"
                 Return "INSERT INTO ConsoleLog (Message, Type, DatePc) VALUES (@p0, @p1, @p2)"
-            Case "ee_%eeN`ON[@ee_%eeR\GNaQd`iT`Ia\MdU"
-                Return "', '"
-            Case "UT`QIUeee_%eeR\GNaQd`iT``\G*eW]%_UeK)eW"
-                Return "', '"
-            Case """"""
-                Return "')"
             Case "KQ]N[\I\K\ON`ON[@ee_%eeKQ]N[\I\K\ON`ON[@eeLX~eK`N\Wa\WI\KQNN[@ee"
                 Return "DELETE FROM ConsoleLog WHERE Id NOT IN (SELECT Id FROM ConsoleLog ORDER BY Id DESC LIMIT 1000)"
             ' GetConnected
