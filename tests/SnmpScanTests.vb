@@ -121,6 +121,13 @@ Public Class SnmpScanTests
         Return snmpd
     End Function
 
+    ' Stops that agent and points the scan back at the shared one.
+    Private Sub StopOwnAgent(snmpd As Process)
+        Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
+        snmpd.Kill()
+        snmpd.WaitForExit()
+    End Sub
+
     ' An agent of its own (Debian snmpd on 127.0.0.1:16263, own community and v3 user) whose second interface has the
     ' MAC address AE:61:5F:D1:92:90, bytes that are no text. A v1 scan stores the values after the system group (as v2c
     ' does); the MAC comes as its bytes in hex both over v1 (SnmpSharpNet's AsnType) and over v3 (SharpSnmpLib's OctetString).
@@ -140,9 +147,7 @@ Public Class SnmpScanTests
                 New Object() {New String() {oid}, SnmpVersion.Ver3, Agent, "ownuser", db.GetSNMPAuth("ownuser"), db.GetSNMPPriv("ownuser"), Nothing}), Dictionary(Of SnmpSharpNet.Oid, String))
             Assert.Equal("AE 61 5F D1 92 90", dict(New SnmpSharpNet.Oid(oid)))
         Finally
-            Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
-            snmpd.Kill()
-            snmpd.WaitForExit()
+            StopOwnAgent(snmpd)
         End Try
     End Sub
 
@@ -154,9 +159,7 @@ Public Class SnmpScanTests
             Assert.True(Scan("v2-only", SnmpVersion.Ver2))
             Assert.Equal("V2AGENT", Rows("SELECT Name FROM Smnp_Oid").Single()("Name"))
         Finally
-            Environment.SetEnvironmentVariable("SNMP_AGENT_PORT", "16161")
-            snmpd.Kill()
-            snmpd.WaitForExit()
+            StopOwnAgent(snmpd)
         End Try
     End Sub
 
