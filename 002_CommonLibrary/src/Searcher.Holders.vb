@@ -1,7 +1,7 @@
 ' String holders read by the Searcher files: WMI classes, properties and monikers, registry keys and values,
 ' LDAP paths and attributes, and the pieces the code joins them with.
 
-' Searcher.10: local WMI queries (ManagementObjectSearcher) and the properties read from them.
+' Searcher.NetworkOsProcessesComputer: local WMI queries (ManagementObjectSearcher) and the properties read from them.
 Public Class MSO
     Public Shared ReadOnly Property ComputerSystem As String = "SELECT * FROM Win32_ComputerSystem"
     Public Shared ReadOnly Property ComputerSystem_Name As String = "Name"
@@ -23,7 +23,7 @@ Public Class MSO
     Public Shared ReadOnly Property Process_WorkingSetSize As String = "WorkingSetSize"
 End Class
 
-' Searcher.8: display, processor, operating system, resolution, services.
+' Searcher.DisplayProcessorOsServices: display, processor, operating system, resolution, services.
 Public Class Search
     Public Shared ReadOnly Property LocatorClass As String = "WbemScripting.SWbemLocator"
     Public Shared ReadOnly Property DefaultText As String = ""
@@ -50,7 +50,7 @@ Public Class Search
     Public Shared ReadOnly Property ServiceQuery As String = "SELECT * FROM Win32_Service"
 End Class
 
-' Searcher.6: namespaces, monikers and queries, grouped by WMI namespace.
+' Searcher.AntivirusUptimeMonitor: namespaces, monikers and queries, grouped by WMI namespace.
 Public Class ROOT
     Public Class cimv2
         Public Shared ReadOnly Property D As String = "WbemScripting.SWbemLocator"
@@ -76,7 +76,7 @@ Public Class ROOT
     End Class
 End Class
 
-' Searcher.6: hex digits of AntiVirusProduct.productState (2-3: 10/11 on, 00/01 off; 4-5: 00 up to date,
+' Searcher.AntivirusUptimeMonitor: hex digits of AntiVirusProduct.productState (2-3: 10/11 on, 00/01 off; 4-5: 00 up to date,
 ' 10 out of date), the connect locale, and the value for an unknown state or size.
 Public Class DATA_Value
     Public Shared ReadOnly Property c As String = "10"
@@ -87,12 +87,12 @@ Public Class DATA_Value
     Public Shared ReadOnly Property NotN_N As String = "N/A"
 End Class
 
-' Searcher.6: authority prefix of ConnectServer.
+' Searcher.AntivirusUptimeMonitor: authority prefix of ConnectServer.
 Public Class DOMAIN_C
     Public Shared ReadOnly Property nordaria As String = "ntlmdomain:"
 End Class
 
-' Searcher.13: computer, local users and groups over the locator; ManagementClass of group membership.
+' Searcher.ComputerUsersGroups: computer, local users and groups over the locator; ManagementClass of group membership.
 Public Class VariousConst
     Public Shared ReadOnly Property Vuoto As String = ""
     Public Shared ReadOnly Property Zero As String = "SELECT * FROM Win32_ComputerSystem"
@@ -152,21 +152,21 @@ Public Class LdapConst
     Public Shared ReadOnly Property Member As String = "Members"
 End Class
 
-' Searcher.13: text whose presence in the host's address marks it as enabled (an IPv6 form).
+' Searcher.ComputerUsersGroups: text whose presence in the host's address marks it as enabled (an IPv6 form).
 Public Class ConstIP
     Public Shared ReadOnly Property Esadecimale As String = ":"
 End Class
 
 Namespace ITAssetTool
 
-    ' Searcher.10: put before the registry edition in the operating system version text.
+    ' Searcher.NetworkOsProcessesComputer: put before the registry edition in the operating system version text.
     Public Class OS
         Public Shared ReadOnly Property ArchitectureMicrosoft As String = " "
     End Class
 
     Namespace DataType
 
-        ' Searcher.10 (imports DataType). Friend: a Public NET would hide System.Net from Searcher.13 and SMNP.
+        ' Searcher.NetworkOsProcessesComputer (imports DataType). Friend: a Public NET would hide System.Net from Searcher.ComputerUsersGroups and SMNP.
         Friend Class NET
             Public Shared ReadOnly Property ipv4 As String = "."
             Public Shared ReadOnly Property microsoft As String = "ntlmdomain:"
@@ -176,10 +176,10 @@ Namespace ITAssetTool
 
 End Namespace
 
-' Searcher's own members: k.X in Searcher.4 (on a New Searcher), bare names in Searcher.6 and Searcher.10.
+' Searcher's own members: k.X in Searcher.PrintersVideoShares (on a New Searcher), bare names in Searcher.AntivirusUptimeMonitor and Searcher.NetworkOsProcessesComputer.
 Partial Public Class Searcher
 
-    ' Searcher.4: moniker pieces (A & SecreTa & T / B), driver date parse, printer states, locator call.
+    ' Searcher.PrintersVideoShares: moniker pieces (A & SecreTa & T / B), driver date parse, printer states, locator call.
     Public ReadOnly Property A As String = "winmgmts:"
     Public ReadOnly Property SecreTa As String = "{impersonationLevel=impersonate}!\\."
     Public ReadOnly Property T As String = "\root\cimv2"
@@ -203,7 +203,7 @@ Partial Public Class Searcher
     Public ReadOnly Property Y As String = "ntlmdomain:"
     Public ReadOnly Property Z As String = ""
 
-    ' Searcher.6 / Searcher.10.
+    ' Searcher.AntivirusUptimeMonitor / Searcher.NetworkOsProcessesComputer.
     Public Shared ReadOnly Property NOTHING_ As String = ""
     Public Shared ReadOnly Property NULL_SPACE As String = vbNullChar
     Public Shared ReadOnly Property DELIMETER_NETWORK As String = ";"
@@ -223,7 +223,7 @@ Partial Public Class Searcher
     Public Shared ReadOnly Property CST_OFFICE2003 As String = "Office 2003"
     Public Shared ReadOnly Property CST_OFFICE2007 As String = "Office 2007"
     Public Shared ReadOnly Property CST_OFFICE2010 As String = "Office 2010"
-    ' Windows edition and product id (GetValue(registrykey) at Searcher.10:227,245 renamed: a member named
+    ' Windows edition and product id (GetValue(registrykey) at Searcher.NetworkOsProcessesComputer:227,245 renamed: a member named
     ' registrykey would hide the type RegistryKey in Searcher).
     Public Shared ReadOnly Property registryclouds As String = "SOFTWARE\Microsoft\Windows NT\CurrentVersion"
     Public Shared ReadOnly Property registrysku As String = "EditionID"

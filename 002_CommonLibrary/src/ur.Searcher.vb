@@ -1,4 +1,5 @@
-' ur.ux members read only by the Searcher files (Searcher.vb, Searcher.2, .5, .7, .11, .12).
+' ur.ux members read only by the Searcher files (Searcher.vb, Searcher.RemoteEventLog, .SharesVideoBiosAntivirus,
+' .ChassisDisks, .Software, .RemoteSoftwarePurchaseDateUser).
 ' Identities that a Database file also reads (A, ap, aQ, CH, Ck, CP, Ct, I, r, t, ...) live in ur.vb (h2a);
 ' Searcher spellings of those that need another value are renamed <Spelling>_<n> (row n of the identity in
 ' GAPS_ux.tsv) and declared here, as are Searcher-only case variants that need their own value.
@@ -29,7 +30,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property bj As String = "\root\cimv2"
         Public Shared ReadOnly Property bk_3 As String = "SELECT * FROM Win32_BIOS"
 
-        ' Searcher.2 read_event_new: security log over WMI (Win32_NTLogEvent).
+        ' Searcher.RemoteEventLog read_event_new: security log over WMI (Win32_NTLogEvent).
         Public Shared ReadOnly Property J As String = "yyyyMMddHHmmss"
         Public Shared ReadOnly Property j_2 As String = ".000000-000"
         Public Shared ReadOnly Property K As String = "yyyyMMddHHmmss"
@@ -78,7 +79,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property ah_2 As String = "GroupDeletedRDP"
         Public Shared ReadOnly Property aI As String = "ComputerName"
 
-        ' Searcher.5: shares, video, BIOS, antivirus (productState hex digits 2-3: 10/11 on, 00/01 off;
+        ' Searcher.SharesVideoBiosAntivirus: shares, video, BIOS, antivirus (productState hex digits 2-3: 10/11 on, 00/01 off;
         ' digits 4-5: 00 up to date, 10 out of date).
         Public Shared ReadOnly Property az_2 As String = "SELECT * FROM Win32_Share"
         Public Shared ReadOnly Property aZ As String = "Path"
@@ -105,7 +106,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property BH As String = "SELECT * FROM Win32_Product"
         Public Shared ReadOnly Property Bh_2 As String = "Name"
 
-        ' Searcher.7: chassis, physical and logical disks.
+        ' Searcher.ChassisDisks: chassis, physical and logical disks.
         Public Shared ReadOnly Property BK As String = "SELECT * FROM Win32_SystemEnclosure"
         Public Shared ReadOnly Property Bn As String = "\root\cimv2"
         Public Shared ReadOnly Property BO As String = "SELECT * FROM Win32_DiskDrive"
@@ -118,7 +119,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property Bw As String = "SELECT * FROM Win32_DiskDrive"
         Public Shared ReadOnly Property BX As String = "root\cimv2"
 
-        ' Searcher.11 / Searcher.12: installed software (WMI Win32_Product and the Uninstall registry keys).
+        ' Searcher.Software / Searcher.RemoteSoftwarePurchaseDateUser: installed software (WMI Win32_Product and the Uninstall registry keys).
         Public Shared ReadOnly Property CG_1 As String = "SELECT * FROM Win32_Product"
         Public Shared ReadOnly Property Cg As String = "Name"
         Public Shared ReadOnly Property bK_2 As String = "IdentifyingNumber"
@@ -133,7 +134,7 @@ Partial Public Module ur
         Public Shared ReadOnly Property Cj As String = "InstallDate"
         Public Shared ReadOnly Property Cm As String = ""
 
-        ' Searcher.12: install date (purchase date) from the registry, and the current user's role.
+        ' Searcher.RemoteSoftwarePurchaseDateUser: install date (purchase date) from the registry, and the current user's role.
         Public Shared ReadOnly Property CN_1 As String = "SOFTWARE\Microsoft\Windows NT\CurrentVersion"
         Public Shared ReadOnly Property Cn As String = "InstallDate"
         Public Shared ReadOnly Property CO As String = "SYSTEM\Setup"

@@ -7,7 +7,7 @@ Namespace WmiStub
     ''' Stand-in for the WMI scripting locator that <c>CreateObject("WbemScripting.SWbemLocator")</c> makes.
     ''' ConnectServer(server, namespace, user, password, locale, authority) connects to the one described
     ''' computer whatever the server name; Get, Wmi and GetPrinter are the names under which Searcher
-    ''' (Searcher.13, Searcher.7, Searcher.4) calls the same connect.
+    ''' (Searcher.ComputerUsersGroups, Searcher.ChassisDisks, Searcher.PrintersVideoShares) calls the same connect.
     ''' </summary>
     <ProgId("WbemScripting.SWbemLocator")>
     <ComVisible(True)>
@@ -43,7 +43,7 @@ Namespace WmiStub
 
     ''' <summary>
     ''' A connection to one namespace: ExecQuery(WQL), InstancesOf(class), Get(object path). Item(WQL) and
-    ''' Instances_(class or object path) are the names under which Searcher.13 and Searcher.4 call the same.
+    ''' Instances_(class or object path) are the names under which Searcher.ComputerUsersGroups and Searcher.PrintersVideoShares call the same.
     ''' </summary>
     Public Class SWbemServices
         Public ReadOnly Property [Namespace] As String
