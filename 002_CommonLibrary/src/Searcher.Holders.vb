@@ -223,7 +223,7 @@ Partial Public Class Searcher
     Public Shared ReadOnly Property CST_OFFICE2003 As String = "Office 2003"
     Public Shared ReadOnly Property CST_OFFICE2007 As String = "Office 2007"
     Public Shared ReadOnly Property CST_OFFICE2010 As String = "Office 2010"
-    ' Windows edition and product id (GetValue(registrykey) at Searcher.NetworkOsProcessesComputer:227,245 renamed: a member named
+    ' Windows edition and product id: the key and the values GetOperatingSystem_New reads (a member named
     ' registrykey would hide the type RegistryKey in Searcher).
     Public Shared ReadOnly Property registryclouds As String = "SOFTWARE\Microsoft\Windows NT\CurrentVersion"
     Public Shared ReadOnly Property registrysku As String = "EditionID"

@@ -1,7 +1,7 @@
-' Stand-in for the WMI moniker binding that Windows' COM does for GetObject("winmgmts:..."): Searcher's
+' The WMI moniker binding that Windows' COM does for GetObject("winmgmts:..."): Searcher's
 ' unqualified GetObject calls reach this member before Microsoft.VisualBasic.Interaction.GetObject, whose
 ' moniker binding Mono lacks. A "winmgmts:" moniker - [{security settings}!][\\host][\namespace][:object path] -
-' is handed to the WMI stand-in's locator (CreateObject("WbemScripting.SWbemLocator").ConnectServer) and gives its
+' is handed to the WMI library's locator (CreateObject("WbemScripting.SWbemLocator").ConnectServer) and gives its
 ' services object, or with an object path what Get(path) gives on it; other monikers go on to Interaction.GetObject.
 Partial Public Class Searcher
 

@@ -1,8 +1,8 @@
 ' ur.ux members read only by the Searcher files (Searcher.vb, Searcher.RemoteEventLog, .SharesVideoBiosAntivirus,
 ' .ChassisDisks, .Software, .RemoteSoftwarePurchaseDateUser).
-' Identities that a Database file also reads (A, ap, aQ, CH, Ck, CP, Ct, I, r, t, ...) live in ur.vb (h2a);
-' Searcher spellings of those that need another value are renamed <Spelling>_<n> (row n of the identity in
-' GAPS_ux.tsv) and declared here, as are Searcher-only case variants that need their own value.
+' Identities that a Database file also reads (A, ap, aQ, CH, Ck, CP, Ct, I, r, t, ...) live in ur.vb;
+' where a Searcher file needs another value under such a spelling, it reads <Spelling>_<n>, declared here,
+' as are Searcher-only case variants that need their own value.
 Partial Public Module ur
 
     Partial Public Class ux
@@ -85,8 +85,8 @@ Partial Public Module ur
         Public Shared ReadOnly Property aZ As String = "Path"
         Public Shared ReadOnly Property aw As String = "SELECT * FROM Win32_VideoController"
         Public Shared ReadOnly Property aX As String = "DriverDate"
-        ' GetVideo_new reads RAM, driver version and name into Video's Ram, DriverVersion, Name (ap_2: the
-        ' call site's ap renamed apart, since ap is also the Name read for shares, products and the store).
+        ' GetVideo_new reads RAM, driver version and name into Video's Ram, DriverVersion, Name (ap_2, apart
+        ' from ap, which is the Name read for shares, products and the store).
         Public Shared ReadOnly Property ap_2 As String = "AdapterRAM"
         Public Shared ReadOnly Property ax_2 As String = "DriverVersion"
         Public Shared ReadOnly Property aY As String = "Name"
