@@ -18,10 +18,10 @@ Partial Public Class Searcher
         Dim networks As New List(Of ITAssetTool.DataType.Network)()
         Dim networkNew As ITAssetTool.DataType.Network
 
-        Dim sCaption As String
-        Dim sDescription As String
+        Dim sGateway As String
+        Dim sSubnet As String
         Dim sIPAddress As String
-        Dim sMacAddress As String
+        Dim sDnsServers As String
 
         Dim moSearch As ManagementObjectSearcher = _
                   New ManagementObjectSearcher(MSO.Network)
@@ -33,7 +33,7 @@ Partial Public Class Searcher
             ' it. The empty Catch then drops that adapter silently. A gateway or DNS property that
             ' is Nothing (none set) leaves its string empty.
             Try
-                sCaption = "" : sDescription = "" : sIPAddress = "" : sMacAddress = ""
+                sGateway = "" : sSubnet = "" : sIPAddress = "" : sDnsServers = ""
 
                 ' The first address containing NET.ipv4 is kept, and the rest of the array is
                 ' ignored. If none matches, sIPAddress stays empty.
@@ -44,36 +44,36 @@ Partial Public Class Searcher
                     End If
                 Next
 
-                ' Despite its name, sCaption holds the first default gateway that contains
-                ' NET.ipv4. It is passed to the constructor in the gateway position.
+                ' sGateway holds the first default gateway that contains NET.ipv4. It is passed to the
+                ' constructor in the gateway position.
                 If IsArray(mo(MSO.Network_DefaultIPGateway)) Then
                     For Each str As Object In CType(mo(MSO.Network_DefaultIPGateway), Array)
                         If str.ToString.Contains(NET.ipv4) Then
-                            sCaption = str
+                            sGateway = str
                             Exit For
                         End If
                     Next
                 End If
 
-                ' In the same way, sDescription holds the first subnet entry that contains
+                ' In the same way, sSubnet holds the first subnet entry that contains
                 ' NET.ipv4.
                 For Each str As Object In CType(mo(MSO.Network_IPSubnet), Array)
                     If str.ToString.Contains(NET.ipv4) Then
-                        sDescription = str
+                        sSubnet = str
                         Exit For
                     End If
                 Next
 
                 Dim s As Object
-                ' sMacAddress collects every DNS server in search order, joined by
+                ' sDnsServers collects every DNS server in search order, joined by
                 ' DELIMETER_NETWORK. For servers a and b it becomes "a" & DELIMETER_NETWORK & "b".
                 ' With no servers it stays empty.
                 If IsArray(mo(MSO.Network_DNSServerSearchOrder)) Then
                     For Each s In CType(mo(MSO.Network_DNSServerSearchOrder), Array)
-                        If sMacAddress.Length = 0 Then
-                            sMacAddress = s
+                        If sDnsServers.Length = 0 Then
+                            sDnsServers = s
                         Else
-                            sMacAddress = sMacAddress & DELIMETER_NETWORK & s
+                            sDnsServers = sDnsServers & DELIMETER_NETWORK & s
                         End If
                     Next
                 End If
@@ -85,9 +85,9 @@ Partial Public Class Searcher
                                                   mo.Item(MSO.Network_Description),
                                                   mo.Item(MSO.Network_MacAddress),
                                                   sIPAddress,
-                                                  sCaption,
-                                                  sDescription,
-                                                  sMacAddress,
+                                                  sGateway,
+                                                  sSubnet,
+                                                  sDnsServers,
                                                   mo.Item(MSO.Network_IPAddress_DHCP))
 
 
@@ -110,8 +110,8 @@ Partial Public Class Searcher
         Dim pageWidth As Object
         Dim pageHeight As Object
         ' ConnectServer with no arguments connects to the local machine's default WMI namespace.
-        Dim stringa = CreateObject("WbemScripting.SWbemLocator")
-        Dim wmiServices As Object = stringa.ConnectServer
+        Dim locator = CreateObject("WbemScripting.SWbemLocator")
+        Dim wmiServices As Object = locator.ConnectServer
 
         ' Every supported mode is visited and each qualifying one overwrites the result. The last
         ' mode in query order is therefore the one returned, not necessarily the largest.
@@ -167,7 +167,7 @@ Partial Public Class Searcher
     Public Shared Function GetOperatingSystem_New(Host As String, user As String, password As String, dominio As String, key As String)
 
         Dim osFromWmi As ITAssetTool.DataType.IATOperatingSystem
-        Dim strComputer = CreateObject("WbemScripting.SWbemLocator")
+        Dim locator = CreateObject("WbemScripting.SWbemLocator")
         ' The host name is compared case-insensitively with the local name. For the local machine
         ' the credentials are cleared, because the connection is then made without them.
         If System.Net.Dns.GetHostName.ToUpper = Host.ToUpper Then
@@ -176,21 +176,21 @@ Partial Public Class Searcher
 
         Dim wmiServices As Object
         If user = "" Then
-            wmiServices = strComputer.ConnectServer(Host)
+            wmiServices = locator.ConnectServer(Host)
         Else
-            wmiServices = strComputer.ConnectServer(Host, "root\cimv2", user, password, vbEmpty, NET.microsoft + dominio)
+            wmiServices = locator.ConnectServer(Host, "root\cimv2", user, password, vbEmpty, NET.microsoft + dominio)
         End If
 
 
-        Dim rootPath As Object
+        Dim results As Object
 
         ' A failed first query is retried once after one second. A second failure propagates to
         ' the caller.
         Try
-            rootPath = wmiServices.ExecQuery(MSO.OperatingSystem)
+            results = wmiServices.ExecQuery(MSO.OperatingSystem)
         Catch ex As Exception
             System.Threading.Thread.Sleep(1000)
-            rootPath = wmiServices.ExecQuery(MSO.OperatingSystem)
+            results = wmiServices.ExecQuery(MSO.OperatingSystem)
         End Try
 
         osFromWmi = Nothing
@@ -201,7 +201,7 @@ Partial Public Class Searcher
         Dim key_edition As String = ""
         Dim key_serialnumber As String = ""
         ' With several instances, the values of the last one are the ones used after the loop.
-        For Each os As Object In rootPath
+        For Each os As Object In results
             os_caption = os.Caption
             os_caption = os_caption.ToString.Split("|")(0)
             os_version = Trim(os.Version.ToString)
@@ -222,7 +222,7 @@ Partial Public Class Searcher
                 ' The registry is read through its 32-bit view. The local case opens it directly,
                 ' and the remote case first impersonates the supplied user.
                 If System.Net.Dns.GetHostName.ToUpper = Host.ToUpper Then
-                    wmiServices = strComputer.ConnectServer
+                    wmiServices = locator.ConnectServer
                     Try
                         Dim r = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry32)
                         Using subKey As RegistryKey = r.OpenSubKey(registryclouds)
@@ -235,7 +235,7 @@ Partial Public Class Searcher
                     Catch ex As Exception
                     End Try
                 Else
-                    wmiServices = strComputer.ConnectServer(Host, "root\cimv2", user, password, vbEmpty, NET.microsoft + dominio)
+                    wmiServices = locator.ConnectServer(Host, "root\cimv2", user, password, vbEmpty, NET.microsoft + dominio)
                     Try
                         Dim pHandle As New IntPtr(0)
                         ' The token that LogonUser fills into pHandle is what the WindowsIdentity
@@ -293,27 +293,27 @@ Partial Public Class Searcher
     ''' </summary>
     Public Shared Function GetProcess_new(Host As String, user As String, password As String, dominio As String)
 
-        Dim strComputer = CreateObject("WbemScripting.SWbemLocator")
+        Dim locator = CreateObject("WbemScripting.SWbemLocator")
         If System.Net.Dns.GetHostName.ToUpper = Host.ToUpper Then
             user = "" : password = ""
         End If
 
         Dim wmiServices As Object
         If user = "" Then
-            wmiServices = strComputer.ConnectServer(Host)
+            wmiServices = locator.ConnectServer(Host)
         Else
-            wmiServices = strComputer.ConnectServer(Host, "root\cimv2", user, password, vbEmpty, NET.microsoft + dominio)
+            wmiServices = locator.ConnectServer(Host, "root\cimv2", user, password, vbEmpty, NET.microsoft + dominio)
         End If
 
 
-        Dim rootPath As Object
+        Dim results As Object
 
-        rootPath = wmiServices.ExecQuery(MSO.Process_New)
+        results = wmiServices.ExecQuery(MSO.Process_New)
 
         Dim listOfProcess As Generic.List(Of IATProcess) = New List(Of IATProcess)()
         Dim process As IATProcess
 
-        For Each oReturn As Object In rootPath
+        For Each oReturn As Object In results
 
             ' The working set is divided by 1024 with floating-point division, so it is reported
             ' in kilobytes. 2097152 bytes gives "2048" and 1536 gives "1.5".
