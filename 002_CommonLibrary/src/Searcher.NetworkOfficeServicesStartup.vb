@@ -20,7 +20,7 @@ Partial Public Class Searcher
     ''' </summary>
     Shared Function GetNetwork_New(Optional host As String = "", Optional user As String = "", Optional password As String = "", Optional dominio As String = "")
 
-        Dim MEU_PC As Object = CreateObject("WbemScripting.SWbemLocator")
+        Dim locator As Object = CreateObject("WbemScripting.SWbemLocator")
 
         Dim objetos As New List(Of CommonLibrary.ITAssetTool.DataType.Network)
         ' The comparison ignores case but only matches the exact short host name. When it matches,
@@ -32,7 +32,7 @@ Partial Public Class Searcher
         End If
         ' With no user, the connection uses the caller's own identity. Otherwise the domain is
         ' passed as an NTLMDOMAIN authority string.
-        Dim computador = If(user = "", MEU_PC.ConnectServer(host), MEU_PC.ConnectServer(host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
+        Dim computador = If(user = "", locator.ConnectServer(host), locator.ConnectServer(host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
         Dim meu_pcwmi = computador.ExecQuery("Select * from Win32_NetworkAdapterConfiguration")
         Dim fim As DateTime = DateTime.Now
         For Each NetObj In meu_pcwmi
@@ -104,14 +104,14 @@ Partial Public Class Searcher
 
         Else
 
-            Dim MEU_PC As Object = CreateObject("WbemScripting.SWbemLocator")
+            Dim locator As Object = CreateObject("WbemScripting.SWbemLocator")
             Dim _userName = user
             Dim _userPassword = password
             If System.Net.Dns.GetHostName.ToUpper = host.ToUpper Then
                 user = ""
                 password = ""
             End If
-            Dim meucomputador = If(user = "", MEU_PC.ConnectServer(host), MEU_PC.ConnectServer(host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
+            Dim meucomputador = If(user = "", locator.ConnectServer(host), locator.ConnectServer(host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
 
             ' The original user and password are saved before any blanking and used here. Registry
             ' access to the remote host runs under this logon token rather than the WMI
@@ -121,7 +121,7 @@ Partial Public Class Searcher
             Dim logon As Boolean = LogonUser(_userName, dominio, _userPassword, 9, 3, adminToken)
             ' Impersonation lasts only for the Using block. The thread reverts to its own identity
             ' when the block ends, and the logon token is then closed.
-            Using idonrsa_prosess = If(logon, New WindowsIdentity(adminToken), WindowsIdentity.GetCurrent).Impersonate
+            Using impersonationContext = If(logon, New WindowsIdentity(adminToken), WindowsIdentity.GetCurrent).Impersonate
                 Try
                     ' Uses the 32-bit view of the remote HKEY_CLASSES_ROOT.
                     Using Key As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.ClassesRoot, host, RegistryView.Registry32).OpenSubKey("Word.Application" + "\CurVer", False)
@@ -230,12 +230,12 @@ Partial Public Class Searcher
 
         Dim _userName As String = user
         Dim _userPassword As String = password
-        Dim MEU_PC As Object = CreateObject("WbemScripting.SWbemLocator")
+        Dim locator As Object = CreateObject("WbemScripting.SWbemLocator")
         If System.Net.Dns.GetHostName.ToUpper = Host.ToUpper Then
             user = ""
             password = ""
         End If
-        Dim computador = If(user = "", MEU_PC.ConnectServer(Host), MEU_PC.ConnectServer(Host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
+        Dim computador = If(user = "", locator.ConnectServer(Host), locator.ConnectServer(Host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
         ' A failure to build one startup entry drops only that entry.
         Dim meu_pcwmi = computador.ExecQuery("Select * from Win32_StartupCommand")
         Dim Start As Startup = Nothing
@@ -265,13 +265,13 @@ Partial Public Class Searcher
             user = ""
             password = ""
         End If
-        computador = If(user = "", MEU_PC.ConnectServer(Host), MEU_PC.ConnectServer(Host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
+        computador = If(user = "", locator.ConnectServer(Host), locator.ConnectServer(Host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
 
         ' When the logon fails (no or wrong credentials) the registry is read under the caller's
         ' own identity, as the WMI connection does without credentials.
         Dim adminToken As IntPtr = New IntPtr(0)
         Dim logon As Boolean = LogonUser(_userName, dominio, _userPassword, 9, 3, adminToken)
-        Using idonrsa_prosess = If(logon, New WindowsIdentity(adminToken), WindowsIdentity.GetCurrent).Impersonate
+        Using impersonationContext = If(logon, New WindowsIdentity(adminToken), WindowsIdentity.GetCurrent).Impersonate
             Try
                 ' Reads the 64-bit view of the remote HKEY_LOCAL_MACHINE.
                 Dim RegistryMachine = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Host, RegistryView.Registry64)
