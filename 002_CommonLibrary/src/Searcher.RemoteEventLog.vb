@@ -40,7 +40,7 @@ Partial Public Class Searcher
 
     ' Late-bound COM object. The connection, the query and every property read below go through
     ' CallByName, so member names are resolved at run time and a wrong one fails only when called.
-    Dim oWMIAssetTool = CreateObject(ur.ux.D(), ur.ux.A())
+    Dim locator = CreateObject(ur.ux.D(), ur.ux.A())
 
     ' When Host is the machine running this code, both credentials are replaced, so the next
     ' statement takes the host-only connect branch.
@@ -51,8 +51,8 @@ Partial Public Class Searcher
 
     ' Two call shapes: host only when user equals ur.ux.A(), otherwise host plus credentials and a
     ' value built by prefixing dominio.
-    Dim oTarget = If(user = ur.ux.A(), CallByName(oWMIAssetTool, ur.ux.d_2(), CallType.Method, Host),
-               CallByName(oWMIAssetTool, ur.ux.d_2(), CallType.Method, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() & dominio))
+    Dim oTarget = If(user = ur.ux.A(), CallByName(locator, ur.ux.d_2(), CallType.Method, Host),
+               CallByName(locator, ur.ux.d_2(), CallType.Method, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() & dominio))
     Dim timelastdate As String = ur.ux.A()
 
     ' With no usable lastdate, the window starts two days before the current local time.
@@ -75,28 +75,28 @@ Partial Public Class Searcher
     End If
 
     'Creamos eventos con logon fallidos
-    Dim namespaces = ur.ux.A()
+    Dim adminFilter = ur.ux.A()
     Dim cont = 0
 
     ' One clause is built per admin entry. cont tracks the position so the separator from
     ' ur.ux.N() goes only between entries; for example, three entries get two separators.
     If selective = True Then
-      namespaces = ur.ux.L()
+      adminFilter = ur.ux.L()
       For Each domain In Adminns
         cont += 1
-        namespaces &= ur.ux.l_2() & domain & ur.ux.M() & domain & ur.ux.m_2()
-        If cont < Adminns.Length Then namespaces &= ur.ux.N_1()
+        adminFilter &= ur.ux.l_2() & domain & ur.ux.M() & domain & ur.ux.m_2()
+        If cont < Adminns.Length Then adminFilter &= ur.ux.N_1()
       Next
-      namespaces &= ur.ux.n()
+      adminFilter &= ur.ux.n()
     End If
 
     ' This closing piece is always appended, so with selective it ends up appended twice.
-    namespaces &= ur.ux.n()
+    adminFilter &= ur.ux.n()
 
     ' The full query text: prefix, time threshold, the optional admin fragment, then the suffix.
-    Dim bios As String = ur.ux.O() & timelastdate & ur.ux.o_2() & namespaces & ur.ux.P()
+    Dim query As String = ur.ux.O() & timelastdate & ur.ux.o_2() & adminFilter & ur.ux.P()
 
-    Dim result = CallByName(oTarget, ur.ux.H(), CallType.Method, bios)
+    Dim result = CallByName(oTarget, ur.ux.H(), CallType.Method, query)
 
     ' The results are copied into a list so they can be walked twice and reversed. Nothing entries
     ' are dropped on the way.
