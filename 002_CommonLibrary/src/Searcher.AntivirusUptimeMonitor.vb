@@ -65,8 +65,8 @@ Partial Public Class Searcher : Implements IDisposable
                     End If
                     ' The Try around each item means an item whose properties cannot be read is
                     ' dropped and the remaining products are still collected.
-                    Dim antiviruses = New Antivirus(objitem.displayName, NOTHING_, enabled, updated)
-                    AntivirusList.Add(antiviruses)
+                    Dim antivirusEntry = New Antivirus(objitem.displayName, NOTHING_, enabled, updated)
+                    AntivirusList.Add(antivirusEntry)
                 Catch e As Exception
                 End Try
 
@@ -159,8 +159,8 @@ Partial Public Class Searcher : Implements IDisposable
                         updated = False
                     End If
 
-                    Dim antiviruses = New Antivirus(objitem.displayName, NOTHING_, enabled, updated)
-                    AntivirusList.Add(antiviruses)
+                    Dim antivirusEntry = New Antivirus(objitem.displayName, NOTHING_, enabled, updated)
+                    AntivirusList.Add(antivirusEntry)
                 Catch e As Exception
                 End Try
 

@@ -34,9 +34,9 @@ Partial Public Class Searcher
             objWMIService.ConnectServer(Host, Search.DisplayNamespace),
             objWMIService.ConnectServer(Host, Search.DisplayNamespace, user, password, Search.ConnectLocale, Search.AuthorityPrefix & dominio))
 
-        Dim name, piv, serie As String
+        Dim name, productCode, serie As String
         name = Search.DefaultText
-        piv = Search.DefaultText
+        productCode = Search.DefaultText
         serie = Search.DefaultText
         Dim objItemsDisplay As Object = objWMIDisplay.ExecQuery(Search.DisplayQuery)
         Dim _Display As Display = Nothing
@@ -48,9 +48,9 @@ Partial Public Class Searcher
             Try
 
                 name = BytesToString(objItem.MonitorManufacturerID())
-                piv = BytesToString(objItem.ProductCodeID())
+                productCode = BytesToString(objItem.ProductCodeID())
                 serie = BytesToString(objItem.SerialNumberID())
-                _Display = New Display(Nothing, serie, piv, name, Nothing, Nothing, Date.Now)
+                _Display = New Display(Nothing, serie, productCode, name, Nothing, Nothing, Date.Now)
 
 
                 ' Only records whose Name is not Nothing are kept; the other fields are not
@@ -241,7 +241,7 @@ Partial Public Class Searcher
         Dim colDisplayConfiguration As Object = objWMIDisplayConfiguration.ExecQuery(Search.DisplayConfigurationQuery)
 
 
-        Dim max As String = Search.DefaultText
+        Dim resolution As String = Search.DefaultText
         For Each objItem As Object In colDisplayConfiguration
 
             ' A row whose PelsHeight or PelsWidth is Nothing throws on ToString and is skipped by
@@ -249,18 +249,18 @@ Partial Public Class Searcher
             Try
                 Dim PelsHeight As Object = objItem.PelsHeight
                 Dim PelsWidth As Object = objItem.PelsWidth
-                ' Both sizes need at least three digits. Each qualifying row overwrites max, so
+                ' Both sizes need at least three digits. Each qualifying row overwrites resolution, so
                 ' the last one wins, not the largest: rows 1920x1080 then 1280x1024 return 1280
                 ' and 1024 joined by the separator.
                 If PelsHeight.ToString.Length > 2 And PelsWidth.ToString.Length > 2 Then
-                    max = PelsWidth & Search.ResolutionSeparator & PelsHeight
+                    resolution = PelsWidth & Search.ResolutionSeparator & PelsHeight
                 End If
             Catch ex As Exception
 
             End Try
         Next
 
-        Return max
+        Return resolution
 
     End Function
     ''' <summary>
@@ -276,11 +276,11 @@ Partial Public Class Searcher
             password = Search.DefaultText
         End If
 
-        Dim objWMAdapterNetwork = If(user = Search.DefaultText,
+        Dim objWMIServices = If(user = Search.DefaultText,
             objWMIService.ConnectServer(host),
             objWMIService.ConnectServer(host, Search.DefaultNamespace, user, password, Search.ConnectLocale, Search.AuthorityPrefix & dominio))
 
-        Dim data As Object = objWMAdapterNetwork.ExecQuery(Search.ServiceQuery)
+        Dim data As Object = objWMIServices.ExecQuery(Search.ServiceQuery)
         ' The timestamp is taken once before the loop, so every record from one call carries the
         ' same creation time.
         Dim created = DateTime.Now
@@ -289,14 +289,14 @@ Partial Public Class Searcher
 
             ' These reads sit outside the Try: a row whose Name is Nothing throws here and ends
             ' the call, while a constructor failure below only skips that service.
-            Dim window_type As Object = result.ServiceType
+            Dim service_type As Object = result.ServiceType
             Dim name As String = result.Name.ToString
             Dim start_mode As Object = result.StartMode
             Dim startname As Object = result.StartName
             Dim description As Object = result.Description
             Try
 
-                Dim _service As New Service(1, window_type, name, start_mode, description, startname, created)
+                Dim _service As New Service(1, service_type, name, start_mode, description, startname, created)
                 ls_services.Add(_service)
 
             Catch ex As Exception

@@ -85,8 +85,8 @@ Partial Public Class Searcher
     ''' exception.
     ''' </summary>
     Public Shared Function GetVideo()
-        Dim yMemory As Video = Nothing
-        Dim yMemoryList As New List(Of Video)
+        Dim yVideo As Video = Nothing
+        Dim yVideoList As New List(Of Video)
         Dim k As New Searcher
         Dim kwmi As String = k.SecreTa
         Dim moSearchx = GetObject(k.A + kwmi + k.B)
@@ -99,10 +99,10 @@ Partial Public Class Searcher
             Dim ysplitStr = ystr.Split("."c)
             Dim yCulture As New Globalization.CultureInfo(k.C)
             Dim yfech = Date.ParseExact(ysplitStr(0), k.D, yCulture)
-            yMemory = New Video(0, mo.AdapterRAM, mo.DriverVersion, mo.Name, yfech, Date.Now)
-            yMemoryList.Add(yMemory)
+            yVideo = New Video(0, mo.AdapterRAM, mo.DriverVersion, mo.Name, yfech, Date.Now)
+            yVideoList.Add(yVideo)
         Next
-        Return yMemoryList
+        Return yVideoList
     End Function
 
     ''' <summary>
