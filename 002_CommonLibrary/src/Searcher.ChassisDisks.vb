@@ -16,8 +16,8 @@ Partial Public Class Searcher
     ''' </summary>
     Public Shared Function GetNotebook_new(Host As String, user As String, password As String, dominio As String)
         Dim key As String
-        Dim Task As Object
-        Dim Indicator = CreateObject(ur.ux.D)
+        Dim services As Object
+        Dim locator = CreateObject(ur.ux.D)
         ' Host names are compared after upper-casing, so "pc01" and "PC01" both count as the local
         ' machine. For that machine the supplied user and password are overwritten, so the next
         ' check takes the credential-less Wmi(Host) call.
@@ -26,15 +26,15 @@ Partial Public Class Searcher
             password = ur.ux.A
         End If
         If user = ur.ux.A Then
-            Task = Indicator.Wmi(Host)
+            services = locator.Wmi(Host)
         Else
-            Task = Indicator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
+            services = locator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
         End If
 
         Dim disks As New List(Of Disk)
         key = ur.ux.f_2
         Dim registry = GetObject(ur.ux.G & key & ur.ux.g_2)
-        Dim valores = Task.ExecQuery(ur.ux.BK)
+        Dim valores = services.ExecQuery(ur.ux.BK)
         For Each tabla In valores
             Try
                 For Each chassis In tabla.ChassisTypes
@@ -52,7 +52,7 @@ Partial Public Class Searcher
     ''' PhysicalDisk as the string "465.76".
     ''' </summary>
     Public Shared Function GetDiskPhysical()
-        Dim Indicator = CreateObject(ur.ux.D)
+        Dim locator = CreateObject(ur.ux.D)
         Dim disk As PhysicalDisk = Nothing
         Dim disks As New List(Of PhysicalDisk)
         Try
@@ -130,8 +130,8 @@ Partial Public Class Searcher
     ''' connection using the supplied user, password and dominio.
     ''' </summary>
     Public Shared Function GetDiskPhisical_new(Host As String, user As String, password As String, dominio As String)
-        Dim Indicator = CreateObject(ur.ux.D)
-        Dim dictionary As Object
+        Dim locator = CreateObject(ur.ux.D)
+        Dim results As Object
         Dim item As Object
         Dim disk As PhysicalDisk = Nothing
         Dim disks As New List(Of PhysicalDisk)
@@ -140,14 +140,14 @@ Partial Public Class Searcher
             ' Local detection here leaves the credentials untouched because the local branch never
             ' uses them.
             If Dns.GetHostName.ToUpper = Host.ToUpper Then
-                dictionary = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bv_2)
+                results = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bv_2)
             Else
-                Dim Task As Object
-                Task = Indicator.Wmi(Host, ur.ux.BW_1, user, password, ur.ux.e, ur.ux.F & dominio)
-                dictionary = Task.ExecQuery(ur.ux.Bv_2)
+                Dim services As Object
+                services = locator.Wmi(Host, ur.ux.BW_1, user, password, ur.ux.e, ur.ux.F & dominio)
+                results = services.ExecQuery(ur.ux.Bv_2)
             End If
 
-            For Each item In dictionary
+            For Each item In results
                 disk = New PhysicalDisk(0,
                                 item.SerialNumber,
                                 item.FirmwareRevision,
@@ -165,14 +165,14 @@ Partial Public Class Searcher
             Try
                 disks.Clear()
                 If Dns.GetHostName.ToUpper = Host.ToUpper Then
-                    dictionary = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bw)
+                    results = GetObject(ur.ux.BV).ExecQuery(ur.ux.Bw)
                 Else
-                    Dim Task As Object
-                    Task = Indicator.Wmi(Host, ur.ux.BX, user, password, ur.ux.e, ur.ux.F & dominio)
-                    dictionary = Task.ExecQuery(ur.ux.Bw)
+                    Dim services As Object
+                    services = locator.Wmi(Host, ur.ux.BX, user, password, ur.ux.e, ur.ux.F & dominio)
+                    results = services.ExecQuery(ur.ux.Bw)
                 End If
 
-                For Each item In dictionary
+                For Each item In results
                     disk = New PhysicalDisk(0,
                                     item.SerialNumber,
                                     item.FirmwareRevision,
@@ -196,16 +196,16 @@ Partial Public Class Searcher
     ''' volumes with zero Size are skipped.
     ''' </summary>
     Public Shared Function GetDisk_new(Host As String, user As String, password As String, dominio As String)
-        Dim Indicator = CreateObject(ur.ux.D)
-        Dim WinTask As Object
+        Dim locator = CreateObject(ur.ux.D)
+        Dim services As Object
         If Dns.GetHostName.ToUpper = Host.ToUpper Then
             user = ur.ux.A
             password = ur.ux.A
         End If
         If user = ur.ux.A Then
-            WinTask = Indicator.Wmi(Host)
+            services = locator.Wmi(Host)
         Else
-            WinTask = Indicator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
+            services = locator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
         End If
 
         Dim disk As Disk = Nothing
@@ -214,7 +214,7 @@ Partial Public Class Searcher
         Dim valores As Object
         key = ur.ux.f_2
         Dim registry = GetObject(ur.ux.G & key & ur.ux.g_2)
-        valores = WinTask.ExecQuery(ur.ux.Bt)
+        valores = services.ExecQuery(ur.ux.Bt)
         For Each item In valores
             disk = New Disk(0,
                             item.VolumeSerialNumber,
