@@ -74,15 +74,15 @@ Partial Public Class Searcher
 
                     ' Becomes True when any admin name appears anywhere in the message text, not
                     ' only in the account field.
-                    Dim veramente As Boolean = False
+                    Dim adminMentioned As Boolean = False
                     For Each ad As String In admins
                         If evento.Message.ToString.Contains(ad) = True And Not ad Is Nothing Then
-                            veramente = True
+                            adminMentioned = True
 
 
                         End If
                     Next
-                    If veramente Then
+                    If adminMentioned Then
                         'INIZIO
                         If (evento.InstanceId = 528 Or evento.InstanceId = 4624) And evento.Message.ToString.Contains("Type") AndAlso Not evento.Message.ToString.Contains("Microsoft-Windows-Remote Desktop Services") Then
 
@@ -394,7 +394,7 @@ Partial Public Class Searcher
                     End If
                     ' Runs for every 551 entry in the time window without an admin name in its
                     ' message (the block above records those with one).
-                    If evento.InstanceId = 551 And Not veramente Then
+                    If evento.InstanceId = 551 And Not adminMentioned Then
                         Dim evento1 As ITAssetTool.DataType.Evento = Nothing
                         Dim t As String = evento.MachineName
                         Try

@@ -576,11 +576,11 @@ Partial Public Class Searcher
 
         ' Addresses are resolved for the local host name, and the loop keeps the first
         ' InterNetwork entry, skipping any IPv6 addresses listed before it.
-        For Each FnsIP In Dns.GetHostEntry(Dns.GetHostName).AddressList
+        For Each address In Dns.GetHostEntry(Dns.GetHostName).AddressList
 
             ' Stop working after the first IPv4 address 
-            If FnsIP.AddressFamily = Sockets.AddressFamily.InterNetwork Then
-                StrAddress = FnsIP.ToString
+            If address.AddressFamily = Sockets.AddressFamily.InterNetwork Then
+                StrAddress = address.ToString
                 Exit For
             End If
         Next

@@ -19,12 +19,12 @@ Partial Public Class Searcher
         ' both values from ur.ux decide where and what is instantiated before any host is
         ' contacted.
         wmi = CreateObject(ur.ux.D(), ur.ux.A())
-        Dim query As String = ur.ux.d_2()
+        Dim connectMember As String = ur.ux.d_2()
         ' The member is named at run time by ur.ux.d(), so nothing is checked until this call
         ' runs. The argument order is fixed: host, ur.ux.E(), user, password, ur.ux.e(), then the
         ' domain with ur.ux.F() prepended. For example, dominio "X" becomes ur.ux.F() followed by
         ' "X".
-        Dim querydata As Object = CallByName(wmi, query, CallType.Get, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() + dominio)
+        Dim querydata As Object = CallByName(wmi, connectMember, CallType.Get, Host, ur.ux.E_1(), user, password, ur.ux.e(), ur.ux.F() + dominio)
         Dim objItem As Object
         Dim collection As Object
         ' The result is enumerated below with For Each, so whatever this member returns for
