@@ -267,7 +267,6 @@ Partial Public Class Searcher : Implements IDisposable
         Dim query As Object = GetObject(ROOT.wmi.WmiMonitorBasicDisplayParams()).ExecQuery(ROOT.WmiQuery.WmiMonitorBasicDisplayParams())
         Dim HorizontalSize As Double
         Dim VerticalSize As Double
-        Dim r As Integer = 1
 
         For Each obj In query
             ' The sizes are in centimetres, so dividing by 2.54 gives inches. For example, 52 × 29
@@ -290,7 +289,6 @@ Partial Public Class Searcher : Implements IDisposable
         Dim objPC As Object
         Dim HorizontalSize As Double
         Dim VerticalSize As Double
-        Dim r As Integer = 1
 
         If Dns.GetHostName().ToUpper() = Host.ToUpper() Then
             objPC = GetObject(ROOT.wmi.WmiMonitorBasicDisplayParams()).ExecQuery(ROOT.WmiQuery.WmiMonitorBasicDisplayParams())
@@ -300,11 +298,10 @@ Partial Public Class Searcher : Implements IDisposable
             Dim query As Object = oWMI.ConnectServer(Host, ROOT.wmi.Display(), user, password, DATA_Value.n, DOMAIN_C.nordaria + dominio)
             objPC = query.ExecQuery(ROOT.WmiQuery.WmiMonitorBasicDisplayParams())
         End If
-        Dim objColl As Object = objPC
 
         ' As in GetMonitorSize, the loop returns from its first row, so only one monitor's size is
         ' ever reported.
-        For Each objItm In objColl
+        For Each objItm In objPC
             HorizontalSize = objItm.MaxHorizontalImageSize / 2.54
             VerticalSize = objItm.MaxVerticalImageSize / 2.54
             Return Math.Round(Math.Sqrt((VerticalSize ^ 2) + (HorizontalSize ^ 2)), 1)

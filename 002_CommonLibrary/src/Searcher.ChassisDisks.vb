@@ -31,7 +31,6 @@ Partial Public Class Searcher
             services = locator.Wmi(Host, ur.ux.E_1, user, password, ur.ux.e, ur.ux.F & dominio)
         End If
 
-        Dim disks As New List(Of Disk)
         key = ur.ux.f_2
         Dim registry = GetObject(ur.ux.G & key & ur.ux.g_2)
         Dim valores = services.ExecQuery(ur.ux.BK)

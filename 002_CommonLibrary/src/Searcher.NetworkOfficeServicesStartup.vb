@@ -34,7 +34,6 @@ Partial Public Class Searcher
         ' passed as an NTLMDOMAIN authority string.
         Dim computador = If(user = "", locator.ConnectServer(host), locator.ConnectServer(host, (""), user, password, "", "NTLMDOMAIN:" & dominio))
         Dim meu_pcwmi = computador.ExecQuery("Select * from Win32_NetworkAdapterConfiguration")
-        Dim fim As DateTime = DateTime.Now
         For Each NetObj In meu_pcwmi
             ' Any exception while reading one adapter is swallowed, so that adapter is simply left
             ' out. An adapter with no IP configuration has null address arrays, and enumerating
@@ -350,7 +349,6 @@ Partial Public Class Searcher
                         startupList.Add(Start)
                     End If
                 Next
-                Dim RegKeys2 = it.GetValueNames
             End Using
 
         Catch ex As Exception

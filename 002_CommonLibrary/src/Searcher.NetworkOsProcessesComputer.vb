@@ -139,8 +139,6 @@ Partial Public Class Searcher
     ''' the result is "".
     ''' </summary>
     Public Shared Function GetOfficeVersion()
-        Dim _RegKey As RegistryKey
-        _RegKey = Registry.ClassesRoot
         Dim _office As String = ""
         Using rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(registryclassroot, False)
             Try
@@ -400,8 +398,7 @@ Partial Public Class Searcher
 
     ''' <summary>
     ''' If NULL_SPACE occurs at the very start, the result is "". If it occurs anywhere later, the
-    ''' text before it is kept. Otherwise the string is returned as
-    ''' given. The final assignment to strString does not reach the caller, because it is ByVal.
+    ''' text before it is kept. Otherwise the string is returned as given.
     ''' </summary>
     Public Shared Function TrimNulls(ByVal strString As String) As String
         Dim longNull As Long, strNull As String
@@ -415,7 +412,6 @@ Partial Public Class Searcher
             Case Else
                 TrimNulls = strString
         End Select
-        strString = TrimNulls
     End Function
 
     ''' <summary>

@@ -20,7 +20,6 @@ Partial Public Class Searcher
     ' otherwise the pieces are not used.
     Dim Adminns = Split(admin, ur.ux.I())
     Dim lista As New List(Of Evento)
-    Dim i As Integer = 0
     ' Names of users for whom a sign-in event was emitted. A sign-out is only reported for a user
     ' found here or in comentario.
     Dim UsuariosDentro As New List(Of String)
@@ -631,8 +630,6 @@ Partial Public Class Searcher
 
         End If
 
-        ' Counts records that finished without an exception; the count is not returned.
-        i += 1
       Catch ex As Exception
 
       End Try

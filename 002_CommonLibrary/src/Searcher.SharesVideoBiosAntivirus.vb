@@ -167,7 +167,6 @@ Partial Public Class Searcher
                         av_enable = False
                     End If
 
-                    Hex(CallByName(report, ur.ux.Bd(), CallType.Get))
                     ' Characters 4 and 5 are compared with the same BF and BE values, but with the
                     ' opposite meaning from the enabled test.
                     If Mid(hexv, 4, 2) = ur.ux.BF() Then
