@@ -339,15 +339,15 @@ Partial Public Class Searcher
 
 
         If _name.Length > 0 Then
-            Dim _enableip As String = CStr(CommonLibrary.VariousConst.Falso)
+            Dim _enableip As String = CommonLibrary.VariousConst.Falso
             ' _enableip becomes Vero only when the address text contains ConstIP.Esadecimale.
-            If Host_ip.ToString.Contains(CommonLibrary.ConstIP.Esadecimale) Then
-                _enableip = CStr(CommonLibrary.VariousConst.Vero)
+            If Host_ip.Contains(CommonLibrary.ConstIP.Esadecimale) Then
+                _enableip = CommonLibrary.VariousConst.Vero
             End If
 
             ' In this constructor the fourth slot receives _psw, the fifth the IP and the sixth
             ' the logon value. In GetLocalUser_new the fourth slot receives the logon flag.
-            userp = New ITAssetTool.DataType.IATUser(0, _name, _descrip, _psw, Host_ip.ToString, _logon, _enableip)
+            userp = New ITAssetTool.DataType.IATUser(0, _name, _descrip, _psw, Host_ip, _logon, _enableip)
         End If
 
         Return userp

@@ -590,7 +590,7 @@ Partial Public Class Searcher
         ' being passed to IATUser. The flag depends only on whether the address text contains
         ' ux.f.
         Dim isdomainusr As String = False
-        If StrAddress.ToString.Contains(ux.f_2) Then
+        If StrAddress.Contains(ux.f_2) Then
             isdomainusr = True
         End If
         ' When My.User.Name yields an empty name, Environment.UserName is used instead, so user is
@@ -598,7 +598,7 @@ Partial Public Class Searcher
         If (user.Length = 0) Then
             user = Environment.UserName
         End If
-        Return New IATUser(0, user, UserName, UserRole, StrAddress.ToString, ux.Ck, isdomainusr)
+        Return New IATUser(0, user, UserName, UserRole, StrAddress, ux.Ck, isdomainusr)
 
     End Function
 End Class
