@@ -17,7 +17,7 @@ Partial Public Class Searcher
     Public Shared Function GetSoftware_new2(Host As String, user As String, password As String, dominio As String)
 
         Dim items As New List(Of Software)
-        Dim OS As Software
+        Dim program As Software
         Dim Oper As String = ux.A
         Dim strValueDisplayversion As String
 
@@ -118,9 +118,9 @@ Partial Public Class Searcher
 
                                             ' Entries whose name is Nothing are dropped even when
                                             ' they have a version or publisher.
-                                            OS = New Software(tmpName.ToString, tmpVersion.ToString, tmpPublisher, tmpUninstall, 1)
-                                            If AlreadyConteinedSoftware(items, OS) = False Then
-                                                items.Add(OS)
+                                            program = New Software(tmpName.ToString, tmpVersion.ToString, tmpPublisher, tmpUninstall, 1)
+                                            If AlreadyConteinedSoftware(items, program) = False Then
+                                                items.Add(program)
                                             End If
 
                                         End If
@@ -172,9 +172,9 @@ Partial Public Class Searcher
                                     'Add row
                                     If Not tmpName Is Nothing Then
 
-                                        OS = New Software(tmpName.ToString, tmpVersion.ToString, tmpPublisher.ToString, tmpUninstall, 1)
-                                        If AlreadyConteinedSoftware(items, OS) = False Then
-                                            items.Add(OS)
+                                        program = New Software(tmpName.ToString, tmpVersion.ToString, tmpPublisher.ToString, tmpUninstall, 1)
+                                        If AlreadyConteinedSoftware(items, program) = False Then
+                                            items.Add(program)
                                         End If
 
                                     End If
@@ -226,9 +226,9 @@ Partial Public Class Searcher
                                         'Add row
                                         If Not tmpName Is Nothing Then
 
-                                            OS = New Software(tmpName, tmpVersion, tmpPublisher, tmpUninstall, 1)
-                                            If AlreadyConteinedSoftware(items, OS) = False Then
-                                                items.Add(OS)
+                                            program = New Software(tmpName, tmpVersion, tmpPublisher, tmpUninstall, 1)
+                                            If AlreadyConteinedSoftware(items, program) = False Then
+                                                items.Add(program)
                                             End If
 
                                         End If
@@ -278,9 +278,9 @@ Partial Public Class Searcher
                             'Add row
                             If Not tmpName Is Nothing Then
 
-                                OS = New Software(tmpName, tmpVersion, tmpPublisher, tmpUninstall, 1)
-                                If AlreadyConteinedSoftware(items, OS) = False Then
-                                    items.Add(OS)
+                                program = New Software(tmpName, tmpVersion, tmpPublisher, tmpUninstall, 1)
+                                If AlreadyConteinedSoftware(items, program) = False Then
+                                    items.Add(program)
                                 End If
 
                             End If

@@ -77,7 +77,7 @@ Partial Public Class Searcher
     ''' </summary>
     Public Shared Function GetSoftware()
         Dim ListaSoftware As New List(Of Software)
-        Dim cliente As Software
+        Dim program As Software
         ' Keeps the value from ur.ux.A() if the query below yields no rows, which makes the
         ' comparison on the later If use that default.
         Dim productID = ur.ux.A()
@@ -122,11 +122,11 @@ Partial Public Class Searcher
                             ' An entry without a name is never added, whatever its other values
                             ' are.
                             If nombre IsNot Nothing Then
-                                cliente = New Software(nombre, version, eliminar, fechainstall, 1)
+                                program = New Software(nombre, version, eliminar, fechainstall, 1)
                                 ' The list only grows when AlreadyConteinedSoftware returns False,
                                 ' so the first pass that sees a program decides its stored values.
-                                If AlreadyConteinedSoftware(ListaSoftware, cliente) = False Then
-                                    ListaSoftware.Add(cliente)
+                                If AlreadyConteinedSoftware(ListaSoftware, program) = False Then
+                                    ListaSoftware.Add(program)
                                 End If
 
                             End If
@@ -157,10 +157,10 @@ Partial Public Class Searcher
                             If version = Nothing Then version = ur.ux.Ck()
 
                             If nombre IsNot Nothing Then
-                                cliente = New Software(nombre, version, eliminar, fechainstall, 1)
+                                program = New Software(nombre, version, eliminar, fechainstall, 1)
 
-                                If AlreadyConteinedSoftware(ListaSoftware, cliente) = False Then
-                                    ListaSoftware.Add(cliente)
+                                If AlreadyConteinedSoftware(ListaSoftware, program) = False Then
+                                    ListaSoftware.Add(program)
                                 End If
 
                             End If
@@ -191,9 +191,9 @@ Partial Public Class Searcher
                             If version = Nothing Then version = ur.ux.Ck()
 
                             If nombre IsNot Nothing Then
-                                cliente = New Software(nombre, version, eliminar, fechainstall, 1)
-                                If AlreadyConteinedSoftware(ListaSoftware, cliente) = False Then
-                                    ListaSoftware.Add(cliente)
+                                program = New Software(nombre, version, eliminar, fechainstall, 1)
+                                If AlreadyConteinedSoftware(ListaSoftware, program) = False Then
+                                    ListaSoftware.Add(program)
                                 End If
 
                             End If
@@ -227,9 +227,9 @@ Partial Public Class Searcher
                     If version = Nothing Then version = ur.ux.Ck()
 
                     If nombre IsNot Nothing Then
-                        cliente = New Software(nombre, version, eliminar, fechainstall, 1)
-                        If AlreadyConteinedSoftware(ListaSoftware, cliente) = False Then
-                            ListaSoftware.Add(cliente)
+                        program = New Software(nombre, version, eliminar, fechainstall, 1)
+                        If AlreadyConteinedSoftware(ListaSoftware, program) = False Then
+                            ListaSoftware.Add(program)
                         End If
                     End If
                 Catch ex As Exception
@@ -260,9 +260,9 @@ Partial Public Class Searcher
                         If version = Nothing Then version = ur.ux.Ck()
 
                         If nombre IsNot Nothing Then
-                            cliente = New Software(nombre, version, eliminar, fechainstall, 1)
-                            If AlreadyConteinedSoftware(ListaSoftware, cliente) = False Then
-                                ListaSoftware.Add(cliente)
+                            program = New Software(nombre, version, eliminar, fechainstall, 1)
+                            If AlreadyConteinedSoftware(ListaSoftware, program) = False Then
+                                ListaSoftware.Add(program)
                             End If
 
                         End If
