@@ -234,7 +234,7 @@ Public Class DatabaseSoftwareTests
         Assert.Contains(Exec("SELECT Type, Message FROM ConsoleLog"), Function(r) r.StartsWith("UpdateService|") AndAlso r.Contains("no computers"))
     End Sub
 
-    ' Version/licence/process settings that GetChanges reads (Database.15): Firefox allowed (new and
+    ' Version/licence/process settings that GetChanges reads (Database.SoftwareStatus): Firefox allowed (new and
     ' currently installed), Vim with licence 1 and not allowed (removed).
     Private Sub SetVersions()
         Exec("INSERT INTO Process (Id, Name, allowed_scan) VALUES (100, 'fx', 0)")

@@ -1,9 +1,10 @@
-' Bare string names of Database.7, Database.22 and Database.4 (qcg). Values follow the
+' Bare string names of Database.DetectionsAndSyslog, Database.EventConversionUnencrypted and
+' Database.Lookups (qcg). Values follow the
 ' store's schema (Create_Table) and are worked out from the call sites.
 
 Partial Public Class Database
 
-#Region "Database.7 (startup, printers, services, software, alerts, syslog)"
+#Region "Database.DetectionsAndSyslog (startup, printers, services, software, alerts, syslog)"
     ' SQLite statements
     Private Shared ReadOnly PostgresStartupDate As String = "SELECT * FROM Startup"
     Private Shared ReadOnly SqlitePrinterDate As String = "SELECT * FROM COMPUTER_DEVICE_PRINTER"
@@ -58,14 +59,14 @@ Partial Public Class Database
     Private Shared ReadOnly SqliteSyslogConfigException As String = "Error reading syslog configuration, query: "
 #End Region
 
-#Region "Database.22"
+#Region "Database.EventConversionUnencrypted"
     ' a process path containing this is cut to its file name
     Private Shared ReadOnly QueryComputerName As String = ".exe"
 #End Region
 
-#Region "Database.4"
+#Region "Database.Lookups"
     ''' <summary>
-    ''' Plain value for each literal that Database.4 passes (SQL, column names, parameter names, messages).
+    ''' Plain value for each literal that Database.Lookups passes (SQL, column names, parameter names, messages).
     ''' </summary>
     Private Shared Function qcg(s As String) As String
         Select Case s

@@ -74,7 +74,7 @@ Public Class HD_SYSLOGCONFIGLINE
 End Class
 
 ''' <summary>
-''' Parameter names that Database.8 (AddSoftware, AddSoftware_PC) passes to AlreadyExist;
+''' Parameter names that Database.TabVarAndSoftware (AddSoftware, AddSoftware_PC) passes to AlreadyExist;
 ''' PrimaryCow holds the WHERE conditions that use them.
 ''' </summary>
 Public Class RowsNameTable
@@ -92,13 +92,13 @@ Public Class RowsNameTable
     End Class
 End Class
 
-''' <summary>WHERE conditions of AlreadyExist for the tables Software and SoftwarePc (Database.8).</summary>
+''' <summary>WHERE conditions of AlreadyExist for the tables Software and SoftwarePc (Database.TabVarAndSoftware).</summary>
 Public Class PrimaryCow
     Public Shared ReadOnly Property Software As String = "Name = @NomeSoftware AND Version = @VersioneSoftware AND Vendor = @Vendor"
     Public Shared ReadOnly Property SoftwarePc As String = "Id_Software = @Id_Software AND Id_Computer = @Id_Computer AND Date = @Date"
 End Class
 
-''' <summary>Names used by Database.3 GetDataChart / GetDataChart_Process (view machine).</summary>
+''' <summary>Names used by Database.Devices GetDataChart / GetDataChart_Process (view machine).</summary>
 Public Class Parameters
     Public Class BDD
         ' SQLite datetime() text
@@ -114,12 +114,12 @@ Public Class Parameters
     End Class
 End Class
 
-''' <summary>Value stored by Database.15 CheckStatusSoftwareT for each flagged pair; GetChangesT counts a pair when it equals ur.ux.kO.</summary>
+''' <summary>Value stored by Database.SoftwareStatus CheckStatusSoftwareT for each flagged pair; GetChangesT counts a pair when it equals ur.ux.kO.</summary>
 Public Class GT
     Public Shared ReadOnly Property tr_SoftwareVersionLikeLicense As String = "1"
 End Class
 
-''' <summary>Common values of Database.19.</summary>
+''' <summary>Common values of Database.CredentialsAndVersion.</summary>
 Public Class dictin_common
     Public Shared ReadOnly Property A As String = ""
     Public Shared ReadOnly Property DB As String = " >>> "
@@ -130,7 +130,7 @@ Public Class dictin_source
 End Class
 
 Namespace My.Resources
-    ''' <summary>Queries of Database.15 (ProcessX, ProcessXPCT, GetLatestVersionInstalled(T)).</summary>
+    ''' <summary>Queries of Database.SoftwareStatus (ProcessX, ProcessXPCT, GetLatestVersionInstalled(T)).</summary>
     Public Class QueryString
         ' Ids of every software (all versions) with the given name; parameter @name1.
         Public Shared ReadOnly Property GetIdbyName As String =

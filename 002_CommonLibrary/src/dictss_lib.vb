@@ -1,5 +1,5 @@
 ''' <summary>
-''' Strings of Database.19: credentials, purchase date and warranty, schedules, first scan date,
+''' Strings of Database.CredentialsAndVersion: credentials, purchase date and warranty, schedules, first scan date,
 ''' uninstall command and the database version table (tables IAT_Credential, Computer, Schedule,
 ''' SoftwarePc, Software, DbVersion).
 ''' </summary>

@@ -1,4 +1,4 @@
-' ur.ux members used only by Database.17 (processes, purges) and Database.18 (config, DB size, schedules).
+' ur.ux members used only by Database.ProcessesAndPurge (processes, purges) and Database.ConfigAndSchedules (config, DB size, schedules).
 ' Values worked out from their callers; tables/columns per the store's schema (SQLite; T-SQL for Is_MSSQL branches).
 ' Case-variant spellings that need different values are renamed at their call sites to <Spelling>_<n>.
 Partial Public Module ur
