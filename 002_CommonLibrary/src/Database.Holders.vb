@@ -1,6 +1,6 @@
 ' Bare string names of Database.DetectionsAndSyslog, Database.EventConversionUnencrypted and
 ' Database.Lookups (qcg). Values follow the
-' store's schema (Create_Table) and are worked out from the call sites.
+' store's schema (Create_Table).
 
 Partial Public Class Database
 

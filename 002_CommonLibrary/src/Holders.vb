@@ -1,5 +1,5 @@
 ' String holders used by the Database partial class. Values follow the store's schema
-' (table and column names of the SQLite store) and are worked out from the call sites.
+' (table and column names of the SQLite store).
 
 ''' <summary>Reader keys of Database.GetStartup (table Startup).</summary>
 Public Class HD_Startup

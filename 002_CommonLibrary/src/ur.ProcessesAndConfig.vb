@@ -1,6 +1,6 @@
 ' ur.ux members used only by Database.ProcessesAndPurge (processes, purges) and Database.ConfigAndSchedules (config, DB size, schedules).
-' Values worked out from their callers; tables/columns per the store's schema (SQLite; T-SQL for Is_MSSQL branches).
-' Case-variant spellings that need different values are renamed at their call sites to <Spelling>_<n>.
+' Tables/columns follow the store's schema (SQLite; T-SQL for the Is_MSSQL branches).
+' Case variants of one spelling that need different values carry the suffix _<n> at their call sites.
 Partial Public Module ur
     Partial Public Class ux
         Public Shared ReadOnly Property ec As String = "ProcessDate"

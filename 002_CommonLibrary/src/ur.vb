@@ -1,8 +1,8 @@
 ' String holders for the Database and Searcher classes: module ur (Database.OsAndSyslog names, Database.EventConversion bare names)
 ' and its nested class ux (Database.vb, .SoftwareHardwareAlerts, .NotesEventsTargets, .TablesAndChanges and the identities they share
 ' with .ProcessesAndPurge, .ConfigAndSchedules, .EventConversion and Searcher).
-' Case variants of one ux identity that need different values carry the suffix _<n> (n = row of that
-' spelling among the identity's rows in GAPS_ux.tsv); their call sites use that name.
+' Case variants of one ux identity that need different values carry the suffix _<n>;
+' their call sites use that name.
 Partial Public Module ur
 
     Public ReadOnly Property [t] As String = ":"
