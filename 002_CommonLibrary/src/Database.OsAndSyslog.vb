@@ -1,6 +1,5 @@
 Imports System.Data.Common
 Imports CommonLibrary.ITAssetTool.DataType
-Imports ur = UserRessources.Ressources
 
 Partial Public Class Database
 

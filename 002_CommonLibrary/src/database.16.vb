@@ -3,7 +3,6 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Threading
 Imports System.Data.Common
-Imports CommonLibrary.ITAssetTool.DataTool
 Imports CommonLibrary.ITAssetTool.DataType
 Imports CommonLibrary.ITAssetTool.Parser
 Imports Microsoft.Win32
