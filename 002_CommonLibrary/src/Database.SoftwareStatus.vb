@@ -148,9 +148,9 @@ Partial Public Class Database
         Dim _id_computer As Integer = 0
         Dim _id_software As Integer = 0
         Dim _version_status_license As String = Nothing
-        Dim _ALLOW_RUN As String = Nothing
-        Dim _CHECKEXIST As Integer = 0
-        Dim _CHECKITALYCONSISTENCY As Integer = 0
+        Dim _allowed As String = Nothing
+        Dim _alwaysInstalled As Integer = 0
+        Dim _allowedScan As Integer = 0
 
         Dim _DataSet4 As New DataSet
 
@@ -184,15 +184,13 @@ Partial Public Class Database
             _id_computer = CInt(row.Item(0))
             _id_software = CInt(row.Item(1))
             _version_status_license = CStr(row.Item("version_status_license"))
-            ' _ALLOW_RUN reads version.allowed, _CHECKEXIST reads software.always_installed and
-            ' _CHECKITALYCONSISTENCY reads process.allowed_scan.
             ' A missing version or process row (NULL from the left join) counts as 0.
-            _ALLOW_RUN = CStr(If(IsDBNull(row.Item("allowed")), 0, row.Item("allowed")))
-            _CHECKEXIST = CInt(row.Item("always_installed"))
-            _CHECKITALYCONSISTENCY = CInt(If(IsDBNull(row.Item("allowed_scan")), 0, row.Item("allowed_scan")))
+            _allowed = CStr(If(IsDBNull(row.Item("allowed")), 0, row.Item("allowed")))
+            _alwaysInstalled = CInt(row.Item("always_installed"))
+            _allowedScan = CInt(If(IsDBNull(row.Item("allowed_scan")), 0, row.Item("allowed_scan")))
 
             ' SEGNALAZIONE VERSIONE IMMEDIATA
-            If _ALLOW_RUN = 1 Then
+            If _allowed = 1 Then
                 ' With one row per pair, each suffixed key is added once; the Integer 1 is stored
                 ' as "1" because the dictionary holds strings. For example, computer 7 and
                 ' software 42 with allowed 1 give "42,7_SVS", the key GetChanges looks up.
@@ -200,12 +198,12 @@ Partial Public Class Database
             End If
             ' _SVD needs allowed = 1 and always_installed = 0. For example, allowed 1 with
             ' always_installed 0 adds both "42,7_SVS" and "42,7_SVD".
-            If _ALLOW_RUN = 1 AndAlso _CHECKEXIST = 0 Then
+            If _allowed = 1 AndAlso _alwaysInstalled = 0 Then
                 dict_res.Add(_id_software & ur.ux.I & _id_computer & "_SVD", 1)
             End If
             ' _SVNP needs the CASE result to be exactly 1 (license id 1 present), allowed = 0 and
             ' allowed_scan = 0; a license status of 3 never sets it here.
-            If _version_status_license = 1 AndAlso _ALLOW_RUN = 0 AndAlso _CHECKITALYCONSISTENCY = 0 Then
+            If _version_status_license = 1 AndAlso _allowed = 0 AndAlso _allowedScan = 0 Then
                 dict_res.Add(_id_software & ur.ux.I & _id_computer & "_SVNP", 1)
             End If
         Next
@@ -297,24 +295,22 @@ Partial Public Class Database
             ' Convert.ToBoolean turns any nonzero number into True. A license status of 3
             ' therefore counts here, unlike CheckStatusSoftware, which tests for exactly 1.
             Dim _version_status_license = Convert.ToBoolean(row.Item("version_status_license"))
-            ' The local names differ from CheckStatusSoftware: _CHECKITALYCONSISTENCY reads
-            ' version.allowed and _ALLOW_RUN reads process.allowed_scan, so the flags follow the
-            ' same columns as there. A missing version or process row (NULL) counts as False.
-            Dim _CHECKITALYCONSISTENCY = Convert.ToBoolean(If(IsDBNull(row.Item("allowed")), 0, row.Item("allowed")))
-            Dim _CHECKEXIST = Convert.ToBoolean(row.Item("always_installed"))
-            Dim _ALLOW_RUN = Convert.ToBoolean(If(IsDBNull(row.Item("allowed_scan")), 0, row.Item("allowed_scan")))
+            ' A missing version or process row (NULL) counts as False.
+            Dim _allowed = Convert.ToBoolean(If(IsDBNull(row.Item("allowed")), 0, row.Item("allowed")))
+            Dim _alwaysInstalled = Convert.ToBoolean(row.Item("always_installed"))
+            Dim _allowedScan = Convert.ToBoolean(If(IsDBNull(row.Item("allowed_scan")), 0, row.Item("allowed_scan")))
 
             ' SEGNALAZIONE VERSIONE IMMEDIATA
-            If (_CHECKITALYCONSISTENCY AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVS")))) Then
+            If (_allowed AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVS")))) Then
                 dict_res.Add(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVS", GT.tr_SoftwareVersionLikeLicense)
             End If
-            If (_CHECKITALYCONSISTENCY AndAlso (_CHECKEXIST = False) AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVD")))) Then
+            If (_allowed AndAlso (_alwaysInstalled = False) AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVD")))) Then
                 dict_res.Add(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVD", GT.tr_SoftwareVersionLikeLicense)
             End If
             ' _SVNP requires a nonzero license status with version.allowed false and
             ' process.allowed_scan false.
-            If (_version_status_license AndAlso (_CHECKITALYCONSISTENCY = False)) Then
-                If (_ALLOW_RUN = False AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVNP")))) Then
+            If (_version_status_license AndAlso (_allowed = False)) Then
+                If (_allowedScan = False AndAlso (Not (dict_res.ContainsKey(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVNP")))) Then
                     dict_res.Add(softwareNameDaVerificare & ur.ux.I & idComputer & "_SVNP", GT.tr_SoftwareVersionLikeLicense)
                 End If
             End If
