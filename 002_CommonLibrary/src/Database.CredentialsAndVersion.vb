@@ -96,22 +96,22 @@ Partial Public Class Database
     End Function
     Public Function Getschedule(Optional id As String = "") As List(Of SCHEDULE)
 
-        Dim sconsql As String = dictin_common.A
+        Dim idCondition As String = dictin_common.A
         If id.ToString.Length > 0 Then
-            sconsql = dictss_lib.ScheduleIdCondition
+            idCondition = dictss_lib.ScheduleIdCondition
         End If
-        Dim sql As String = dictss_lib.ScheduleSelect + sconsql
+        Dim sql As String = dictss_lib.ScheduleSelect + idCondition
         If Not sql.Contains(dictss_lib.ScheduleSqlMarker) Then sql += dictss_lib.ScheduleSqlSuffix
         Dim schedul As SCHEDULE
         Dim lsl As New List(Of SCHEDULE)
         Using reader As DbDataReader = QueryReaderStart(sql, New Dictionary(Of String, Object) From {{dictss_lib.ScheduleIdParameter, id}})
             Try
                 While reader.Read()
-                    Dim scon = reader.Item(dictss_lib.ScheduleColumnScon)
-                    If scon.ToString = dictin_common.A Then
-                        scon = 250
+                    Dim qta = reader.Item(dictss_lib.ScheduleColumnScon)
+                    If qta.ToString = dictin_common.A Then
+                        qta = 250
                     End If
-                    schedul = New SCHEDULE(reader.Item(dictss_lib.ScheduleColumn1), reader.Item(dictss_lib.ScheduleColumn2), reader.Item(dictss_lib.ScheduleColumn3), reader.Item(dictss_lib.ScheduleColumn4), reader.Item(dictss_lib.ScheduleColumn5), reader.Item(dictss_lib.ScheduleColumn6), reader.Item(dictss_lib.ScheduleColumn7), reader.Item(dictss_lib.ScheduleColumn8).ToString, scon)
+                    schedul = New SCHEDULE(reader.Item(dictss_lib.ScheduleColumn1), reader.Item(dictss_lib.ScheduleColumn2), reader.Item(dictss_lib.ScheduleColumn3), reader.Item(dictss_lib.ScheduleColumn4), reader.Item(dictss_lib.ScheduleColumn5), reader.Item(dictss_lib.ScheduleColumn6), reader.Item(dictss_lib.ScheduleColumn7), reader.Item(dictss_lib.ScheduleColumn8).ToString, qta)
                     lsl.Add(schedul)
                 End While
             Catch ex As Exception
@@ -171,7 +171,7 @@ Partial Public Class Database
         Else
             sql = dictss_lib.UninstallMssqlSelect + CStr(id_pc) + dictss_lib.UninstallSoftwareCondition + CStr(ID_Software) + dictss_lib.UninstallMssqlSelectEnd
         End If
-        Dim func As Uninstall = Nothing
+        Dim result As Uninstall = Nothing
         Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
             Try
                 While reader.Read()
@@ -197,13 +197,13 @@ Partial Public Class Database
                         End If
 
                     End If
-                    func = New Uninstall(Uninstallstring, Interactive, computer.ComputerName)
+                    result = New Uninstall(Uninstallstring, Interactive, computer.ComputerName)
 
                 End While
             Catch ex As Exception
             End Try
         End Using
-        Return func
+        Return result
     End Function
 
     Public Function GetDbVersion() As String
@@ -224,9 +224,9 @@ Partial Public Class Database
             If resultat = 0 Then
                 version = My.Application.Info.Version.ToString.Replace(dictin_source.Dot, dictin_common.A)
                 Query(dictss_lib.VersionTableCreateSql)
-                Dim parameterStorputty As New List(Of DbParameter)
-                AddParameter(parameterStorputty, dictss_lib.VersionParameterName, version)
-                Query(dictss_lib.VersionInsertSql, parameterStorputty.ToArray)
+                Dim versionParameters As New List(Of DbParameter)
+                AddParameter(versionParameters, dictss_lib.VersionParameterName, version)
+                Query(dictss_lib.VersionInsertSql, versionParameters.ToArray)
             Else
                 sql = dictss_lib.VersionSelectSql
                 Using reader As DbDataReader = QueryReaderStart(sql, Nothing)
@@ -270,15 +270,15 @@ Partial Public Class Database
                 If resultat = 0 Then
                     version = My.Application.Info.Version.ToString.Replace(dictin_source.Dot, dictin_common.A)
                     Query(dictss_lib.VersionTableCreateMssqlSql)
-                    Dim parameterStorputty As New List(Of DbParameter)
-                    AddParameter(parameterStorputty, dictss_lib.VersionParameterName, version)
-                    Query(dictss_lib.VersionInsertSql, parameterStorputty.ToArray)
+                    Dim versionParameters As New List(Of DbParameter)
+                    AddParameter(versionParameters, dictss_lib.VersionParameterName, version)
+                    Query(dictss_lib.VersionInsertSql, versionParameters.ToArray)
                 Else
                     version = My.Application.Info.Version.ToString.Replace(dictin_source.Dot, dictin_common.A)
                     Query(dictss_lib.VersionTableCreateMssqlSql)
-                    Dim parameterStorputty As New List(Of DbParameter)
-                    AddParameter(parameterStorputty, dictss_lib.VersionParameterName, version)
-                    Query(dictss_lib.VersionInsertSql, parameterStorputty.ToArray)
+                    Dim versionParameters As New List(Of DbParameter)
+                    AddParameter(versionParameters, dictss_lib.VersionParameterName, version)
+                    Query(dictss_lib.VersionInsertSql, versionParameters.ToArray)
                 End If
             End If
 

@@ -234,12 +234,12 @@ Partial Public Class Database
     Public Function GetTarget(ByVal id_sam As Object, ByVal [type] As Object) As List(Of String)
         Dim sqlQuery As String = ur.ux.lX_1 & id_sam & ur.ux.lx & [type] & ur.ux.aT
         Dim lista As New List(Of String)
-        Dim id_software As String
+        Dim target As String
         Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
             Try
                 While MysqlReader.Read
-                    id_software = MysqlReader(ur.ux.lY)
-                    lista.Add(id_software)
+                    target = MysqlReader(ur.ux.lY)
+                    lista.Add(target)
                 End While
             Catch ex As Exception
                 MsgBox(ur.ux.ly_2)
@@ -251,12 +251,12 @@ Partial Public Class Database
     Public Function GetTargetStrict(ByVal id_sam As Object, ByVal id_software As Object, ByVal [type] As Object) As List(Of String)
         Dim sqlQuery As String = ur.ux.lX_1 & id_sam & ur.ux.lx & [type] & ur.ux.lZ & id_software & ur.ux.aT
         Dim lista As New List(Of String)
-        Dim id_detector As String
+        Dim target As String
         Using MysqlReader As DbDataReader = QueryReaderStart(sqlQuery, Nothing)
             Try
                 While MysqlReader.Read
-                    id_detector = MysqlReader(ur.ux.lY)
-                    lista.Add(id_detector)
+                    target = MysqlReader(ur.ux.lY)
+                    lista.Add(target)
                 End While
             Catch ex As Exception
                 MsgBox(ur.ux.ly_2)

@@ -299,8 +299,8 @@ Partial Public Class Database
         Using reader As DbDataReader = QueryReaderStart(strSQL, Nothing)
             Try
                 While reader.Read
-                    Dim services As Share = New Share(reader.Item(ur.KEY_Id_SHARE), reader.Item(ur.COL_ID_COMPUTER), reader.Item(ur.COL_NAME).ToString, reader.Item(ur.COL_FOLDER).ToString, reader.Item(ur.COL_DATEPC))
-                    list.Add(services)
+                    Dim shareItem As Share = New Share(reader.Item(ur.KEY_Id_SHARE), reader.Item(ur.COL_ID_COMPUTER), reader.Item(ur.COL_NAME).ToString, reader.Item(ur.COL_FOLDER).ToString, reader.Item(ur.COL_DATEPC))
+                    list.Add(shareItem)
                 End While
             Catch ex As Exception
                 Logger.Log(Logger.ErrorLevel.LOG_ERR, ur.MSG_ERROR_GET_SHARE & strSQL & ur.SEP & ex.Message, 0)

@@ -507,10 +507,10 @@ Partial Public Class Database
             {"Date", ManagementDate.DateTimeToEpoch(CDate([date]))}
         }, Nothing)
 
-        Dim stringexclusion = "DELETE FROM Note WHERE DBTable = @DBTable AND Date = '" & ManagementDate.DateTimeToEpoch(CDate([date])) & "'"
+        Dim deleteNoteSql = "DELETE FROM Note WHERE DBTable = @DBTable AND Date = '" & ManagementDate.DateTimeToEpoch(CDate([date])) & "'"
 
         If ID > 0 Then
-            OBJ = Query(stringexclusion, Liste_Parametre.ToArray())
+            OBJ = Query(deleteNoteSql, Liste_Parametre.ToArray())
         Else
             MsgBox("ERROR with Delete note")
         End If

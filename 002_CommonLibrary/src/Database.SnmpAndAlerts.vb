@@ -13,7 +13,7 @@ Partial Public Class Database
     End Function
 
     Public Function AddSMNP(ByVal Id_device As String, ByVal Name As String, ByVal OID As String, ByVal OIDDescription As String, ByVal Description As String, ByVal UpTime As String, ByVal Contact As String, ByVal Location As String, ByVal Type As String, ByVal Ico As String, ByVal IP As String) As Boolean
-        Dim int As Object
+        Dim result As Object
         Dim parameters As New List(Of DbParameter)
 
         AddParameters(parameters, New Dictionary(Of String, Object) From {
@@ -32,15 +32,15 @@ Partial Public Class Database
         })
         Dim alreadyinsert = AlreadyExist(TableList.Smnp, "IP = '" & Escape(IP) & "'", Nothing, Nothing)
         If alreadyinsert <= 0 Or alreadyinsert = 999999 Then
-            int = Query("INSERT INTO Smnp_Oid (Id_device,Name, OID,OIDDescription, Description, UpTime, Contact, Location, Type, Ico, IP, Date) VALUES (@Id_device,@Name,@OID,@OIDDescription,@Description, @UpTime, @Contact, @Location,@Type,@Ico,@IP,@Date)", parameters.ToArray)
+            result = Query("INSERT INTO Smnp_Oid (Id_device,Name, OID,OIDDescription, Description, UpTime, Contact, Location, Type, Ico, IP, Date) VALUES (@Id_device,@Name,@OID,@OIDDescription,@Description, @UpTime, @Contact, @Location,@Type,@Ico,@IP,@Date)", parameters.ToArray)
         Else
-            int = Query("UPDATE Smnp_Oid SET Id_device = '" & Escape(Id_device) & "', Name = '" & Escape(Name) & "',OID = '" & Escape(OID) & "',OIDDescription = '" & Escape(OIDDescription) & "', Description = '" & Escape(Description) & "', UpTime = '" & Escape(UpTime) & "', Contact = '" & Escape(Contact) & "', Location = '" & Escape(Location) & "',Type = '" & Escape(Type) & "',Ico = '" & Escape(Ico) & "',Date = " & ManagementDate.DateTimeToEpoch(Now) & " WHERE Id = " & alreadyinsert & "")
+            result = Query("UPDATE Smnp_Oid SET Id_device = '" & Escape(Id_device) & "', Name = '" & Escape(Name) & "',OID = '" & Escape(OID) & "',OIDDescription = '" & Escape(OIDDescription) & "', Description = '" & Escape(Description) & "', UpTime = '" & Escape(UpTime) & "', Contact = '" & Escape(Contact) & "', Location = '" & Escape(Location) & "',Type = '" & Escape(Type) & "',Ico = '" & Escape(Ico) & "',Date = " & ManagementDate.DateTimeToEpoch(Now) & " WHERE Id = " & alreadyinsert & "")
         End If
 
         ' Logga il risultato del controllo
         Logger.Log(Logger.ErrorLevel.LOG_DEBUG, String.Format("{0} - {1}", DateTime.Now, "[AddSMNP] - Inserimento : " & Name & " - " & OID & " - " & Description), 0)
 
-        Return int IsNot Nothing
+        Return result IsNot Nothing
     End Function
 
     Public Function DeleteSMNP(ByVal Name As String) As Boolean
@@ -62,13 +62,13 @@ Partial Public Class Database
            {"Value", Value},
             {"Date", ManagementDate.DateTimeToEpoch(data)}
         })
-        Dim int As Object = Query("INSERT INTO Smnp_OidValue (IP, OID, Value, Date) VALUES (@IP,@OID,@Value,@Date)", parameters.ToArray)
+        Dim result As Object = Query("INSERT INTO Smnp_OidValue (IP, OID, Value, Date) VALUES (@IP,@OID,@Value,@Date)", parameters.ToArray)
 
 
         ' Logga il risultato del controllo
         Logger.Log(Logger.ErrorLevel.LOG_DEBUG, String.Format("{0} - {1}", DateTime.Now, "[AddOID] - Inserimento : " & IP & " - " & OID & " - " & Value), 0)
 
-        Return int IsNot Nothing
+        Return result IsNot Nothing
     End Function
 
     Public Function QueryAlertNew(ByVal table As String, ByVal where As String, ByVal lista_nomi_alert As List(Of String), ByVal AuditUndecrypted As Boolean)
@@ -114,14 +114,14 @@ Partial Public Class Database
         Dim affectedRows = query
         Dim list As New List(Of String)
         Dim nome = ""
-        Dim email = ""
+        Dim typeAlert = ""
 
         Using reader As DbDataReader = QueryReaderStart(affectedRows, Nothing)
             Try
                 Do While reader.Read
                     nome = reader("NameAlert")
-                    email = reader("TypeAlert")
-                    list.Add(nome & "@" & email)
+                    typeAlert = reader("TypeAlert")
+                    list.Add(nome & "@" & typeAlert)
                 Loop
             Catch ex As Exception
                 MsgBox("Errore durante la lettura degli alert")

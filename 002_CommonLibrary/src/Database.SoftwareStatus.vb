@@ -349,9 +349,9 @@ Partial Public Class Database
 
         ' A Nothing id becomes an empty string. Both values are escaped and quoted as string
         ' literals in the statement text.
-        Dim DataSetSelect As Object = Me.Query("UPDATE monitor_software SET approvato = '" & Escape(dato) & "' WHERE id = '" & Escape(CStr(If(id, ""))) & "'")
+        Dim result As Object = Me.Query("UPDATE monitor_software SET approvato = '" & Escape(dato) & "' WHERE id = '" & Escape(CStr(If(id, ""))) & "'")
         conn.Close()
-        If DataSetSelect Is Nothing Then
+        If result Is Nothing Then
             m = False
         Else
             m = True
@@ -385,11 +385,11 @@ Partial Public Class Database
 
         ' The name goes through AsLikeLiteral, so a caller may pass either raw text or an
         ' already-quoted SQL literal.
-        Dim DataSetSelect As Object = Me.Query("UPDATE monitor_process SET approved = '" & Escape(dato) & "' WHERE name" & " LIKE " & AsLikeLiteral(CStr(If(nomeprocesso, ""))) & ";")
+        Dim result As Object = Me.Query("UPDATE monitor_process SET approved = '" & Escape(dato) & "' WHERE name" & " LIKE " & AsLikeLiteral(CStr(If(nomeprocesso, ""))) & ";")
         conn.Close()
         ' The log entry is written whatever Query returned.
         Logger.Log(Logger.ErrorLevel.LOG_DEBUG, "Cambio Approvazione Processo " & nomeprocesso, 0)
-        If DataSetSelect Is Nothing Then
+        If result Is Nothing Then
             m = False
         Else
             m = True
@@ -412,7 +412,7 @@ Partial Public Class Database
     End Function
     Function GetLatestVersionInstalledT(ByVal idSoftware As String, idComputer As Integer) As Object
         Dim out As Object = Nothing
-        Dim stato As String = My.Resources.QueryString.GetLastVersionByComputerId
+        Dim sql As String = My.Resources.QueryString.GetLastVersionByComputerId
         Dim connectio = GetConnessione()
         If connectio.State <> ConnectionState.Open Then
             connectio.Close()
@@ -423,7 +423,7 @@ Partial Public Class Database
             If connectio IsNot Nothing Then
                 ' The command comes from the connection, so it serves SQLite and SQL Server alike.
                 Using cmd As DbCommand = connectio.CreateCommand()
-                    cmd.CommandText = stato
+                    cmd.CommandText = sql
                     CObj(cmd.Parameters).AddWithValue("@name1", idSoftware)
                     CObj(cmd.Parameters).AddWithValue("@idComputer", idComputer)
                     ' ExecuteScalar returns Nothing when the query yields no rows and DBNull when
@@ -439,7 +439,7 @@ Partial Public Class Database
     End Function
     Function GetLatestVersionInstalled(ByVal idSoftware As String, idComputer As Integer) As Object
         Dim out As Object = Nothing
-        Dim stato As String = My.Resources.QueryString.GetLastVersionById
+        Dim sql As String = My.Resources.QueryString.GetLastVersionById
         Try
             ' The conversion to SqlConnection happens inside the Try, so a connection of another
             ' type ends in the Catch and Nothing is returned.
@@ -449,7 +449,7 @@ Partial Public Class Database
                 If connectio.State = ConnectionState.Closed Then
                     connectio.Open() ' Apre la connessione solo se è chiusa
                 End If
-                Using cmd As New SqlCommand(stato, connectio)
+                Using cmd As New SqlCommand(sql, connectio)
                     cmd.Parameters.AddWithValue("@idSoftware", idSoftware)
                     cmd.Parameters.AddWithValue("@idComputer", idComputer)
                     out = cmd.ExecuteScalar()

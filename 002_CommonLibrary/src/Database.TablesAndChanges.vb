@@ -318,9 +318,9 @@ Partial Public Class Database
 
     Public Function GetSNMPAuth(ByVal user As String)
 
-        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oh_2, Nothing, Nothing, ur.ux.A)
+        Dim tabVars = GetTabVar(ur.ux.OH, user & ur.ux.Oh_2, Nothing, Nothing, ur.ux.A)
 
-        For Each riga In dbg
+        For Each riga In tabVars
             Dim value As String = AES.AES_Decrypt(riga.Value, pippa)
             If value.StartsWith(ur.ux.OI) Then
                 Return value
@@ -331,9 +331,9 @@ Partial Public Class Database
 
     Public Function GetSNMPPriv(ByVal user As String)
 
-        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oi_2, Nothing, Nothing, ur.ux.A)
+        Dim tabVars = GetTabVar(ur.ux.OH, user & ur.ux.Oi_2, Nothing, Nothing, ur.ux.A)
 
-        For Each riga In dbg
+        For Each riga In tabVars
             Dim value As String = AES.AES_Decrypt(riga.Value, pippa)
             If value.StartsWith(ur.ux.OJ) Then
                 Return value

@@ -414,7 +414,7 @@ Partial Public Class Database
     Function IsNewProcess(NomeProcesso As String) As Boolean
         Dim query As String = [SELECT] & BIG_COUNT & Collapse & CAPITAL_ID & BrackCl & AS_COUNTER & F_PROCESS & WHERE & PROCESS_NAME & EQUAL & Escape(NomeProcesso) & [AND] & REMOVED & EQUAL & BL_NO & AutoCloseStringa
         Dim count As Integer = 0
-        Dim trovato As Boolean = False
+        Dim isNew As Boolean = False
         Using Dr As DbDataReader = QueryReaderStart(query)
             Try
 
@@ -429,17 +429,17 @@ Partial Public Class Database
 
         If count = 0 Then
 
-            trovato = True
+            isNew = True
 
         End If
-        Return trovato
+        Return isNew
 
     End Function
 
     Function IsNewSoftware(Software As Software) As Boolean
         Dim query As String = [SELECT] & BIG_COUNT & Collapse & CAPITAL_ID & BrackCl & AS_COUNTER & F_SOFTWARE & WHERE & SOFTWARE_NAME & EQUAL & Escape(Software.NomeSoftware) & [AND] & VERSION & EQUAL & Escape(Software.VersioneSoftware) & [AND] & VENDOR & EQUAL & Escape(Software.Vendor) + AutoCloseStringa
         Dim count As Integer = 0
-        Dim trovato As Boolean = False
+        Dim isNew As Boolean = False
         Using Dr As DbDataReader = QueryReaderStart(query)
             Try
 
@@ -453,10 +453,10 @@ Partial Public Class Database
 
         If count = 0 Then
 
-            trovato = True
+            isNew = True
 
         End If
-        Return trovato
+        Return isNew
 
     End Function
 
