@@ -9,10 +9,9 @@ Partial Public Class Database
     Public Function SetCredential(username, Passwd, Tpy, Enable, Optional description = "") As Boolean
         Dim res
         Dim resex As Integer
-        Dim tb = TableList.Login
         Dim identifiers As String = dictss_lib.CredentialKeyWhere
         Dim values As New Dictionary(Of String, Object) From {{dictss_lib.ColumnUsername, username}, {dictss_lib.ColumnPassword, Passwd}, {dictss_lib.ColumnType, Tpy}, {dictss_lib.ColumnEnable, Enable}, {dictss_lib.ColumnDescription, description}}
-        resex = AlreadyExist(tb, identifiers, values, Nothing)
+        resex = AlreadyExist(TableList.Login, identifiers, values, Nothing)
 
         If resex <= 0 Or resex = 999999 Then
             res = Query(dictss_lib.CredentialInsertSql, New Object() {username, Passwd, Tpy, Enable, description})

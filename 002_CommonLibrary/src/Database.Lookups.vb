@@ -6,7 +6,6 @@ Partial Public Class Database
 #Region "Startup"
     Public Function GetComputerStartup()
         Dim query_string As String = qcg("s\A\I\W\Na\_\NK")
-        Dim computers As New ArrayList
         Dim computer As String
         Dim listorder As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query_string, Nothing)
@@ -187,7 +186,6 @@ Partial Public Class Database
 
     Public Function GetDateProcess(ByVal ComputerName) As Object
         Dim query_string As String = qcg("s\`bc`a*") & qcg("LOI")
-        Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
@@ -204,7 +202,6 @@ Partial Public Class Database
 
     Public Function GetDateStartup(ByVal ComputerName) As Object
         Dim query_string As String = qcg("s\IW\NW\AL") & qcg("LNQO")
-        Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
@@ -221,7 +218,6 @@ Partial Public Class Database
 
     Public Function GetDateShare(ByVal ComputerName) As Object
         Dim query_string As String = qcg("s\\Qa`N[@") & qcg("LNQO")
-        Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
@@ -238,7 +234,6 @@ Partial Public Class Database
 
     Public Function GetDateSoftware(ByVal ComputerName) As Object
         Dim query_string As String = qcg("s\Ia`\M_\N\IV") & qcg("LNQO")
-        Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
@@ -255,7 +250,6 @@ Partial Public Class Database
 
     Public Function GetDateService(ByVal ComputerName) As Object
         Dim query_string As String = qcg("s\OKQ[QaNK") & qcg("LNQO")
-        Dim dates As New ArrayList
         Dim dato As String
         Dim listorder As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@ComputerName"), ComputerName}})
@@ -364,9 +358,7 @@ Partial Public Class Database
 
     Public Function GetIfCompletlyApproved(Pc As ITAssetTool.DataType.Computer) As Boolean
         Dim CompletlyApproved As Boolean = False
-        Dim query_string As String
-        Dim query_base As String = qcg("s\NaL@\_\K\O[[K\E_\UW)")
-        query_string = query_base
+        Dim query_string As String = qcg("s\NaL@\_\K\O[[K\E_\UW)")
         Dim result As Integer
         Using dr As DbDataReader = QueryReaderStart(query_string, New Dictionary(Of String, Object) From {{qcg("@SerialNumber"), Pc.Serial}})
             While dr.Read

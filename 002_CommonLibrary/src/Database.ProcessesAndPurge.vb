@@ -36,9 +36,7 @@ Partial Public Class Database
 
         If Where <> Nothing Then
             If Where.Trim.Length > 0 Then
-                Dim temp As String = Where
-
-                Where = ur.ux.Df() + temp
+                Where = ur.ux.Df() + Where
             End If
         End If
         tails = ur.ux.A()
@@ -61,7 +59,6 @@ Partial Public Class Database
         Sql = heads + Where + tails
 
 
-        Dim ListFieldofTable As New ArrayList
         Dim ListProcess As New List(Of ReportProcess)
 
         Using reader As DbDataReader = QueryReaderStart(Sql, Nothing)
@@ -128,7 +125,6 @@ Partial Public Class Database
         End If
 
 
-        Dim ListFieldofTable As New ArrayList
         Dim ListProcess As New List(Of ReportPCProcess)
 
         Using reader As DbDataReader = QueryReaderStart(Sql, Nothing)
@@ -196,14 +192,12 @@ Partial Public Class Database
                 PurgeDb = Query(ur.ux.QZ() & Table & ur.ux.Qz_2() & -ProcessToKeep & ur.ux.qA_1())
             End If
             If Table.ToString.ToUpper = ur.ux.qa() Then
-                Dim DELETEALLFILECREDENTIALrecord As String = ur.ux.qB()
-                Query(DELETEALLFILECREDENTIALrecord)
+                Query(ur.ux.qB())
                 PurgeDb = Query(ur.ux.qb_2())
             End If
             If Table.ToString.ToUpper = ur.ux.Qp() Then
 
-                Dim DELETEALLCREDENTIALrecord As String = ur.ux.qC()
-                PurgeDb = Query(DELETEALLCREDENTIALrecord)
+                PurgeDb = Query(ur.ux.qC())
             End If
             If Table.ToString.ToUpper = ur.ux.eQ() Then
                 PurgeDb = Query(ur.ux.qc_2() & -ProcessToKeep & ur.ux.qD_2())

@@ -111,12 +111,11 @@ Partial Public Class Database
     End Function
 
     Public Function CheckAlert(ByVal query As String) As List(Of String)
-        Dim affectedRows = query
         Dim list As New List(Of String)
         Dim nome = ""
         Dim typeAlert = ""
 
-        Using reader As DbDataReader = QueryReaderStart(affectedRows, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(query, Nothing)
             Try
                 Do While reader.Read
                     nome = reader("NameAlert")

@@ -399,7 +399,6 @@ Partial Public Class Database
         End If
 
         Dim str As String = Nothing
-        Dim str2 As String = Nothing
         Dim select_software As String = Nothing
         If id_softwareX <> Nothing Then select_software = ur.ux.Ol & CType(id_softwareX, String) & ur.ux.OM
 
@@ -420,7 +419,6 @@ Partial Public Class Database
                 str = ur.ux.jM + where_sel_for_select
             End If
 
-            str &= str2
         End If
 
         If flagupd Then
@@ -575,7 +573,6 @@ Partial Public Class Database
         End If
 
         Dim str As String = Nothing
-        Dim str2 As String = Nothing
         Dim select_software As String = Nothing
         If Not String.IsNullOrEmpty(softwareNameX) Then select_software = ur.ux.Ou_2 & Escape(softwareNameX) & ur.ux.Ez
 
@@ -604,7 +601,6 @@ Partial Public Class Database
             str = ur.ux.jM + where_sel_for_select
         End If
 
-        str &= str2
 
         Dim strSQL As String
 
