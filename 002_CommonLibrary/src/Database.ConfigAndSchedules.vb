@@ -119,7 +119,7 @@ Partial Public Class Database
 
                     Dim pw As String = AES.AES_Decrypt(sqlreader(ur.ux.Rp_2), pippa)
 
-                    Dim res = CStr(sqlreader(ur.ux.DO).ToString)
+                    Dim res = sqlreader(ur.ux.DO).ToString
                     If original = False Then
                         Try
                             Dim res0 = res.ToString.Split("\")

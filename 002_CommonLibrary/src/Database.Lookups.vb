@@ -521,7 +521,7 @@ Partial Public Class Database
         Dim dr As DbDataReader = QueryReaderStart(query_string, Nothing)
         Try
             While dr.Read
-                online = New [String](CType(Trim(dr(qcg("Q\P")).ToString.Replace(qcg("@"""""), qcg("U\Q\A\L"))), Char()))
+                online = Trim(dr(qcg("Q\P")).ToString.Replace(qcg("@"""""), qcg("U\Q\A\L")))
                 Connected.Add(online)
             End While
         Catch ex As Exception

@@ -28,7 +28,7 @@ Partial Public Class Database
         })
         Dim obj = Query(ur.SQL_INSERT_COMPUTER_DEVICE_PRINTER, _dbparams.ToArray)
         Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.QUERY_DEVICE_PRINTER & Id_Computer & ur.SEP_2 & Name, 0)
-        If CObj(obj) Is Nothing Then
+        If obj Is Nothing Then
             Return False
         Else
             Return True

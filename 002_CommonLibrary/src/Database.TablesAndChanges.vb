@@ -164,7 +164,7 @@ Partial Public Class Database
 
             End While
             If Ret = Nothing Then
-                Ret = CType(0, Long)
+                Ret = 0
             End If
 
         End Using
@@ -400,7 +400,7 @@ Partial Public Class Database
 
         Dim str As String = Nothing
         Dim select_software As String = Nothing
-        If id_softwareX <> Nothing Then select_software = ur.ux.Ol & CType(id_softwareX, String) & ur.ux.OM
+        If id_softwareX <> Nothing Then select_software = ur.ux.Ol & id_softwareX & ur.ux.OM
 
         Dim where_sel_for_select As String
 
@@ -457,7 +457,7 @@ Partial Public Class Database
                                                  , Trim(reader.Item(ur.ux.jP)) _
                                                  , Trim(reader.Item(ur.ux.CH)))
 
-                    id_software = CType(reader.Item(ur.ux.Ei_2), Integer)
+                    id_software = reader.Item(ur.ux.Ei_2)
 
                     CS.SetIdSoftware(id_software)
 

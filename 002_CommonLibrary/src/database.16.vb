@@ -53,10 +53,10 @@ Partial Public Class Database
                     Dim parameters As New List(Of DbParameter)
 
                     AddParameters(parameters, New Dictionary(Of String, Object) From {
-                        {CType(COMPUTER_ID, String), computer.Id},
-                        {CType(SOFTWARE_ID, String), sRem & id_new_software},
-                        {CType(APPROVATO, String), BL_NO},
-                        {CType(DATAORA, String), ManagementDate.DateTimeToEpoch(Now)}
+                        {COMPUTER_ID, computer.Id},
+                        {SOFTWARE_ID, sRem & id_new_software},
+                        {APPROVATO, BL_NO},
+                        {DATAORA, ManagementDate.DateTimeToEpoch(Now)}
                     })
 
                     If Query(INS_COMPUTER_HAS_SW, parameters.ToArray) Is Nothing Then Return False
@@ -202,10 +202,10 @@ Partial Public Class Database
                 Dim parameters As New List(Of DbParameter)
 
                 AddParameters(parameters, New Dictionary(Of String, Object) From {
-                    {CType(COMPUTER_ID, String), computer.Id},
-                    {CType(SOFTWARE_ID, String), sRem & id_software},
-                    {CType(APPROVATO, String), BL_NO},
-                    {CType(DATAORA, String), ManagementDate.DateTimeToEpoch(Now)}
+                    {COMPUTER_ID, computer.Id},
+                    {SOFTWARE_ID, sRem & id_software},
+                    {APPROVATO, BL_NO},
+                    {DATAORA, ManagementDate.DateTimeToEpoch(Now)}
                 })
 
                 If Query(INS_COMPUTER_HAS_SW, parameters.ToArray) Is Nothing Then Return False
