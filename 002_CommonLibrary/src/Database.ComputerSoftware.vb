@@ -19,7 +19,7 @@ Partial Public Class Database
         Dim Id_Software As String = String.Empty
         Dim valueInserisciDetail As String = String.Empty
         Dim data = String.Empty
-        Dim ListaTypeSei As String = String.Empty
+        Dim lastType As String = String.Empty
         For Each line In dashboardlist
             Try
                 If line.Type = "DETAIL" Then
@@ -28,7 +28,7 @@ Partial Public Class Database
                     valueInserisciDetail = ",re_IdSoftware_details,re_nome_detail) VALUES('" & Escape(data) & "', '" & Escape(Id_Software) & "');"
                 End If
                 If line.Id_Software.ToString.Length > 0 Then
-                    ListaTypeSei = line.Type
+                    lastType = line.Type
                 End If
                 If line.Type <> "GROUPUPDATE" Then
                     xreturn = xreturn & "INSERT INTO dasboard(Id_Software,type,nome_update,[NEW],[UPDATE]) VALUES('" & Escape(line.Id_Software) & "', '" & Escape(line.Type) & "', '" & Escape(line.data) & "',0,0);"
@@ -49,7 +49,7 @@ Partial Public Class Database
         If xreturn.ToString.Length > 0 Then
             'Se esiste gia un inserimento singolo di un software e lo stesso inserimento ma dal packet allora associa la detail dal packet a quella standard
             Dim querycheck As String
-            querycheck = "UPDATE dasboard SET [Id_software]='" & Escape(ListaTypeSei) & "',[NEW]='" & CStr(ManagementDate.DateTimeToEpoch(dataUp)) & "',[UPDATE]='" & CStr(ManagementDate.DateTimeToEpoch(dataDw)) & valueInserisciDetail
+            querycheck = "UPDATE dasboard SET [Id_software]='" & Escape(lastType) & "',[NEW]='" & CStr(ManagementDate.DateTimeToEpoch(dataUp)) & "',[UPDATE]='" & CStr(ManagementDate.DateTimeToEpoch(dataDw)) & valueInserisciDetail
 
             If valueInserisciDetail.Length > 0 Then
                 querycheck = "INSERT INTO dasboard_detail (" & valueInserisciDetail.Substring(1)
@@ -242,8 +242,8 @@ Partial Public Class Database
             End Try
         End Using
 
-        For Each PCAugment In mem
-            Dim array() = GetUser("Where id_computer = " & PCAugment & ";", Nothing, Nothing, Nothing)
+        For Each idComputer In mem
+            Dim array() = GetUser("Where id_computer = " & idComputer & ";", Nothing, Nothing, Nothing)
             For Each user In array
                 If Not ret.Contains(user) Then
                     ret.Add(user)
@@ -286,8 +286,8 @@ Partial Public Class Database
 
         Dim index = 0
 
-        For Each PCAugment In memOrigin
-            query = "SELECT user_ass,Id_Computer FROM user where id_computer = " & PCAugment & ";"
+        For Each idComputer In memOrigin
+            query = "SELECT user_ass,Id_Computer FROM user where id_computer = " & idComputer & ";"
             Dim control As Boolean = False
             'passiamo in rassegna tutti gli utenti associati nella macchina
             Using dr As DbDataReader = QueryReaderStart(query, Nothing)
@@ -298,7 +298,7 @@ Partial Public Class Database
                         End If
                     End While
                     If control = True Then
-                        memone.Add(CInt(PCAugment))
+                        memone.Add(CInt(idComputer))
                     End If
                 Catch ex As Exception
                     MsgBox("Error load pc from db")
@@ -307,8 +307,8 @@ Partial Public Class Database
             End Using
             index += 1
         Next
-        For Each PCAugment In memone
-            Dim array() = GetComputer("Where id = " & PCAugment & ";", True)
+        For Each idComputer In memone
+            Dim array() = GetComputer("Where id = " & idComputer & ";", True)
             For Each user In array
                 If Not ret.Contains(user) Then
                     ret.Add(user)
@@ -349,13 +349,13 @@ Partial Public Class Database
     Public Function GetSoftwareInstalled_new(id_software As Object) As List(Of String)
         Dim returnNew As List(Of String)
         Dim query As String = "SELECT NomeSoftware FROM software_pc WHERE Id_software='" & Escape(Convert.ToString(id_software)) & "'"
-        Dim retntst As New List(Of String)
+        Dim names As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query, Nothing)
             Try
                 While dr.Read
-                    retntst.Add(dr("NomeSoftware"))
+                    names.Add(dr("NomeSoftware"))
                 End While
-                returnNew = retntst
+                returnNew = names
             Catch ex As Exception
                 MsgBox("Error load software from db")
             End Try
@@ -367,13 +367,13 @@ Partial Public Class Database
     Public Function GetSoftwareInstalled_newT(softwareName As Object) As List(Of String)
         Dim returnNew As List(Of String)
         Dim query As String = "SELECT NomeSoftware FROM software_pc WHERE NomeSoftware like '%" & Escape(softwareName) & "%'"
-        Dim retntst As New List(Of String)
+        Dim names As New List(Of String)
         Using dr As DbDataReader = QueryReaderStart(query, Nothing)
             Try
                 While dr.Read
-                    retntst.Add(dr("NomeSoftware"))
+                    names.Add(dr("NomeSoftware"))
                 End While
-                returnNew = retntst
+                returnNew = names
             Catch ex As Exception
                 MsgBox("Error load software from db")
             End Try
