@@ -23,12 +23,12 @@ Partial Public Class Database
 
         ' The reader is disposed when the Using ends, even after the Catch runs. An exception from
         ' QueryReaderStart itself is raised before the Try, so it is not caught here.
-        Using contenutores As DbDataReader = QueryReaderStart(query, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(query, Nothing)
 
             Try
-                Do While contenutores.Read
-                    Dim caption = contenutores.Item(AppStrings.CaptionField)
-                    Dim valore1 = contenutores.Item(AppStrings.ValueField)
+                Do While reader.Read
+                    Dim caption = reader.Item(AppStrings.CaptionField)
+                    Dim valore1 = reader.Item(AppStrings.ValueField)
                     ' The match is a substring test on the whole decrypted text, so the tag may
                     ' sit anywhere in it. Rows with an empty or DBNull value are skipped before
                     ' decryption; a value that fails to decrypt throws and ends the loop at that row.
@@ -56,12 +56,12 @@ Partial Public Class Database
         query = AppStrings.LoginQuery()
         Dim risultati As New List(Of String)
 
-        Using contenutores As DbDataReader = QueryReaderStart(query, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(query, Nothing)
 
             Try
-                Do While contenutores.Read
-                    Dim caption = contenutores.Item(AppStrings.CaptionField)
-                    Dim valore1 = contenutores.Item(AppStrings.ValueField)
+                Do While reader.Read
+                    Dim caption = reader.Item(AppStrings.CaptionField)
+                    Dim valore1 = reader.Item(AppStrings.ValueField)
                     ' Each row is decrypted again on every call. No plaintext is kept between this
                     ' method and the other Get methods.
                     If valore1.ToString.Length > 0 AndAlso AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpV3Tag) Then
@@ -86,12 +86,12 @@ Partial Public Class Database
         query = AppStrings.LoginQuery()
         Dim risultati As New List(Of String)
 
-        Using contenutores As DbDataReader = QueryReaderStart(query, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(query, Nothing)
 
             Try
-                Do While contenutores.Read
-                    Dim caption = contenutores.Item(AppStrings.CaptionField)
-                    Dim valore1 = contenutores.Item(AppStrings.ValueField)
+                Do While reader.Read
+                    Dim caption = reader.Item(AppStrings.CaptionField)
+                    Dim valore1 = reader.Item(AppStrings.ValueField)
                     If valore1.ToString.Length > 0 AndAlso AES.AES_Decrypt(valore1, pippa).ToString.Contains(AppStrings.SnmpTag) Then
 
                         risultati.Add(caption)
@@ -112,12 +112,12 @@ Partial Public Class Database
         query = AppStrings.LoginQuery()
         Dim risultati As New List(Of String)
 
-        Using contenutores As DbDataReader = QueryReaderStart(query, Nothing)
+        Using reader As DbDataReader = QueryReaderStart(query, Nothing)
 
             Try
-                Do While contenutores.Read
+                Do While reader.Read
 
-                    Dim valore1 = contenutores.Item(AppStrings.ValueField)
+                    Dim valore1 = reader.Item(AppStrings.ValueField)
 
 
                     ' Rows with an empty value are skipped before decryption. A DBNull value also
