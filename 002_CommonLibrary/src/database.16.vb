@@ -3,7 +3,6 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Threading
 Imports System.Data.Common
-Imports CommonLibrary.ITAssetTool.DataTool
 Imports CommonLibrary.ITAssetTool.DataType
 Imports CommonLibrary.ITAssetTool.Parser
 Imports Microsoft.Win32
@@ -54,10 +53,10 @@ Partial Public Class Database
                     Dim parameters As New List(Of DbParameter)
 
                     AddParameters(parameters, New Dictionary(Of String, Object) From {
-                        {CType(COMPUTER_ID, String), computer.Id},
-                        {CType(SOFTWARE_ID, String), sRem & id_new_software},
-                        {CType(APPROVATO, String), BL_NO},
-                        {CType(DATAORA, String), ManagementDate.DateTimeToEpoch(Now)}
+                        {COMPUTER_ID, computer.Id},
+                        {SOFTWARE_ID, sRem & id_new_software},
+                        {APPROVATO, BL_NO},
+                        {DATAORA, ManagementDate.DateTimeToEpoch(Now)}
                     })
 
                     If Query(INS_COMPUTER_HAS_SW, parameters.ToArray) Is Nothing Then Return False
@@ -203,10 +202,10 @@ Partial Public Class Database
                 Dim parameters As New List(Of DbParameter)
 
                 AddParameters(parameters, New Dictionary(Of String, Object) From {
-                    {CType(COMPUTER_ID, String), computer.Id},
-                    {CType(SOFTWARE_ID, String), sRem & id_software},
-                    {CType(APPROVATO, String), BL_NO},
-                    {CType(DATAORA, String), ManagementDate.DateTimeToEpoch(Now)}
+                    {COMPUTER_ID, computer.Id},
+                    {SOFTWARE_ID, sRem & id_software},
+                    {APPROVATO, BL_NO},
+                    {DATAORA, ManagementDate.DateTimeToEpoch(Now)}
                 })
 
                 If Query(INS_COMPUTER_HAS_SW, parameters.ToArray) Is Nothing Then Return False
@@ -415,7 +414,7 @@ Partial Public Class Database
     Function IsNewProcess(NomeProcesso As String) As Boolean
         Dim query As String = [SELECT] & BIG_COUNT & Collapse & CAPITAL_ID & BrackCl & AS_COUNTER & F_PROCESS & WHERE & PROCESS_NAME & EQUAL & Escape(NomeProcesso) & [AND] & REMOVED & EQUAL & BL_NO & AutoCloseStringa
         Dim count As Integer = 0
-        Dim trovato As Boolean = False
+        Dim isNew As Boolean = False
         Using Dr As DbDataReader = QueryReaderStart(query)
             Try
 
@@ -430,17 +429,17 @@ Partial Public Class Database
 
         If count = 0 Then
 
-            trovato = True
+            isNew = True
 
         End If
-        Return trovato
+        Return isNew
 
     End Function
 
     Function IsNewSoftware(Software As Software) As Boolean
         Dim query As String = [SELECT] & BIG_COUNT & Collapse & CAPITAL_ID & BrackCl & AS_COUNTER & F_SOFTWARE & WHERE & SOFTWARE_NAME & EQUAL & Escape(Software.NomeSoftware) & [AND] & VERSION & EQUAL & Escape(Software.VersioneSoftware) & [AND] & VENDOR & EQUAL & Escape(Software.Vendor) + AutoCloseStringa
         Dim count As Integer = 0
-        Dim trovato As Boolean = False
+        Dim isNew As Boolean = False
         Using Dr As DbDataReader = QueryReaderStart(query)
             Try
 
@@ -454,10 +453,10 @@ Partial Public Class Database
 
         If count = 0 Then
 
-            trovato = True
+            isNew = True
 
         End If
-        Return trovato
+        Return isNew
 
     End Function
 

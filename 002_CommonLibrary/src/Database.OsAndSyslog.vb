@@ -1,6 +1,5 @@
 Imports System.Data.Common
 Imports CommonLibrary.ITAssetTool.DataType
-Imports ur = UserRessources.Ressources
 
 Partial Public Class Database
 
@@ -29,7 +28,7 @@ Partial Public Class Database
         })
         Dim obj = Query(ur.SQL_INSERT_COMPUTER_DEVICE_PRINTER, _dbparams.ToArray)
         Logger.Log(Logger.ErrorLevel.LOG_DEBUG, ur.QUERY_DEVICE_PRINTER & Id_Computer & ur.SEP_2 & Name, 0)
-        If CObj(obj) Is Nothing Then
+        If obj Is Nothing Then
             Return False
         Else
             Return True
@@ -300,8 +299,8 @@ Partial Public Class Database
         Using reader As DbDataReader = QueryReaderStart(strSQL, Nothing)
             Try
                 While reader.Read
-                    Dim services As Share = New Share(reader.Item(ur.KEY_Id_SHARE), reader.Item(ur.COL_ID_COMPUTER), reader.Item(ur.COL_NAME).ToString, reader.Item(ur.COL_FOLDER).ToString, reader.Item(ur.COL_DATEPC))
-                    list.Add(services)
+                    Dim shareItem As Share = New Share(reader.Item(ur.KEY_Id_SHARE), reader.Item(ur.COL_ID_COMPUTER), reader.Item(ur.COL_NAME).ToString, reader.Item(ur.COL_FOLDER).ToString, reader.Item(ur.COL_DATEPC))
+                    list.Add(shareItem)
                 End While
             Catch ex As Exception
                 Logger.Log(Logger.ErrorLevel.LOG_ERR, ur.MSG_ERROR_GET_SHARE & strSQL & ur.SEP & ex.Message, 0)

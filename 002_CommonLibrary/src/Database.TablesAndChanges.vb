@@ -164,7 +164,7 @@ Partial Public Class Database
 
             End While
             If Ret = Nothing Then
-                Ret = CType(0, Long)
+                Ret = 0
             End If
 
         End Using
@@ -318,9 +318,9 @@ Partial Public Class Database
 
     Public Function GetSNMPAuth(ByVal user As String)
 
-        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oh_2, Nothing, Nothing, ur.ux.A)
+        Dim tabVars = GetTabVar(ur.ux.OH, user & ur.ux.Oh_2, Nothing, Nothing, ur.ux.A)
 
-        For Each riga In dbg
+        For Each riga In tabVars
             Dim value As String = AES.AES_Decrypt(riga.Value, pippa)
             If value.StartsWith(ur.ux.OI) Then
                 Return value
@@ -331,9 +331,9 @@ Partial Public Class Database
 
     Public Function GetSNMPPriv(ByVal user As String)
 
-        Dim dbg = GetTabVar(ur.ux.OH, user & ur.ux.Oi_2, Nothing, Nothing, ur.ux.A)
+        Dim tabVars = GetTabVar(ur.ux.OH, user & ur.ux.Oi_2, Nothing, Nothing, ur.ux.A)
 
-        For Each riga In dbg
+        For Each riga In tabVars
             Dim value As String = AES.AES_Decrypt(riga.Value, pippa)
             If value.StartsWith(ur.ux.OJ) Then
                 Return value
@@ -399,9 +399,8 @@ Partial Public Class Database
         End If
 
         Dim str As String = Nothing
-        Dim str2 As String = Nothing
         Dim select_software As String = Nothing
-        If id_softwareX <> Nothing Then select_software = ur.ux.Ol & CType(id_softwareX, String) & ur.ux.OM
+        If id_softwareX <> Nothing Then select_software = ur.ux.Ol & id_softwareX & ur.ux.OM
 
         Dim where_sel_for_select As String
 
@@ -420,7 +419,6 @@ Partial Public Class Database
                 str = ur.ux.jM + where_sel_for_select
             End If
 
-            str &= str2
         End If
 
         If flagupd Then
@@ -459,7 +457,7 @@ Partial Public Class Database
                                                  , Trim(reader.Item(ur.ux.jP)) _
                                                  , Trim(reader.Item(ur.ux.CH)))
 
-                    id_software = CType(reader.Item(ur.ux.Ei_2), Integer)
+                    id_software = reader.Item(ur.ux.Ei_2)
 
                     CS.SetIdSoftware(id_software)
 
@@ -575,7 +573,6 @@ Partial Public Class Database
         End If
 
         Dim str As String = Nothing
-        Dim str2 As String = Nothing
         Dim select_software As String = Nothing
         If Not String.IsNullOrEmpty(softwareNameX) Then select_software = ur.ux.Ou_2 & Escape(softwareNameX) & ur.ux.Ez
 
@@ -604,7 +601,6 @@ Partial Public Class Database
             str = ur.ux.jM + where_sel_for_select
         End If
 
-        str &= str2
 
         Dim strSQL As String
 
