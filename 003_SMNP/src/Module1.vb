@@ -724,7 +724,7 @@ Module Module1
     End Function
     Private Function ParselsSystemD(stringa As String, ComputerID As String) As List(Of Service)
 
-        Dim meoservice As New List(Of Service)
+        Dim services As New List(Of Service)
         Dim Nome_Servizio As String = StringTable.GetString0()
         Dim StatoLoad As String = StringTable.GetString0()
         Dim Stato As String = StringTable.GetString0()
@@ -778,7 +778,7 @@ Module Module1
                         End If
 
                         Dim sd = New Service(ComputerID, Escape(Nome_Servizio), Escape(Descrizione), StatoLoad, Escape(Stato), StatoPID, thetime)
-                        meoservice.Add(sd)
+                        services.Add(sd)
                     Else
                         Continue For
                     End If
@@ -795,13 +795,13 @@ Module Module1
             End If
 
         Next
-        Return meoservice
+        Return services
     End Function
 
 
     Private Function ParselsProcess(stringa As String, ComputerID As String) As List(Of IATProcess)
 
-        Dim meoprocess As New List(Of IATProcess)
+        Dim processes As New List(Of IATProcess)
         Dim Nome_Servizio As String
         Dim Stato As Integer
         Dim thetime As Integer = ManagementDate.DateTimeToEpoch(Now)
@@ -819,7 +819,7 @@ Module Module1
 
 
                     Dim sd = New IATProcess(ComputerID, Nome_Servizio, Stato, thetime)
-                    meoprocess.Add(sd)
+                    processes.Add(sd)
 
                 End If
 
@@ -830,7 +830,7 @@ Module Module1
 
         Next
 
-        Return meoprocess
+        Return processes
 
     End Function
 
@@ -1210,9 +1210,9 @@ Module Module1
                     End Using
                 Case StringTable.GetString114()
                     checkcommand = StringTable.GetString131() & comando
-                    Using commande As SshCommand = sshClient.CreateCommand(checkcommand)
-                        Dim resultissimo As String = commande.Execute()
-                        Console.WriteLine(resultissimo)
+                    Using installCmd As SshCommand = sshClient.CreateCommand(checkcommand)
+                        Dim installOutput As String = installCmd.Execute()
+                        Console.WriteLine(installOutput)
 
 
                     End Using
@@ -1443,12 +1443,12 @@ Module Module1
         End If
         Dim community_string = ActiveDatabase.GetLoginAuthSNMP()
         Dim Credential_String = ActiveDatabase.GetCredentiaByTpy((Encryptor.AES_Encrypt(StringTable.GetString147(), pippa)))
-        Dim Arr_of_OID = ActiveDatabase.GetTabVar(StringTable.GetString148(), Nothing, Nothing, Nothing)
+        Dim v3UserRows = ActiveDatabase.GetTabVar(StringTable.GetString148(), Nothing, Nothing, Nothing)
 
 
-        Dim stringamia As New List(Of String)
-        For Each stringa As TabVar In Arr_of_OID
-            stringamia.Add(stringa.Field.Substring(0, stringa.Field.Length - 1))
+        Dim v3Users As New List(Of String)
+        For Each row As TabVar In v3UserRows
+            v3Users.Add(row.Field.Substring(0, row.Field.Length - 1))
 
         Next
         If Not poller_occupato Then
@@ -1492,13 +1492,13 @@ Module Module1
 
                             If couldping Then
                                 Dim exist As Boolean = False
-                                Dim vattela_pesca As String
+                                Dim hostAddress As String
 
                                 For Each tv As TabVar In hostVars
 
                                     If tv.Value = ip_address Then
                                         exist = True
-                                        vattela_pesca = ip_address
+                                        hostAddress = ip_address
                                     End If
                                     If exist = False And IsValidIp(tv.Value) = False Then
 
@@ -1509,7 +1509,7 @@ Module Module1
                                             If tv.Value = reverseip Then
 
                                                 exist = True
-                                                vattela_pesca = ip_address
+                                                hostAddress = ip_address
 
 
                                             End If
@@ -1538,7 +1538,7 @@ Module Module1
 
                                     ' Creazione dell'autenticazione della password
                                     Dim passwordAuthMethod As New PasswordAuthenticationMethod(username, password)
-                                    Dim sshConnection As New ConnectionInfo(vattela_pesca, username, keyboardInteractiveAuthMethod, passwordAuthMethod)
+                                    Dim sshConnection As New ConnectionInfo(hostAddress, username, keyboardInteractiveAuthMethod, passwordAuthMethod)
                                     Dim oSDistro As String = StringTable.GetString0()
                                     Dim id_computer As Integer = ManagementDate.DateTimeToEpoch(Now)
 
@@ -1575,14 +1575,14 @@ Module Module1
 
                                             Console.WriteLine(Now & StringTable.GetString162() & oSDistro)
 
-                                            Dim stringaray As String = StringTable.GetString0()
+                                            Dim sudo As String = StringTable.GetString0()
 
 
                                             If oSDistro = StringTable.GetString113() Then
-                                                stringaray = StringTable.GetString163()
+                                                sudo = StringTable.GetString163()
                                             End If
 
-                                            Dim RuberoUserList As New List(Of IATUser)
+                                            Dim userList As New List(Of IATUser)
                                             Dim cont As Integer = 0
                                             Dim CompId As Integer
                                             Using shellStream1 As ShellStream = client.CreateShellStream(StringTable.GetString132(), 120, 100, 800, 600, 1024)
@@ -1600,20 +1600,20 @@ Module Module1
                                                     response = ReadStream(shellStream1)
 
                                                 End If
-                                                RuberoUserList = ParselshwUser(response, username)
+                                                userList = ParselshwUser(response, username)
 
                                                 response = ReadStream(shellStream1)
 
                                                 Dim user2 As IATUser
 
-                                                For Each User As IATUser In RuberoUserList
+                                                For Each User As IATUser In userList
 
-                                                    If RuberoUserList.Count > 1 And cont = 0 Then
+                                                    If userList.Count > 1 And cont = 0 Then
                                                         cont = 1
                                                         Continue For
                                                     End If
 
-                                                    shellStream1.WriteLine(stringaray & StringTable.GetString166() & ShellQuote(User.Username) & StringTable.GetString167())
+                                                    shellStream1.WriteLine(sudo & StringTable.GetString166() & ShellQuote(User.Username) & StringTable.GetString167())
                                                     response += ReadStream(shellStream1)
 
 
@@ -1633,8 +1633,8 @@ Module Module1
                                                             shellStream1.WriteLine(password)
                                                             response = ReadStream(shellStream1)
                                                             If response.Contains(StringTable.GetString70()) Then
-                                                                stringaray = StringTable.GetString0()
-                                                                shellStream1.WriteLine(stringaray & StringTable.GetString166() & ShellQuote(User.Username) & StringTable.GetString167())
+                                                                sudo = StringTable.GetString0()
+                                                                shellStream1.WriteLine(sudo & StringTable.GetString166() & ShellQuote(User.Username) & StringTable.GetString167())
                                                                 response = response & ReadStream(shellStream1)
 
 
@@ -1644,20 +1644,20 @@ Module Module1
 
                                                     End If
 
-                                                    Dim vattelascan2 = ParselPasswordLastChange(response, username)
+                                                    Dim lastPasswordChange = ParselPasswordLastChange(response, username)
 
-                                                    If Not IsNumeric(vattelascan2) Then
-                                                        vattelascan2 = 0
+                                                    If Not IsNumeric(lastPasswordChange) Then
+                                                        lastPasswordChange = 0
                                                     End If
 
-                                                    user2 = New IATUser(0, User.Username, User.Domain, User.DomainRole, User.IP, vattelascan2, User.Enabled)
+                                                    user2 = New IATUser(0, User.Username, User.Domain, User.DomainRole, User.IP, lastPasswordChange, User.Enabled)
                                                 Next
                                                 Console.WriteLine(response)
                                                 ' fine ricerca user
 
-                                                InstallCommand(StringTable.GetString168(), oSDistro, client, password, StringTable.GetString168(), stringaray)
+                                                InstallCommand(StringTable.GetString168(), oSDistro, client, password, StringTable.GetString168(), sudo)
 
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString168())
+                                                shellStream1.WriteLine(sudo & StringTable.GetString168())
                                                 response = ReadStream(shellStream1)
 
                                                 If response.Contains(StringTable.GetString124()) Then
@@ -1673,8 +1673,8 @@ Module Module1
                                                     shellStream1.WriteLine(password)
                                                     response += ReadStream(shellStream1)
                                                 End If
-                                                InstallCommand(StringTable.GetString170(), oSDistro, client, password, StringTable.GetString170(), stringaray)
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString171())
+                                                InstallCommand(StringTable.GetString170(), oSDistro, client, password, StringTable.GetString170(), sudo)
+                                                shellStream1.WriteLine(sudo & StringTable.GetString171())
                                                 response = response + ReadStream(shellStream1)
                                                 If response.Contains(StringTable.GetString124()) Then
                                                     shellStream1.WriteLine(password)
@@ -1723,11 +1723,11 @@ Module Module1
 
 
                                                 If user2 IsNot Nothing Then ActiveDatabase.AddUser(CompId, user2.Username, user2.Domain, user2.DomainRole, user2.IP, id_computer, user2.LastPasswdSet, True)
-                                                If RuberoUserList.Count > 1 Then
+                                                If userList.Count > 1 Then
                                                     ActiveDatabase.AddConnected(compu, id_computer)
                                                 End If
                                                 ActiveDatabase.AddOS(CompId, OS, id_computer)
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString179())
+                                                shellStream1.WriteLine(sudo & StringTable.GetString179())
                                                 response = ReadStream(shellStream1)
                                                 If response.Contains(StringTable.GetString124()) Then
                                                     shellStream1.WriteLine(password)
@@ -1747,9 +1747,9 @@ Module Module1
                                                     End Try
                                                 Next
 
-                                                InstallCommand(StringTable.GetString180(), oSDistro, client, password, StringTable.GetString180(), stringaray)
+                                                InstallCommand(StringTable.GetString180(), oSDistro, client, password, StringTable.GetString180(), sudo)
 
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString181())
+                                                shellStream1.WriteLine(sudo & StringTable.GetString181())
                                                 response = ReadStream(shellStream1)
                                                 If response.Contains(StringTable.GetString124()) Then
                                                     shellStream1.WriteLine(password)
@@ -1762,7 +1762,7 @@ Module Module1
                                                 Dim CPU As Processor = Parselscpu(response, username)
                                                 ActiveDatabase.AddProcessor(CompId, CPU.Id_Processor, CPU.Name, CPU.Availability, CPU.Architecture, CPU.CpuStatus, CPU.CurrentClockSpeed, CPU.MaxClockSpeed, CPU.L2CacheSize, id_computer)
 
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString182())
+                                                shellStream1.WriteLine(sudo & StringTable.GetString182())
 
                                                 response = ReadStream(shellStream1)
 
@@ -1773,7 +1773,7 @@ Module Module1
                                                 Console.WriteLine(response)
                                                 Dim VGA As Video = ParselshwVGA(response, CompId)
                                                 ActiveDatabase.AddVideo(CompId, VGA.Name, Val(VGA.Ram), VGA.DriverVersion, VGA.DriverDate, id_computer)
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString183())
+                                                shellStream1.WriteLine(sudo & StringTable.GetString183())
                                                 response = ReadStream(shellStream1)
                                                 If response.Contains(StringTable.GetString124()) Then
                                                     shellStream1.WriteLine(password)
@@ -1795,7 +1795,7 @@ Module Module1
                                                 Next
 
                                                 ' Pull info Service
-                                                InstallCommand(StringTable.GetString185(), oSDistro, client, password, StringTable.GetString185(), stringaray)
+                                                InstallCommand(StringTable.GetString185(), oSDistro, client, password, StringTable.GetString185(), sudo)
 
                                                 shellStream1.WriteLine(StringTable.GetString186())
                                                 response = ReadStream(shellStream1)
@@ -1813,7 +1813,7 @@ Module Module1
                                                 'Fine info Service
 
                                                 ' Pull info Process
-                                                InstallCommand(StringTable.GetString187(), oSDistro, client, password, StringTable.GetString187(), stringaray)
+                                                InstallCommand(StringTable.GetString187(), oSDistro, client, password, StringTable.GetString187(), sudo)
 
                                                 shellStream1.WriteLine(StringTable.GetString188())
                                                 response = ReadStream(shellStream1)
@@ -1831,11 +1831,11 @@ Module Module1
                                                 Dim softwareList
 
                                                 If oSDistro = StringTable.GetString189() Or oSDistro = StringTable.GetString113() Then
-                                                    InstallCommand(StringTable.GetString190(), oSDistro, client, password, StringTable.GetString191(), stringaray)
-                                                    InstallCommand(StringTable.GetString190(), oSDistro, client, password, StringTable.GetString192(), stringaray)
+                                                    InstallCommand(StringTable.GetString190(), oSDistro, client, password, StringTable.GetString191(), sudo)
+                                                    InstallCommand(StringTable.GetString190(), oSDistro, client, password, StringTable.GetString192(), sudo)
 
 
-                                                    InstallCommand(StringTable.GetString193(), oSDistro, client, password, StringTable.GetString192(), stringaray)
+                                                    InstallCommand(StringTable.GetString193(), oSDistro, client, password, StringTable.GetString192(), sudo)
                                                     shellStream1.WriteLine(StringTable.GetString194())
                                                     response = ReadStream(shellStream1)
                                                     If response.Contains(StringTable.GetString124()) Then
@@ -1847,7 +1847,7 @@ Module Module1
                                                     softwareList = Parsedpkg(response, username)
                                                 Else
 
-                                                    InstallCommand(StringTable.GetString195(), oSDistro, client, password, StringTable.GetString195(), stringaray)
+                                                    InstallCommand(StringTable.GetString195(), oSDistro, client, password, StringTable.GetString195(), sudo)
                                                     shellStream1.WriteLine(StringTable.GetString196())
                                                     response = ReadStream(shellStream1)
                                                     softwareList = Parserpm(response, username)
@@ -1861,7 +1861,7 @@ Module Module1
                                             If oSDistro = StringTable.GetString117() Then
 
 
-                                                InstallCommand(StringTable.GetString197(), oSDistro, client, password, StringTable.GetString198(), stringaray)
+                                                InstallCommand(StringTable.GetString197(), oSDistro, client, password, StringTable.GetString198(), sudo)
                                                 Using shellStream1 As ShellStream = client.CreateShellStream(StringTable.GetString122(), 100, 60, 800, 600, 1024)
 
                                                     shellStream1.WriteLine(StringTable.GetString199())
@@ -1869,12 +1869,12 @@ Module Module1
 
                                                 End Using
                                             Else
-                                                InstallCommand(StringTable.GetString197(), oSDistro, client, password, StringTable.GetString200(), stringaray)
+                                                InstallCommand(StringTable.GetString197(), oSDistro, client, password, StringTable.GetString200(), sudo)
                                             End If
 
                                             Using shellStream1 As ShellStream = client.CreateShellStream(StringTable.GetString132(), 100, 60, 800, 600, 1024)
                                                 shellStream1.WriteLine(StringTable.GetString164())
-                                                shellStream1.WriteLine(stringaray & StringTable.GetString201())
+                                                shellStream1.WriteLine(sudo & StringTable.GetString201())
 
 
                                                 Dim response As String = ReadStream(shellStream1)
@@ -1943,13 +1943,13 @@ Module Module1
                         Next
 GetOutView:
                         If Not success_v1_v2 Then
-                            For Each passwords As String In stringamia
+                            For Each v3User As String In v3Users
 
                                 If couldping Then
                                     If Not success_v1_v2 Then
-                                        Console.WriteLine(Now & StringTable.GetString209() & passwords & StringTable.GetString210() & ip_address)
+                                        Console.WriteLine(Now & StringTable.GetString209() & v3User & StringTable.GetString210() & ip_address)
 
-                                        ScanHostSmnp(ip_address, passwords, SnmpVersion.Ver3, ListOfMIB)
+                                        ScanHostSmnp(ip_address, v3User, SnmpVersion.Ver3, ListOfMIB)
                                     End If
                                     If success_v1_v2 = True Then
 
@@ -2229,7 +2229,7 @@ GetOutVi:
 
 
     Public Function ScanHostSmnp(IP As String, comunity As String, Version As SnmpVersion, MIB As List(Of MIB)) As Boolean
-        Dim SeRussia As Integer = 13
+        Dim icon As Integer = 13
         Dim host = IP
         Dim community_string = comunity
         Dim stringa As New List(Of String)
@@ -2323,31 +2323,31 @@ GetOutVi:
 
                 If OIDCheck.ToLower = StringTable.GetString249() Then
                     Name = StringTable.GetString250()
-                    SeRussia = 10
+                    icon = 10
 
                 End If
 
                 If OIDCheck.ToLower.Contains(StringTable.GetString251()) Or ID_computer.ToLower.Contains(StringTable.GetString252()) Then
                     Name = StringTable.GetString253()
-                    SeRussia = 5
+                    icon = 5
 
                 End If
 
                 If OIDCheck.ToLower.Contains(StringTable.GetString254()) Then
                     Name = StringTable.GetString255()
-                    SeRussia = 12
+                    icon = 12
 
                 End If
 
                 If OIDCheck.ToLower.Contains(StringTable.GetString256()) And ID_computer.ToLower.Contains(StringTable.GetString257()) Then
                     Name = StringTable.GetString258()
-                    SeRussia = 4
+                    icon = 4
 
                 End If
                 If ID_computer.ToLower.Contains(StringTable.GetString259()) Or ID_computer.ToLower.Contains(StringTable.GetString260()) Or ID_computer.ToLower.Contains(StringTable.GetString261()) Then
 
                     Name = StringTable.GetString262()
-                    SeRussia = 9
+                    icon = 9
 
 
                 End If
@@ -2355,7 +2355,7 @@ GetOutVi:
                 If ID_computer.ToLower.Contains(StringTable.GetString263()) Or ID_computer.ToLower.Contains(StringTable.GetString264()) Or ID_computer.ToLower.Contains(StringTable.GetString265()) Or ID_computer.ToLower.Contains(StringTable.GetString266()) Then
 
                     Name = StringTable.GetString267()
-                    SeRussia = 3
+                    icon = 3
 
 
                 End If
@@ -2363,7 +2363,7 @@ GetOutVi:
                 If ID_computer.ToLower.Contains(StringTable.GetString268()) Or ID_computer.ToLower.Contains(StringTable.GetString269()) Or ID_computer.ToLower.Contains(StringTable.GetString270()) Or ID_computer.ToLower.Contains(StringTable.GetString271()) Or ID_computer.ToLower.Contains(StringTable.GetString272()) Or Description.ToLower.Contains(StringTable.GetString268()) Then
 
                     Name = StringTable.GetString273()
-                    SeRussia = 6
+                    icon = 6
 
 
                 End If
@@ -2371,7 +2371,7 @@ GetOutVi:
                 If ID_computer.ToLower.Contains(StringTable.GetString274()) Then
 
                     Name = StringTable.GetString275()
-                    SeRussia = 8
+                    icon = 8
 
 
                 End If
@@ -2381,7 +2381,7 @@ GetOutVi:
 
 
                     Name = StringTable.GetString277()
-                    SeRussia = 0
+                    icon = 0
 
                 End If
 
@@ -2389,7 +2389,7 @@ GetOutVi:
                 If ID_computer.ToLower.Contains(StringTable.GetString278()) Or ID_computer.ToLower.Contains(StringTable.GetString279()) Then
 
                     Name = StringTable.GetString280()
-                    SeRussia = 2
+                    icon = 2
 
 
                 End If
@@ -2397,19 +2397,19 @@ GetOutVi:
                 If ID_computer.ToLower.Contains(StringTable.GetString281()) Or ID_computer.ToLower.Contains(StringTable.GetString282()) Then
 
                     Name = StringTable.GetString280()
-                    SeRussia = 7
+                    icon = 7
 
                 End If
 
                 If ID_computer.ToLower.Contains(StringTable.GetString283()) Or ID_computer.ToLower.Contains(StringTable.GetString284()) Then
 
                     Name = StringTable.GetString285()
-                    SeRussia = 11
+                    icon = 11
 
                 End If
                 If ID_computer.ToLower.Contains(StringTable.GetString286()) Or ID_computer.ToLower.Contains(StringTable.GetString287()) Or Description.ToLower.Contains(StringTable.GetString286()) Or Description.ToLower.Contains(StringTable.GetString287()) Then
 
-                    SeRussia = 14
+                    icon = 14
 
                 End If
             Next
@@ -2419,7 +2419,7 @@ GetOutVi:
             End If
 
             If Description.Length > 0 Then
-                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, SeRussia, host)
+                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, icon, host)
 
             End If
 
@@ -2766,11 +2766,11 @@ GetOutVi:
             If Name = StringTable.GetString55() And risultato = True Then
 
                 Name = StringTable.GetString273()
-                SeRussia = 6
+                icon = 6
                 If Trim(Description).ToString.Length() = 0 Then
                     Description = IP
                 End If
-                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, SeRussia, host)
+                ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, icon, host)
 
             End If
 
