@@ -1442,7 +1442,7 @@ Module Module1
             Exit Sub
         End If
         Dim community_string = ActiveDatabase.GetLoginAuthSNMP()
-        Dim Credential_String = ActiveDatabase.GetCredentiaByTpy((Encryptor.AES_Encrypt(StringTable.GetString147(), pippa)))
+        Dim Credential_String = ActiveDatabase.GetCredentiaByTpy(Encryptor.AES_Encrypt(StringTable.GetString147(), pippa))
         Dim v3UserRows = ActiveDatabase.GetTabVar(StringTable.GetString148(), Nothing, Nothing, Nothing)
 
 
@@ -1456,8 +1456,7 @@ Module Module1
             poller_occupato = True
             Try
 
-            Dim Arr As List(Of TabVar) = New List(Of TabVar)
-            Arr = ActiveDatabase.GetTabVar(StringTable.GetString149(), StringTable.GetString150(), Nothing, Nothing)
+            Dim Arr As List(Of TabVar) = ActiveDatabase.GetTabVar(StringTable.GetString149(), StringTable.GetString150(), Nothing, Nothing)
             If Arr.Count = 0 Then
                 Console.WriteLine(StringTable.GetString151())
             End If
@@ -2010,18 +2009,18 @@ GetOutVi:
 
             If v(0) = StringTable.GetString217() Then
                 If v(2) = StringTable.GetString218() Then
-                    cp = New AESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(v((4))), ap)
+                    cp = New AESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(v(4)), ap)
 
 
                 End If
                 If v(2) = StringTable.GetString219() Then
-                    cp = New DESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(v((4))), ap)
+                    cp = New DESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(v(4)), ap)
 
 
                 End If
 
                 If v(2) = StringTable.GetString220() Then
-                    cp = New AES256PrivacyProvider(New Lextm.SharpSnmpLib.OctetString(v((4))), ap)
+                    cp = New AES256PrivacyProvider(New Lextm.SharpSnmpLib.OctetString(v(4)), ap)
 
 
                 End If
@@ -2052,7 +2051,6 @@ GetOutVi:
                 If response.Pdu.ErrorStatus.ToInt32() <> 0 Then
                     Throw ErrorException.Create(StringTable.GetString221(), Net.IPAddress.Parse(host), response)
                 End If
-                Dim variables2 = response.Pdu.Variables(0)
                 Dim oid3 = New SnmpSharpNet.Oid(item2.ToString())
                 dizzionario.Add(oid3, response.Pdu.Variables(0).Data.ToString())
 
@@ -2063,7 +2061,7 @@ GetOutVi:
 
             Next
         Catch ex As Exception
-            Console.WriteLine(Now() & StringTable.GetString225() & ex.Message.ToString)
+            Console.WriteLine(Now() & StringTable.GetString225() & ex.Message)
             Return dizzionario
         End Try
 
@@ -2091,7 +2089,6 @@ GetOutVi:
                     Throw ErrorException.Create(StringTable.GetString221(), Net.IPAddress.Parse(host), response)
                 End If
                 If response.Pdu.Variables(0).Data.ToString() <> StringTable.GetString226() Then
-                    Dim result = response.Pdu.Variables(0)
                     Try
                         Dim oid3 = New SnmpSharpNet.Oid(item2.ToString())
                         dizzionario.Add(oid3, response.Pdu.Variables(0).Data.ToString())
@@ -2105,7 +2102,7 @@ GetOutVi:
 
             Next
         Catch ex As Exception
-            Console.WriteLine(Now() & StringTable.GetString225() & ex.Message.ToString)
+            Console.WriteLine(Now() & StringTable.GetString225() & ex.Message)
             Return dizzionario
         End Try
 
@@ -2280,7 +2277,7 @@ GetOutVi:
                     object_identifier = NamingSnmp.Replace(StringTable.GetString237(), StringTable.GetString0()).Split("."c)(0)
 
                     If IsNumeric(object_identifier) Then
-                        OIDCheck = CType(ActiveDatabase.GetOIDDescription(object_identifier), String)
+                        OIDCheck = ActiveDatabase.GetOIDDescription(object_identifier)
                     Else
                         OIDCheck = StringTable.GetString0()
 
@@ -2296,7 +2293,7 @@ GetOutVi:
                     If ID_computer.StartsWith(StringTable.GetString242()) Then
                         Dim ar_dot = ID_computer.Split("."c)
                         If ar_dot.Count >= 10 Then
-                            OIDCheck = CType(ActiveDatabase.GetOIDDescription(ar_dot(6)), String)
+                            OIDCheck = ActiveDatabase.GetOIDDescription(ar_dot(6))
                         End If
 
                     End If
@@ -2767,7 +2764,7 @@ GetOutVi:
 
                 Name = StringTable.GetString273()
                 icon = 6
-                If Trim(Description).ToString.Length() = 0 Then
+                If Trim(Description).Length() = 0 Then
                     Description = IP
                 End If
                 ActiveDatabase.AddSMNP(NamingSnmp, Description.ToUpper, object_identifier, OIDCheck, ID_computer, uptime, contact, location, Name, icon, host)
