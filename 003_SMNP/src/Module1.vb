@@ -2822,12 +2822,12 @@ GetOutVi:
 
 
     Private Function ToInt(addr As String) As Long
-        Dim reversedIPAsUInt As Object
+        Dim reversedIPAsUInt As Long
         Try
 
-            Dim address As Object = Net.IPAddress.Parse(addr).Address
-            Dim Valore As Object = BitConverter.ToInt32(BitConverter.GetBytes(address), 0)
-            Dim reversedIP As Object = Net.IPAddress.HostToNetworkOrder(Valore)
+            Dim address As Long = Net.IPAddress.Parse(addr).Address
+            Dim Valore As Integer = BitConverter.ToInt32(BitConverter.GetBytes(address), 0)
+            Dim reversedIP As Integer = Net.IPAddress.HostToNetworkOrder(Valore)
             reversedIPAsUInt = CLng(BitConverter.ToUInt32(BitConverter.GetBytes(reversedIP), 0))
 
         Catch ex As Exception
