@@ -1,17 +1,17 @@
 ' String values of the SMNP console program (Module1.vb), one function per string it uses.
-' Each value is worked out from what Module1 does with it: console messages, Linux shell commands run over SSH
+' The values are what Module1 uses: console messages, Linux shell commands run over SSH
 ' and the keys its Parse* functions look for in their output, SNMP OIDs, SQL fragments and TabVar codes of the store,
 ' the key-derivation parts (the same key as Database's). Plain values: nothing here is encoded.
 Namespace Global.Localization
 
     Public Class StringTable
 
-        ' Empty string (also the key-derivation A part, PLAN.md)
+        ' Empty string (also the key-derivation A part)
         Public Shared Function GetString0() As String
             Return ""
         End Function
 
-        ' Key derivation (PLAN.md): tocco
+        ' Key derivation: tocco
         Public Shared Function GetString1() As String
             Return "k3Y"
         End Function
