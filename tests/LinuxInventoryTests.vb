@@ -124,9 +124,9 @@ Public Class LinuxInventoryTests
         Dim phy = Rows("SELECT FriendlyName, MediaType, SerialNumber, FirmwareVersion, Size FROM PhysicalDisk ORDER BY Id")
         Assert.Equal({"QEMU HARDDISK", "HDD", "QM00005", "2.5+", "4000"}, phy(0).Values.ToArray())
         Assert.Equal({"Samsung SSD 870 EVO 1TB", "SSD"}, {phy(1)("FriendlyName"), phy(1)("MediaType")})
-        Assert.Equal(2048.0, Run("ConvertMBtoGB", "2G"))
-        Assert.Equal(12.0, Run("ConvertMBtoGB", "12MB"))
-        Assert.Equal(0.0, Run("ConvertMBtoGB", "-"))
+        Assert.Equal(2048.0, Run("ConvertToMB", "2G"))
+        Assert.Equal(12.0, Run("ConvertToMB", "12MB"))
+        Assert.Equal(0.0, Run("ConvertToMB", "-"))
     End Sub
 
     ' nmcli device show: eth0 and lo carry IPv4; ifb0/ifb1 carry none and are left out.

@@ -395,7 +395,7 @@ Module Module1
         Return New Video(Id_Computer, RAM, 0, nome, StringTable.GetString20(), thetime)
     End Function
 
-    Public Function ConvertMBtoGB(value As String) As Double
+    Public Function ConvertToMB(value As String) As Double
         If value.Contains(StringTable.GetString58()) Then
             value = value.Replace(StringTable.GetString58(), StringTable.GetString0())
             Return CDbl(value)
@@ -457,9 +457,9 @@ Module Module1
 
             Dim elementi As String() = Split(riga, StringTable.GetString44())
             Nome_disco = elementi(6) + StringTable.GetString71() + elementi(1)
-            dimensione_disco = ConvertMBtoGB(elementi(2))
+            dimensione_disco = ConvertToMB(elementi(2))
 
-            spazio_libero_disco = ConvertMBtoGB(elementi(3))
+            spazio_libero_disco = ConvertToMB(elementi(3))
 
             If Nome_disco <> StringTable.GetString20() And dimensione_disco <> StringTable.GetString20() And spazio_libero_disco <> StringTable.GetString20() And dimensione_disco <> StringTable.GetString6() Then
                 Dim dis As New Disk(Id_Computer, Escape(Nome_disco), dimensione_disco, spazio_libero_disco, thetime)

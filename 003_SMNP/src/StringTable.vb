@@ -253,7 +253,7 @@ Namespace Global.Localization
             Return "depth="
         End Function
 
-        ' ConvertMBtoGB units (df -BM prints sizes as 1234M)
+        ' ConvertToMB units (df -BM prints sizes as 1234M)
         Public Shared Function GetString58() As String
             Return "MB"
         End Function
