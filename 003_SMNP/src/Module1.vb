@@ -1928,7 +1928,7 @@ Module Module1
                                 If success_v1_v2 = True Then
                                     Console.WriteLine(Now & StringTable.GetString207() & "****" & StringTable.GetString206() & ip_address)
 
-                                    GoTo GetOutView
+                                    GoTo V1V2ScanDone
 
                                 End If
 
@@ -1940,7 +1940,7 @@ Module Module1
                                 End If
                             End If
                         Next
-GetOutView:
+V1V2ScanDone:
                         If Not success_v1_v2 Then
                             For Each v3User As String In v3Users
 
@@ -1955,14 +1955,14 @@ GetOutView:
                                         Console.WriteLine(Now & StringTable.GetString207() & "****" & StringTable.GetString210() & ip_address)
 
 
-                                        GoTo GetOutVi
+                                        GoTo V3ScanDone
                                     End If
                                 End If
 
                             Next
                         End If
 
-GetOutVi:
+V3ScanDone:
                     End If
                     pos = pos + 1
                 Next
