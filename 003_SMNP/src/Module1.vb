@@ -1441,7 +1441,7 @@ Module Module1
             Console.ReadKey()
             Exit Sub
         End If
-        Dim community_string = ActiveDatabase.GetLoginAuthSNMP()
+        Dim communities = ActiveDatabase.GetLoginAuthSNMP()
         Dim Credential_String = ActiveDatabase.GetCredentiaByTpy(Encryptor.AES_Encrypt(StringTable.GetString147(), pippa))
         Dim v3UserRows = ActiveDatabase.GetTabVar(StringTable.GetString148(), Nothing, Nothing, Nothing)
 
@@ -1917,7 +1917,7 @@ Module Module1
 
 
                         p = StringTable.GetString0()
-                        For Each passkey_v1_v2 In community_string
+                        For Each passkey_v1_v2 In communities
 
 
                             If couldping Then
