@@ -1,5 +1,5 @@
 ''' <summary>
-''' Strings of Database.13: creation of the store (SQLite file or SQL Server catalog), SQL Server
+''' Strings of Database.StoreCreation: creation of the store (SQLite file or SQL Server catalog), SQL Server
 ''' connection string parts, the first configuration and its defaults, the login list queries,
 ''' and messages. The SQLite connection string itself comes from Database.GetConnectionString.
 ''' Table and column names follow the store's schema (Create_Table).
@@ -19,7 +19,7 @@ Public Class AppStrings
     Public Shared ReadOnly Property SnmpLoginError As String = "Error while reading the SNMP credentials."
     Public Shared ReadOnly Property TpyLoginError As String = "Error while reading the credential types."
 
-    ' ---- Folder under the program folder (also used by Database.12: "/data/testindb.txt").
+    ' ---- Folder under the program folder (also used by Database.UsersAndLogins: "/data/testindb.txt").
     Public Shared ReadOnly Property DataFolder As String = "/data"
 
     ' ---- SQL Server connection string parts.

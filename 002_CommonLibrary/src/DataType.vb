@@ -133,7 +133,7 @@ Namespace ITAssetTool.DataType
                 Return ComputerName
             End Get
         End Property
-        ''' <summary>database.16 hands this to UpdateNotApproved, which finds the computer by its serial number.</summary>
+        ''' <summary>Database.Approval hands this to UpdateNotApproved, which finds the computer by its serial number.</summary>
         Public ReadOnly Property Hostname As Object
             Get
                 Return Serial

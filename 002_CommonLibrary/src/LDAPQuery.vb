@@ -1,8 +1,8 @@
 ''' <summary>
-''' Strings of Database.12 (logins and credentials), which reaches them as bare names through
+''' Strings of Database.UsersAndLogins (logins and credentials), which reaches them as bare names through
 ''' its `Imports CommonLibrary.LDAPQuery`. Table and column names follow the store's schema
 ''' (IAT_Credential). A file-level import outranks the project-level Microsoft.VisualBasic import,
-''' so `val` here wins over Conversion.Val inside Database.12 only.
+''' so `val` here wins over Conversion.Val inside Database.UsersAndLogins only.
 ''' </summary>
 Public Class LDAPQuery
 

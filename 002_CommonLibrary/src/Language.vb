@@ -1,10 +1,10 @@
 Namespace [Shared]
 
     ''' <summary>
-    ''' Strings of Database.5 (inventory of computers, connected hosts, video, network, displays, MIB entries),
+    ''' Strings of Database.ComputerInventory (inventory of computers, connected hosts, video, network, displays, MIB entries),
     ''' used there as Language.X through its Imports CommonLibrary.Shared. Column and table names follow the store's
     ''' schema; the dictionary keys passed to AddParameters are the column names, the SQL names them as @Column.
-    ''' SQL that Database.5 builds by concatenation is given as the pieces between the values it concatenates.
+    ''' SQL that Database.ComputerInventory builds by concatenation is given as the pieces between the values it concatenates.
     ''' </summary>
     Public Class Language
 
@@ -341,7 +341,7 @@ End Namespace
 Namespace ITAssetTool
 
     ''' <summary>
-    ''' Strings of Database.5 written as ITAssetTool.Language.X: the start of the DELETE statements that remove a
+    ''' Strings of Database.ComputerInventory written as ITAssetTool.Language.X: the start of the DELETE statements that remove a
     ''' connected host and a stored credential; the caller appends the escaped name and the closing quote.
     ''' </summary>
     Public Class Language

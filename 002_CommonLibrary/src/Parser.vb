@@ -1,7 +1,7 @@
 Namespace ITAssetTool
 
     ''' <summary>
-    ''' Strings of database.16 (software approval, mass approval, new process/software checks), used there as bare
+    ''' Strings of Database.Approval (software approval, mass approval, new process/software checks), used there as bare
     ''' names through its Imports CommonLibrary.ITAssetTool.Parser. As members of an imported type, SELECT, EMPTY, SPACE
     ''' and VERSION out-rank System.Data.Select, System.Empty, Strings.Space and System.Version.
     ''' The WHERE clauses are built as Column = 'value' AND ...: EQUAL opens the quote, AND closes and reopens it, and
