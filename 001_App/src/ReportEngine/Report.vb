@@ -231,7 +231,7 @@ Public Class Report
     ''' does that before calling it.
     ''' </summary>
     Function elabora_report(ByVal print_option As Integer) As List(Of ITAssetTool.DataType.ReportSoftware)
-        Dim reports = New List(Of ITAssetTool.DataType.ReportSoftware)
+        Dim cic = New List(Of ITAssetTool.DataType.ReportSoftware)
         Dim changes = New List(Of ITAssetTool.DataType.ReportSoftware)
         ' filtro starts from GetText41. Exclusions are only appended when that start value differs
         ' from GetText0.
@@ -531,7 +531,7 @@ Public Class Report
                     ' This Add sits outside the short-mode check. In short mode a monitored
                     ' software therefore still lands in the returned list even when no tab entries
                     ' were written for it.
-                    reports.Add(changes(0)) 'Always One
+                    cic.Add(changes(0)) 'Always One
                     ' With destinatario set, dashboard rows are made for both new and removed
                     ' installs. Otherwise print_option 0 makes rows for new installs only, and any
                     ' other value, including 2, makes rows for removals only.
@@ -602,7 +602,7 @@ Public Class Report
         Console.WriteLine(Now & TextResources.GetText80())
         Logger.Log(Logger.ErrorLevel.INFORMATION, TextResources.GetText81(), 0)
 
-        Return reports
+        Return cic
 
     End Function
     ''' <summary>
@@ -719,7 +719,7 @@ Public Class Report
                 Dim nomesoft As String
                 Dim nomevendor As String
                 Dim Version As String
-                Dim pcList As List(Of ITAssetTool.DataType.Computer)
+                Dim Monitor As List(Of ITAssetTool.DataType.Computer)
                 For Each reportSoftware As ITAssetTool.DataType.ReportSoftware In changesSoftware
 
                     ' Nothing values become GetText0, and text is cut to 48, 22 and 15 characters.
@@ -735,21 +735,21 @@ Public Class Report
                     ' 0 lists computers with new installs, 1 those with removals, and 2 those with
                     ' the software currently installed. Any other value leaves the list empty, and
                     ' the software is skipped.
-                    pcList = New List(Of ITAssetTool.DataType.Computer)
+                    Monitor = New List(Of ITAssetTool.DataType.Computer)
                     If print_option = 0 Then
-                        pcList = reportSoftware.GetInstallListPC()
+                        Monitor = reportSoftware.GetInstallListPC()
                     End If
                     If print_option = 1 Then
 
-                        pcList = reportSoftware.GetRemovedListPC()
+                        Monitor = reportSoftware.GetRemovedListPC()
                     End If
 
                     If print_option = 2 Then
-                        pcList = reportSoftware.GetCurrentlyInstallListPC()
+                        Monitor = reportSoftware.GetCurrentlyInstallListPC()
                     End If
 
                     ' Software with no computers for the chosen option produces no rows at all.
-                    If pcList.Count > 0 Then
+                    If Monitor.Count > 0 Then
                         row.Format.Font.Size = 8
 
                         ' Labels go into the current row, which is either the initial empty row or
@@ -852,8 +852,8 @@ Public Class Report
                             rowpc.Cells(5).AddParagraph().AddFormattedText(TextResources.GetText101(), TextFormat.Bold)
                         End If
 
-                        ' One row per computer in pcList.
-                        For Each pcs In pcList
+                        ' One row per computer in Monitor.
+                        For Each pcs In Monitor
                             ' Any computer row means the report has content, which allows the mail
                             ' at the end.
                             err = True
@@ -1358,8 +1358,8 @@ Public Class Report
 
                         ' In user mode, each computer's last user is counted once per entry,
                         ' compared against every user stored so far.
-                        Dim samComputers = db.GetResulSAM(TextResources.GetText144() & Software.Id_Software & TextResources.GetText145())
-                        For Each pc In samComputers
+                        Dim resulp = db.GetResulSAM(TextResources.GetText144() & Software.Id_Software & TextResources.GetText145())
+                        For Each pc In resulp
                             Dim Stopped = False
                             Dim User = db.Get_Last_User_Used_a_Computer(pc.Id)
                             For Each usertored In listauser
@@ -1413,9 +1413,9 @@ Public Class Report
                 ' Any multiplier other than GetText0 is converted to Integer, so a non-numeric
                 ' value throws here.
                 If Not sam.Multiplier = TextResources.GetText0() Then mult = sam.Multiplier
-                Dim references = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
+                Dim providel = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
                 newsft = 0
-                For Each provide In references
+                For Each provide In providel
                     ' A provision counts if it has not expired (Expry at or after now in epoch
                     ' time) or if it has a purchase cost, so paid perpetual licences always count.
                     If provide.Expry >= ManagementDate.DateTimeToEpoch(Now) Or provide.PurcahaseCost > 0 Then
@@ -1447,30 +1447,30 @@ Public Class Report
                     totali = TextResources.GetText150()
                     meno = TextResources.GetText150()
                 End If
-                Dim samName = TextResources.GetText149() & sam.Name
-                Dim samType = TextResources.GetText149() & sam.Type
+                Dim nomset = TextResources.GetText149() & sam.Name
+                Dim typett = TextResources.GetText149() & sam.Type
                 Dim price = TextResources.GetText149() & precount
                 ' The suffix GetText151 is added only when the amount's text has no comma. For
                 ' example, 12 gets it, but 12,5 in a comma-decimal culture does not.
                 If precount.ToString.Split(",").Length < 2 Then price = precount & TextResources.GetText151()
-                Dim maintenanceText As String = premount
+                Dim mens As String = premount
 
-                If premount.ToString.Split(",").Length < 2 Then maintenanceText = premount & TextResources.GetText151()
+                If premount.ToString.Split(",").Length < 2 Then mens = premount & TextResources.GetText151()
 
                 ' The two cost cells are right-aligned.
                 row.Cells(2).Format.Alignment = ParagraphAlignment.Right
                 row.Cells(3).Format.Alignment = ParagraphAlignment.Right
 
                 ' Names longer than 50 characters are cut to 50 and followed by GetText152.
-                If samName.Length > 50 Then
+                If nomset.Length > 50 Then
 
-                    row.Cells(0).AddParagraph().AddFormattedText(Microsoft.VisualBasic.Left(samName, 50) & TextResources.GetText152(), TextFormat.NotBold) 'Name SAM
+                    row.Cells(0).AddParagraph().AddFormattedText(Microsoft.VisualBasic.Left(nomset, 50) & TextResources.GetText152(), TextFormat.NotBold) 'Name SAM
                 Else
-                    row.Cells(0).AddParagraph().AddFormattedText(samName, TextFormat.NotBold) 'Name SAM
+                    row.Cells(0).AddParagraph().AddFormattedText(nomset, TextFormat.NotBold) 'Name SAM
                 End If
-                row.Cells(1).AddParagraph().AddFormattedText(samType, TextFormat.NotBold) 'TYPE human
+                row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(maintenanceText, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(mens.ToString, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 ' A numeric negative remainder is shown in red; anything else, including the
@@ -1511,12 +1511,12 @@ Public Class Report
                     Next
 
                 End If
-                Dim references = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
+                Dim providel = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
                 newsft = 0
                 newin = 0
                 precount = 0
                 premount = 0
-                For Each provide In references
+                For Each provide In providel
                     If provide.Expry >= ManagementDate.DateTimeToEpoch(Now) Or provide.PurcahaseCost > 0 Then
                         If provide.NotCount = False Then newsft += provide.Qty
                         precount += provide.PurcahaseCost
@@ -1543,13 +1543,13 @@ Public Class Report
                     totali = TextResources.GetText150()
                     meno = TextResources.GetText150()
                 End If
-                Dim samName = TextResources.GetText149() & sam.Name
-                Dim samType = TextResources.GetText149() & sam.Type
+                Dim nomset = TextResources.GetText149() & sam.Name
+                Dim typett = TextResources.GetText149() & sam.Type
                 Dim price = TextResources.GetText149() & precount
                 If precount.ToString.Split(",").Length < 2 Then price = precount & TextResources.GetText151()
-                Dim maintenanceText As String = premount
+                Dim mens As String = premount
 
-                If premount.ToString.Split(",").Length < 2 Then maintenanceText = premount & TextResources.GetText151()
+                If premount.ToString.Split(",").Length < 2 Then mens = premount & TextResources.GetText151()
 
 
                 ' totali is recomputed after the branch. The total cell therefore always shows
@@ -1559,10 +1559,10 @@ Public Class Report
                 row.Cells(3).Format.Alignment = ParagraphAlignment.Right
 
                 ' Unlike the software branch, the name is written without the 50-character cut.
-                row.Cells(0).AddParagraph().AddFormattedText(samName, TextFormat.NotBold) 'Name SAM
-                row.Cells(1).AddParagraph().AddFormattedText(samType, TextFormat.NotBold) 'TYPE human
+                row.Cells(0).AddParagraph().AddFormattedText(nomset, TextFormat.NotBold) 'Name SAM
+                row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(maintenanceText, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(mens.ToString, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 If IsNumeric(meno) Then
@@ -1813,8 +1813,8 @@ Public Class Report
     Sub docToPDF_Process(destination As String)
 
         Dim filtro = TextResources.GetText0()
-        Dim document1 = New Document
-        Dim sec = document1.AddSection()
+        Dim PDff = New Document
+        Dim sec = PDff.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.PageFormat = PageFormat.A4
         sec.PageSetup.HorizontalPageBreak = True
@@ -1929,7 +1929,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = document1
+        renderer.Document = PDff
         renderer.RenderDocument()
 
 
@@ -1960,8 +1960,8 @@ Public Class Report
         Logger.Log(Logger.ErrorLevel.INFORMATION, TextResources.GetText169(), 0)
 
         Dim filtro = TextResources.GetText0()
-        Dim document1 = New Document
-        Dim sec = document1.AddSection()
+        Dim PDff = New Document
+        Dim sec = PDff.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.PageFormat = PageFormat.A4
         sec.PageSetup.Orientation = Orientation.Portrait
@@ -2096,7 +2096,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = document1
+        renderer.Document = PDff
         renderer.RenderDocument()
 
 
@@ -2126,8 +2126,8 @@ Public Class Report
     Sub DocToPDF_Audit(filter, destination)
 
 
-        Dim document1 = New Document
-        Dim sec = document1.AddSection()
+        Dim PDff = New Document
+        Dim sec = PDff.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.Orientation = Orientation.Portrait
         sec.PageSetup.PageFormat = PageFormat.A4
@@ -2275,7 +2275,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = document1
+        renderer.Document = PDff
         renderer.RenderDocument()
 
 
