@@ -2,7 +2,7 @@ Imports CommonLibrary.ITAssetTool.DataType
 
 Namespace ReportEngine
     ''' <summary>
-    ''' The members that Report reads and its first-commit file does not declare. A caller fills
+    ''' The members that Report reads and Report.vb does not declare. A caller fills
     ''' the fields it needs on a Report instance and then calls one of the docToPDF_* methods:
     ''' the Populated* collections hold the rows a report lists (DataType objects as Database's
     ''' Get* calls return them, arrays or lists), and the String fields hold the filter text that
