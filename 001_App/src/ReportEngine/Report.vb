@@ -110,26 +110,26 @@ Public Class Report
             ' ToMessageBody builds the MIME body from the builder as it stands now. The attachment
             ' therefore has to be added before this line to be included.
             message.Body = bodyBuilder.ToMessageBody()
-            Using SmpClient As New SmtpClient
+            Using client As New SmtpClient
                 Try
                     ' MailKit uses LocalDomain as the host name in its EHLO greeting. Here it is
                     ' taken from the configured Domain_AD.
-                    SmpClient.LocalDomain = conf.Domain_AD
+                    client.LocalDomain = conf.Domain_AD
                     ' With SSLTSL set, MailKit's Auto option picks SSL on connect for port 465 and
                     ' STARTTLS when the server offers it on other ports. Without it, the
                     ' connection stays plain.
                     Dim secureSocket = If(conf.SSLTSL, MailKit.Security.SecureSocketOptions.Auto, MailKit.Security.SecureSocketOptions.None)
                     ' Int truncates the configured port. A non-numeric value throws here, which
                     ' the inner Catch logs, and no mail is sent.
-                    SmpClient.Connect(conf.SmtpServer, Int(conf.SmtpPort), secureSocket)
+                    client.Connect(conf.SmtpServer, Int(conf.SmtpPort), secureSocket)
                     ' Authentication is skipped entirely when no SMTP user is configured.
                     ' SmtpPassword is stored encrypted and only decrypted here with the derived
                     ' key.
                     If Not String.IsNullOrEmpty(conf.SmtpUser) Then
-                        Dim PasswordSTMP As String = (New AES_Encryptor).AES_Decrypt(conf.SmtpPassword, keyBase)
-                        SmpClient.Authenticate(conf.SmtpUser, PasswordSTMP)
+                        Dim smtpPassword As String = (New AES_Encryptor).AES_Decrypt(conf.SmtpPassword, keyBase)
+                        client.Authenticate(conf.SmtpUser, smtpPassword)
                     End If
-                    SmpClient.Send(message)
+                    client.Send(message)
 
                     ' The INFORMATION entry is written only after Send returns without an
                     ' exception, so it marks a successful hand-off to the server.
@@ -142,7 +142,7 @@ Public Class Report
                 Finally
                     ' Sends QUIT only if a connection was actually opened. The Using block then
                     ' disposes the client whether or not the send worked.
-                    If SmpClient.IsConnected Then SmpClient.Disconnect(True)
+                    If client.IsConnected Then client.Disconnect(True)
                 End Try
             End Using
 
@@ -266,7 +266,7 @@ Public Class Report
             Console.WriteLine(Now & TextResources.GetText51())
             Return Nothing
         End If
-        Dim allDasboard = New List(Of ITAssetTool.DataType.DASHBOARD)
+        Dim allDashboard = New List(Of ITAssetTool.DataType.DASHBOARD)
         ' This connection is passed to every GetChanges call in the loop and is closed only after
         ' the loop ends.
         Dim ConPC = db.GetDBMemoryBackupConnection()
@@ -542,21 +542,21 @@ Public Class Report
                             ' item, the software id, the GetText75 marker and the current epoch
                             ' time. These rows are stored only after the loop.
                             Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c2, TextResources.GetText74(), CallType.Get), changes(0).Id_Software, TextResources.GetText75(), ManagementDate.DateTimeToEpoch(Now))
-                            allDasboard.Add(dash)
+                            allDashboard.Add(dash)
                         Next
                         For Each c1 In changes(0).Removed
 
                             ' Removal rows use the GetText76 property and the GetText10 marker
                             ' instead.
                             Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c1, TextResources.GetText76(), CallType.Get), changes(0).Id_Software, TextResources.GetText10(), ManagementDate.DateTimeToEpoch(Now))
-                            allDasboard.Add(dash)
+                            allDashboard.Add(dash)
                         Next
                     Else
                         If print_option = 0 Then
                             For Each c2 In changes(0).NewInstall
                                 Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c2, TextResources.GetText74(), CallType.Get), changes(0).Id_Software, TextResources.GetText75(), ManagementDate.DateTimeToEpoch(Now))
 
-                                allDasboard.Add(dash)
+                                allDashboard.Add(dash)
                             Next
                         Else
                             For Each c1 In changes(0).Removed
@@ -564,7 +564,7 @@ Public Class Report
 
                                 Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c1, TextResources.GetText76(), CallType.Get), changes(0).Id_Software, TextResources.GetText10(), ManagementDate.DateTimeToEpoch(Now))
 
-                                allDasboard.Add(dash)
+                                allDashboard.Add(dash)
                             Next
 
                         End If
@@ -588,7 +588,7 @@ Public Class Report
         ' The backup connection is closed before the collected dashboard rows are written in one
         ' AddDashboardIfNotExists call.
         db.CloseConnection(ConPC)
-        db.AddDashboardIfNotExists(allDasboard)
+        db.AddDashboardIfNotExists(allDashboard)
         ' Waits 15 seconds before the status entry and filter variables are removed. The entry
         ' checked at the start of this method therefore stays visible that long after the
         ' dashboards are written.
@@ -1362,8 +1362,8 @@ Public Class Report
                         For Each pc In resulp
                             Dim Stopped = False
                             Dim User = db.Get_Last_User_Used_a_Computer(pc.Id)
-                            For Each usertored In listauser
-                                If usertored = User Then
+                            For Each storedUser In listauser
+                                If storedUser = User Then
                                     Stopped = True
                                     Exit For
                                 End If
@@ -1382,8 +1382,8 @@ Public Class Report
 
                             For Each c In obj
                                 Dim Stopped = False
-                                For Each usertored In listauser
-                                    If usertored = CallByName(c, TextResources.GetText18(), CallType.Get) Then
+                                For Each storedUser In listauser
+                                    If storedUser = CallByName(c, TextResources.GetText18(), CallType.Get) Then
                                         Stopped = True
                                         Exit For
                                     End If
