@@ -347,7 +347,7 @@ Public Class Report
             db.AddTabVar(TextResources.GetText47(), TextResources.GetText62(), 0)
         End If
         Logger.Log(Logger.ErrorLevel.INFORMATION, TextResources.GetText63(), 0)
-        Dim percent = 0
+        Dim processed = 0
         db.UpdateTabVar(TextResources.GetText47(), TextResources.GetText48(), TextResources.GetText64(), TextResources.GetText0())
         ' compareValue(0).Value picks between short recording, where only software with new or
         ' removed installs is written, and full recording. It is read inside the loop without a
@@ -576,13 +576,13 @@ Public Class Report
 
             ' The console and log line show the zero-based position against Count - 1. With four
             ' items it reads 0 up to 3 of 3.
-            Console.WriteLine(Now & TextResources.GetText77() & percent & TextResources.GetText78() & allsoftware.Count - 1)
-            Logger.Log(Logger.ErrorLevel.LOW, TextResources.GetText79() & percent & TextResources.GetText78() & allsoftware.Count - 1, 0)
-            percent += 1
+            Console.WriteLine(Now & TextResources.GetText77() & processed & TextResources.GetText78() & allsoftware.Count - 1)
+            Logger.Log(Logger.ErrorLevel.LOW, TextResources.GetText79() & processed & TextResources.GetText78() & allsoftware.Count - 1, 0)
+            processed += 1
 
             ' Progress is stored as a floored percentage after each software. With 3 items it goes
             ' 33, 66, 100; with 4 items it goes 25, 50, 75, 100.
-            db.UpdateTabVar(TextResources.GetText47(), TextResources.GetText62(), Int(percent / allsoftware.Count * 100), TextResources.GetText0())
+            db.UpdateTabVar(TextResources.GetText47(), TextResources.GetText62(), Int(processed / allsoftware.Count * 100), TextResources.GetText0())
         Next
 
         ' The backup connection is closed before the collected dashboard rows are written in one
@@ -630,9 +630,9 @@ Public Class Report
         ' storeNomeSFT reads the same GetText56 variable as elabora_report's mode switch. A
         ' missing variable leaves it False, which selects the name-keyed layout.
         If tabvar.Count > 0 Then storeNomeSFT = tabvar(0).Value
-        ' err becomes True only when a computer row is written. It is the gate for sending the
+        ' wroteRows becomes True only when a computer row is written. It is the gate for sending the
         ' mail at the end.
-        Dim err = False
+        Dim wroteRows = False
         Dim num = ProcessCount(TextResources.GetText82())
         ' When ProcessCount reports more than one GetText82 process, the status entry is removed
         ' and nothing is built.
@@ -719,7 +719,7 @@ Public Class Report
                 Dim nomesoft As String
                 Dim nomevendor As String
                 Dim Version As String
-                Dim Monitor As List(Of ITAssetTool.DataType.Computer)
+                Dim computers As List(Of ITAssetTool.DataType.Computer)
                 For Each reportSoftware As ITAssetTool.DataType.ReportSoftware In changesSoftware
 
                     ' Nothing values become GetText0, and text is cut to 48, 22 and 15 characters.
@@ -735,21 +735,21 @@ Public Class Report
                     ' 0 lists computers with new installs, 1 those with removals, and 2 those with
                     ' the software currently installed. Any other value leaves the list empty, and
                     ' the software is skipped.
-                    Monitor = New List(Of ITAssetTool.DataType.Computer)
+                    computers = New List(Of ITAssetTool.DataType.Computer)
                     If print_option = 0 Then
-                        Monitor = reportSoftware.GetInstallListPC()
+                        computers = reportSoftware.GetInstallListPC()
                     End If
                     If print_option = 1 Then
 
-                        Monitor = reportSoftware.GetRemovedListPC()
+                        computers = reportSoftware.GetRemovedListPC()
                     End If
 
                     If print_option = 2 Then
-                        Monitor = reportSoftware.GetCurrentlyInstallListPC()
+                        computers = reportSoftware.GetCurrentlyInstallListPC()
                     End If
 
                     ' Software with no computers for the chosen option produces no rows at all.
-                    If Monitor.Count > 0 Then
+                    If computers.Count > 0 Then
                         row.Format.Font.Size = 8
 
                         ' Labels go into the current row, which is either the initial empty row or
@@ -852,11 +852,11 @@ Public Class Report
                             rowpc.Cells(5).AddParagraph().AddFormattedText(TextResources.GetText101(), TextFormat.Bold)
                         End If
 
-                        ' One row per computer in Monitor.
-                        For Each pcs In Monitor
+                        ' One row per listed computer.
+                        For Each pcs In computers
                             ' Any computer row means the report has content, which allows the mail
                             ' at the end.
-                            err = True
+                            wroteRows = True
                             rowpc = tablePC.AddRow
                             Dim pcname As String
                             pcname = pcs.ComputerName.ToString
@@ -1019,7 +1019,7 @@ Public Class Report
                 Try
                     ' Mail goes out only if a computer row was written and the address has at
                     ' least five characters, so a four-character value is skipped.
-                    If err And destination.Length >= 5 Then
+                    If wroteRows And destination.Length >= 5 Then
                         ' The Type passed to Send_Mail follows print_option and decides the
                         ' subject and body.
                         If print_option = 0 Then
@@ -1426,9 +1426,9 @@ Public Class Report
                         precount += provide.PurcahaseCost
                         ' Maintenance cost is added whole when the purchase date is earlier than
                         ' the expiry; a zero or negative span adds nothing.
-                        Dim Ddate As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
+                        Dim days As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
 
-                        If Ddate > 0 Then
+                        If days > 0 Then
 
                             premount += provide.MantenanceCost
 
@@ -1520,11 +1520,11 @@ Public Class Report
                     If provide.Expry >= ManagementDate.DateTimeToEpoch(Now) Or provide.PurcahaseCost > 0 Then
                         If provide.NotCount = False Then newsft += provide.Qty
                         precount += provide.PurcahaseCost
-                        Dim Ddate As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
+                        Dim days As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
                         ' Here maintenance is annualised per provision and rounded to 2 decimals.
                         ' For example, 100 over a 730-day span gives 50, and 100 over 365 days
                         ' gives 100.
-                        If Ddate > 0 Then premount += Math.Round(provide.MantenanceCost / Ddate * 365, 2)
+                        If days > 0 Then premount += Math.Round(provide.MantenanceCost / days * 365, 2)
                     End If
                 Next
                 Dim mult As Integer = 1
@@ -1813,8 +1813,8 @@ Public Class Report
     Sub docToPDF_Process(destination As String)
 
         Dim filtro = TextResources.GetText0()
-        Dim PDff = New Document
-        Dim sec = PDff.AddSection()
+        Dim document1 = New Document
+        Dim sec = document1.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.PageFormat = PageFormat.A4
         sec.PageSetup.HorizontalPageBreak = True
@@ -1929,7 +1929,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = PDff
+        renderer.Document = document1
         renderer.RenderDocument()
 
 
@@ -1960,8 +1960,8 @@ Public Class Report
         Logger.Log(Logger.ErrorLevel.INFORMATION, TextResources.GetText169(), 0)
 
         Dim filtro = TextResources.GetText0()
-        Dim PDff = New Document
-        Dim sec = PDff.AddSection()
+        Dim document1 = New Document
+        Dim sec = document1.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.PageFormat = PageFormat.A4
         sec.PageSetup.Orientation = Orientation.Portrait
@@ -2096,7 +2096,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = PDff
+        renderer.Document = document1
         renderer.RenderDocument()
 
 
@@ -2126,8 +2126,8 @@ Public Class Report
     Sub DocToPDF_Audit(filter, destination)
 
 
-        Dim PDff = New Document
-        Dim sec = PDff.AddSection()
+        Dim document1 = New Document
+        Dim sec = document1.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.Orientation = Orientation.Portrait
         sec.PageSetup.PageFormat = PageFormat.A4
@@ -2275,7 +2275,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = PDff
+        renderer.Document = document1
         renderer.RenderDocument()
 
 
