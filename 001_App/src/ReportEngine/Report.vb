@@ -535,7 +535,7 @@ Public Class Report
                     ' With destinatario set, dashboard rows are made for both new and removed
                     ' installs. Otherwise print_option 0 makes rows for new installs only, and any
                     ' other value, including 2, makes rows for removals only.
-                    If destinatario.ToString.Length > 0 Then
+                    If destinatario.Length > 0 Then
                         For Each c2 In changes(0).NewInstall
 
                             ' Each dashboard row carries the GetText74 property of the install
@@ -859,7 +859,7 @@ Public Class Report
                             wroteRows = True
                             rowpc = tablePC.AddRow
                             Dim pcname As String
-                            pcname = pcs.ComputerName.ToString
+                            pcname = pcs.ComputerName
                             ' Names are cut to 20 characters, users to 30, makers to 20 and models
                             ' to 25. A missing last user becomes GetText0.
                             If pcname.Length > 20 Then
@@ -868,9 +868,9 @@ Public Class Report
                             Dim UserName = db.Get_Last_User_Used_a_Computer(pcs.Id)
                             Dim uName = If(UserName IsNot Nothing, UserName, TextResources.GetText0())
                             uName = uName.Substring(0, Math.Min(uName.Length, 30))
-                            Dim produttore = pcs.Manufacturer.ToString
-                            If produttore.ToString().Length > 20 Then produttore = pcs.Manufacturer.ToString.Substring(0, 20)
-                            Dim modello = pcs.Model.ToString
+                            Dim produttore = pcs.Manufacturer
+                            If produttore.Length > 20 Then produttore = pcs.Manufacturer.Substring(0, 20)
+                            Dim modello = pcs.Model
                             If modello.Length > 25 Then modello = modello.Substring(0, 25)
                             ' In the name-keyed layout each computer shows the latest installed
                             ' version found by name. This overwrites Version, which is safe here
@@ -1187,7 +1187,7 @@ Public Class Report
         ' The filter line comes from software. Above 80 characters the top margin grows from 125
         ' to 160 so the longer header fits above the table.
         filtro = software
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -1470,7 +1470,7 @@ Public Class Report
                 End If
                 row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(mens.ToString, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(mens, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 ' A numeric negative remainder is shown in red; anything else, including the
@@ -1562,7 +1562,7 @@ Public Class Report
                 row.Cells(0).AddParagraph().AddFormattedText(nomset, TextFormat.NotBold) 'Name SAM
                 row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(mens.ToString, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(mens, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 If IsNumeric(meno) Then
@@ -1768,7 +1768,7 @@ Public Class Report
 
         ' The filter comes from user. Above 80 characters the top margin grows to 160.
         filtro = user
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -1916,7 +1916,7 @@ Public Class Report
 
         ' The filter comes from process_filter. Above 80 characters the top margin grows to 160.
         filtro = process_filter
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -2083,7 +2083,7 @@ Public Class Report
         ' The filter comes from os. Above 80 characters the top margin grows to 160.
         filtro = os
 
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -2491,7 +2491,7 @@ Public Class Report
 
         ' The filter comes from computer. Above 80 characters the top margin grows to 160.
         filtro = computer
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
