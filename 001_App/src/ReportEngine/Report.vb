@@ -238,8 +238,7 @@ Public Class Report
         Dim filtro = TextResources.GetText41()
         If filtro <> TextResources.GetText0() Then
 
-            Dim exc = New List(Of ITAssetTool.DataType.Exclusion)
-            exc = db.GetExclusion(TextResources.GetText42())
+            Dim exc = db.GetExclusion(TextResources.GetText42())
             Dim ind = 0
             For Each e In exc
                 ' The first exclusion is joined with GetText43 and later ones with GetText45, each
@@ -338,11 +337,10 @@ Public Class Report
         db.ClearTabVar(TextResources.GetText58())
         db.ClearTabVar(TextResources.GetText59())
         db.ClearTabVar(TextResources.GetText60())
-        Dim lista = TableList.Tab_Var
         filtro = TextResources.GetText61()
         ' A progress row starting at 0 is created only when no tab variable matches the GetText61
         ' condition. The loop later updates it through UpdateTabVar.
-        If db.AlreadyExist(lista, filtro, Nothing, Nothing) = 0 Then
+        If db.AlreadyExist(TableList.Tab_Var, filtro, Nothing, Nothing) = 0 Then
 
             db.AddTabVar(TextResources.GetText47(), TextResources.GetText62(), 0)
         End If
@@ -363,8 +361,6 @@ Public Class Report
                 db.RemoveTabVar(TextResources.GetText47(), TextResources.GetText48(), TextResources.GetText69())
                 Exit For
             End If
-            Dim current As ITAssetTool.DataType.Software
-            current = Element
 
             If cntovar.Count > 0 AndAlso cntovar(0).Value Then
                 ' software_id is the key handed to GetChanges, so its meaning follows the
@@ -376,7 +372,7 @@ Public Class Report
             End If
 
             ' Unmonitored software, and Nothing entries, only advance the progress counter.
-            If current IsNot Nothing AndAlso current.Monitor Then
+            If Element IsNot Nothing AndAlso Element.Monitor Then
                 changes = Nothing
 
 
@@ -659,8 +655,7 @@ Public Class Report
                 ' The 125-point top margin leaves room for the header stack of print note, logo,
                 ' title and filter line.
                 sec.PageSetup.TopMargin = 125
-                Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-                Table = sec.AddTable()
+                Dim Table = sec.AddTable()
                 Table.BottomPadding = 0
                 Table.LeftPadding = 0
                 Table.RightPadding = 0
@@ -1072,8 +1067,7 @@ Public Class Report
         sec.PageSetup.HorizontalPageBreak = True
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1254,8 +1248,7 @@ Public Class Report
         sec.PageSetup.HorizontalPageBreak = True
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1652,8 +1645,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1822,8 +1814,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1969,8 +1960,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -2135,8 +2125,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -2325,8 +2314,7 @@ Public Class Report
         sec.PageSetup.HorizontalPageBreak = True
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
