@@ -110,26 +110,26 @@ Public Class Report
             ' ToMessageBody builds the MIME body from the builder as it stands now. The attachment
             ' therefore has to be added before this line to be included.
             message.Body = bodyBuilder.ToMessageBody()
-            Using SmpClient As New SmtpClient
+            Using client As New SmtpClient
                 Try
                     ' MailKit uses LocalDomain as the host name in its EHLO greeting. Here it is
                     ' taken from the configured Domain_AD.
-                    SmpClient.LocalDomain = conf.Domain_AD
+                    client.LocalDomain = conf.Domain_AD
                     ' With SSLTSL set, MailKit's Auto option picks SSL on connect for port 465 and
                     ' STARTTLS when the server offers it on other ports. Without it, the
                     ' connection stays plain.
                     Dim secureSocket = If(conf.SSLTSL, MailKit.Security.SecureSocketOptions.Auto, MailKit.Security.SecureSocketOptions.None)
                     ' Int truncates the configured port. A non-numeric value throws here, which
                     ' the inner Catch logs, and no mail is sent.
-                    SmpClient.Connect(conf.SmtpServer, Int(conf.SmtpPort), secureSocket)
+                    client.Connect(conf.SmtpServer, Int(conf.SmtpPort), secureSocket)
                     ' Authentication is skipped entirely when no SMTP user is configured.
                     ' SmtpPassword is stored encrypted and only decrypted here with the derived
                     ' key.
                     If Not String.IsNullOrEmpty(conf.SmtpUser) Then
-                        Dim PasswordSTMP As String = (New AES_Encryptor).AES_Decrypt(conf.SmtpPassword, keyBase)
-                        SmpClient.Authenticate(conf.SmtpUser, PasswordSTMP)
+                        Dim smtpPassword As String = (New AES_Encryptor).AES_Decrypt(conf.SmtpPassword, keyBase)
+                        client.Authenticate(conf.SmtpUser, smtpPassword)
                     End If
-                    SmpClient.Send(message)
+                    client.Send(message)
 
                     ' The INFORMATION entry is written only after Send returns without an
                     ' exception, so it marks a successful hand-off to the server.
@@ -142,7 +142,7 @@ Public Class Report
                 Finally
                     ' Sends QUIT only if a connection was actually opened. The Using block then
                     ' disposes the client whether or not the send worked.
-                    If SmpClient.IsConnected Then SmpClient.Disconnect(True)
+                    If client.IsConnected Then client.Disconnect(True)
                 End Try
             End Using
 
@@ -238,8 +238,7 @@ Public Class Report
         Dim filtro = TextResources.GetText41()
         If filtro <> TextResources.GetText0() Then
 
-            Dim exc = New List(Of ITAssetTool.DataType.Exclusion)
-            exc = db.GetExclusion(TextResources.GetText42())
+            Dim exc = db.GetExclusion(TextResources.GetText42())
             Dim ind = 0
             For Each e In exc
                 ' The first exclusion is joined with GetText43 and later ones with GetText45, each
@@ -266,7 +265,7 @@ Public Class Report
             Console.WriteLine(Now & TextResources.GetText51())
             Return Nothing
         End If
-        Dim allDasboard = New List(Of ITAssetTool.DataType.DASHBOARD)
+        Dim allDashboard = New List(Of ITAssetTool.DataType.DASHBOARD)
         ' This connection is passed to every GetChanges call in the loop and is closed only after
         ' the loop ends.
         Dim ConPC = db.GetDBMemoryBackupConnection()
@@ -338,16 +337,15 @@ Public Class Report
         db.ClearTabVar(TextResources.GetText58())
         db.ClearTabVar(TextResources.GetText59())
         db.ClearTabVar(TextResources.GetText60())
-        Dim lista = TableList.Tab_Var
         filtro = TextResources.GetText61()
         ' A progress row starting at 0 is created only when no tab variable matches the GetText61
         ' condition. The loop later updates it through UpdateTabVar.
-        If db.AlreadyExist(lista, filtro, Nothing, Nothing) = 0 Then
+        If db.AlreadyExist(TableList.Tab_Var, filtro, Nothing, Nothing) = 0 Then
 
             db.AddTabVar(TextResources.GetText47(), TextResources.GetText62(), 0)
         End If
         Logger.Log(Logger.ErrorLevel.INFORMATION, TextResources.GetText63(), 0)
-        Dim percent = 0
+        Dim processed = 0
         db.UpdateTabVar(TextResources.GetText47(), TextResources.GetText48(), TextResources.GetText64(), TextResources.GetText0())
         ' compareValue(0).Value picks between short recording, where only software with new or
         ' removed installs is written, and full recording. It is read inside the loop without a
@@ -363,8 +361,6 @@ Public Class Report
                 db.RemoveTabVar(TextResources.GetText47(), TextResources.GetText48(), TextResources.GetText69())
                 Exit For
             End If
-            Dim current As ITAssetTool.DataType.Software
-            current = Element
 
             If cntovar.Count > 0 AndAlso cntovar(0).Value Then
                 ' software_id is the key handed to GetChanges, so its meaning follows the
@@ -376,7 +372,7 @@ Public Class Report
             End If
 
             ' Unmonitored software, and Nothing entries, only advance the progress counter.
-            If current IsNot Nothing AndAlso current.Monitor Then
+            If Element IsNot Nothing AndAlso Element.Monitor Then
                 changes = Nothing
 
 
@@ -535,28 +531,28 @@ Public Class Report
                     ' With destinatario set, dashboard rows are made for both new and removed
                     ' installs. Otherwise print_option 0 makes rows for new installs only, and any
                     ' other value, including 2, makes rows for removals only.
-                    If destinatario.ToString.Length > 0 Then
+                    If destinatario.Length > 0 Then
                         For Each c2 In changes(0).NewInstall
 
                             ' Each dashboard row carries the GetText74 property of the install
                             ' item, the software id, the GetText75 marker and the current epoch
                             ' time. These rows are stored only after the loop.
                             Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c2, TextResources.GetText74(), CallType.Get), changes(0).Id_Software, TextResources.GetText75(), ManagementDate.DateTimeToEpoch(Now))
-                            allDasboard.Add(dash)
+                            allDashboard.Add(dash)
                         Next
                         For Each c1 In changes(0).Removed
 
                             ' Removal rows use the GetText76 property and the GetText10 marker
                             ' instead.
                             Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c1, TextResources.GetText76(), CallType.Get), changes(0).Id_Software, TextResources.GetText10(), ManagementDate.DateTimeToEpoch(Now))
-                            allDasboard.Add(dash)
+                            allDashboard.Add(dash)
                         Next
                     Else
                         If print_option = 0 Then
                             For Each c2 In changes(0).NewInstall
                                 Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c2, TextResources.GetText74(), CallType.Get), changes(0).Id_Software, TextResources.GetText75(), ManagementDate.DateTimeToEpoch(Now))
 
-                                allDasboard.Add(dash)
+                                allDashboard.Add(dash)
                             Next
                         Else
                             For Each c1 In changes(0).Removed
@@ -564,7 +560,7 @@ Public Class Report
 
                                 Dim dash = New ITAssetTool.DataType.DASHBOARD(CallByName(c1, TextResources.GetText76(), CallType.Get), changes(0).Id_Software, TextResources.GetText10(), ManagementDate.DateTimeToEpoch(Now))
 
-                                allDasboard.Add(dash)
+                                allDashboard.Add(dash)
                             Next
 
                         End If
@@ -576,19 +572,19 @@ Public Class Report
 
             ' The console and log line show the zero-based position against Count - 1. With four
             ' items it reads 0 up to 3 of 3.
-            Console.WriteLine(Now & TextResources.GetText77() & percent & TextResources.GetText78() & allsoftware.Count - 1)
-            Logger.Log(Logger.ErrorLevel.LOW, TextResources.GetText79() & percent & TextResources.GetText78() & allsoftware.Count - 1, 0)
-            percent += 1
+            Console.WriteLine(Now & TextResources.GetText77() & processed & TextResources.GetText78() & allsoftware.Count - 1)
+            Logger.Log(Logger.ErrorLevel.LOW, TextResources.GetText79() & processed & TextResources.GetText78() & allsoftware.Count - 1, 0)
+            processed += 1
 
             ' Progress is stored as a floored percentage after each software. With 3 items it goes
             ' 33, 66, 100; with 4 items it goes 25, 50, 75, 100.
-            db.UpdateTabVar(TextResources.GetText47(), TextResources.GetText62(), Int(percent / allsoftware.Count * 100), TextResources.GetText0())
+            db.UpdateTabVar(TextResources.GetText47(), TextResources.GetText62(), Int(processed / allsoftware.Count * 100), TextResources.GetText0())
         Next
 
         ' The backup connection is closed before the collected dashboard rows are written in one
         ' AddDashboardIfNotExists call.
         db.CloseConnection(ConPC)
-        db.AddDashboardIfNotExists(allDasboard)
+        db.AddDashboardIfNotExists(allDashboard)
         ' Waits 15 seconds before the status entry and filter variables are removed. The entry
         ' checked at the start of this method therefore stays visible that long after the
         ' dashboards are written.
@@ -630,9 +626,9 @@ Public Class Report
         ' storeNomeSFT reads the same GetText56 variable as elabora_report's mode switch. A
         ' missing variable leaves it False, which selects the name-keyed layout.
         If tabvar.Count > 0 Then storeNomeSFT = tabvar(0).Value
-        ' err becomes True only when a computer row is written. It is the gate for sending the
+        ' wroteRows becomes True only when a computer row is written. It is the gate for sending the
         ' mail at the end.
-        Dim err = False
+        Dim wroteRows = False
         Dim num = ProcessCount(TextResources.GetText82())
         ' When ProcessCount reports more than one GetText82 process, the status entry is removed
         ' and nothing is built.
@@ -659,8 +655,7 @@ Public Class Report
                 ' The 125-point top margin leaves room for the header stack of print note, logo,
                 ' title and filter line.
                 sec.PageSetup.TopMargin = 125
-                Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-                Table = sec.AddTable()
+                Dim Table = sec.AddTable()
                 Table.BottomPadding = 0
                 Table.LeftPadding = 0
                 Table.RightPadding = 0
@@ -719,7 +714,7 @@ Public Class Report
                 Dim nomesoft As String
                 Dim nomevendor As String
                 Dim Version As String
-                Dim Monitor As List(Of ITAssetTool.DataType.Computer)
+                Dim computers As List(Of ITAssetTool.DataType.Computer)
                 For Each reportSoftware As ITAssetTool.DataType.ReportSoftware In changesSoftware
 
                     ' Nothing values become GetText0, and text is cut to 48, 22 and 15 characters.
@@ -735,21 +730,21 @@ Public Class Report
                     ' 0 lists computers with new installs, 1 those with removals, and 2 those with
                     ' the software currently installed. Any other value leaves the list empty, and
                     ' the software is skipped.
-                    Monitor = New List(Of ITAssetTool.DataType.Computer)
+                    computers = New List(Of ITAssetTool.DataType.Computer)
                     If print_option = 0 Then
-                        Monitor = reportSoftware.GetInstallListPC()
+                        computers = reportSoftware.GetInstallListPC()
                     End If
                     If print_option = 1 Then
 
-                        Monitor = reportSoftware.GetRemovedListPC()
+                        computers = reportSoftware.GetRemovedListPC()
                     End If
 
                     If print_option = 2 Then
-                        Monitor = reportSoftware.GetCurrentlyInstallListPC()
+                        computers = reportSoftware.GetCurrentlyInstallListPC()
                     End If
 
                     ' Software with no computers for the chosen option produces no rows at all.
-                    If Monitor.Count > 0 Then
+                    If computers.Count > 0 Then
                         row.Format.Font.Size = 8
 
                         ' Labels go into the current row, which is either the initial empty row or
@@ -852,14 +847,14 @@ Public Class Report
                             rowpc.Cells(5).AddParagraph().AddFormattedText(TextResources.GetText101(), TextFormat.Bold)
                         End If
 
-                        ' One row per computer in Monitor.
-                        For Each pcs In Monitor
+                        ' One row per listed computer.
+                        For Each pcs In computers
                             ' Any computer row means the report has content, which allows the mail
                             ' at the end.
-                            err = True
+                            wroteRows = True
                             rowpc = tablePC.AddRow
                             Dim pcname As String
-                            pcname = pcs.ComputerName.ToString
+                            pcname = pcs.ComputerName
                             ' Names are cut to 20 characters, users to 30, makers to 20 and models
                             ' to 25. A missing last user becomes GetText0.
                             If pcname.Length > 20 Then
@@ -868,9 +863,9 @@ Public Class Report
                             Dim UserName = db.Get_Last_User_Used_a_Computer(pcs.Id)
                             Dim uName = If(UserName IsNot Nothing, UserName, TextResources.GetText0())
                             uName = uName.Substring(0, Math.Min(uName.Length, 30))
-                            Dim produttore = pcs.Manufacturer.ToString
-                            If produttore.ToString().Length > 20 Then produttore = pcs.Manufacturer.ToString.Substring(0, 20)
-                            Dim modello = pcs.Model.ToString
+                            Dim produttore = pcs.Manufacturer
+                            If produttore.Length > 20 Then produttore = pcs.Manufacturer.Substring(0, 20)
+                            Dim modello = pcs.Model
                             If modello.Length > 25 Then modello = modello.Substring(0, 25)
                             ' In the name-keyed layout each computer shows the latest installed
                             ' version found by name. This overwrites Version, which is safe here
@@ -1019,7 +1014,7 @@ Public Class Report
                 Try
                     ' Mail goes out only if a computer row was written and the address has at
                     ' least five characters, so a four-character value is skipped.
-                    If err And destination.Length >= 5 Then
+                    If wroteRows And destination.Length >= 5 Then
                         ' The Type passed to Send_Mail follows print_option and decides the
                         ' subject and body.
                         If print_option = 0 Then
@@ -1072,8 +1067,7 @@ Public Class Report
         sec.PageSetup.HorizontalPageBreak = True
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1187,7 +1181,7 @@ Public Class Report
         ' The filter line comes from software. Above 80 characters the top margin grows from 125
         ' to 160 so the longer header fits above the table.
         filtro = software
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -1254,8 +1248,7 @@ Public Class Report
         sec.PageSetup.HorizontalPageBreak = True
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1362,8 +1355,8 @@ Public Class Report
                         For Each pc In resulp
                             Dim Stopped = False
                             Dim User = db.Get_Last_User_Used_a_Computer(pc.Id)
-                            For Each usertored In listauser
-                                If usertored = User Then
+                            For Each storedUser In listauser
+                                If storedUser = User Then
                                     Stopped = True
                                     Exit For
                                 End If
@@ -1382,8 +1375,8 @@ Public Class Report
 
                             For Each c In obj
                                 Dim Stopped = False
-                                For Each usertored In listauser
-                                    If usertored = CallByName(c, TextResources.GetText18(), CallType.Get) Then
+                                For Each storedUser In listauser
+                                    If storedUser = CallByName(c, TextResources.GetText18(), CallType.Get) Then
                                         Stopped = True
                                         Exit For
                                     End If
@@ -1426,9 +1419,9 @@ Public Class Report
                         precount += provide.PurcahaseCost
                         ' Maintenance cost is added whole when the purchase date is earlier than
                         ' the expiry; a zero or negative span adds nothing.
-                        Dim Ddate As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
+                        Dim days As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
 
-                        If Ddate > 0 Then
+                        If days > 0 Then
 
                             premount += provide.MantenanceCost
 
@@ -1470,7 +1463,7 @@ Public Class Report
                 End If
                 row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(mens.ToString, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(mens, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 ' A numeric negative remainder is shown in red; anything else, including the
@@ -1520,11 +1513,11 @@ Public Class Report
                     If provide.Expry >= ManagementDate.DateTimeToEpoch(Now) Or provide.PurcahaseCost > 0 Then
                         If provide.NotCount = False Then newsft += provide.Qty
                         precount += provide.PurcahaseCost
-                        Dim Ddate As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
+                        Dim days As Integer = DateDiff(DateInterval.Day, ManagementDate.EpochToDateTime(provide.Phurchase), ManagementDate.EpochToDateTime(provide.Expry))
                         ' Here maintenance is annualised per provision and rounded to 2 decimals.
                         ' For example, 100 over a 730-day span gives 50, and 100 over 365 days
                         ' gives 100.
-                        If Ddate > 0 Then premount += Math.Round(provide.MantenanceCost / Ddate * 365, 2)
+                        If days > 0 Then premount += Math.Round(provide.MantenanceCost / days * 365, 2)
                     End If
                 Next
                 Dim mult As Integer = 1
@@ -1562,7 +1555,7 @@ Public Class Report
                 row.Cells(0).AddParagraph().AddFormattedText(nomset, TextFormat.NotBold) 'Name SAM
                 row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(mens.ToString, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(mens, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 If IsNumeric(meno) Then
@@ -1652,8 +1645,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1768,7 +1760,7 @@ Public Class Report
 
         ' The filter comes from user. Above 80 characters the top margin grows to 160.
         filtro = user
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -1813,8 +1805,8 @@ Public Class Report
     Sub docToPDF_Process(destination As String)
 
         Dim filtro = TextResources.GetText0()
-        Dim PDff = New Document
-        Dim sec = PDff.AddSection()
+        Dim document1 = New Document
+        Dim sec = document1.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.PageFormat = PageFormat.A4
         sec.PageSetup.HorizontalPageBreak = True
@@ -1822,8 +1814,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -1916,7 +1907,7 @@ Public Class Report
 
         ' The filter comes from process_filter. Above 80 characters the top margin grows to 160.
         filtro = process_filter
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -1929,7 +1920,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = PDff
+        renderer.Document = document1
         renderer.RenderDocument()
 
 
@@ -1960,8 +1951,8 @@ Public Class Report
         Logger.Log(Logger.ErrorLevel.INFORMATION, TextResources.GetText169(), 0)
 
         Dim filtro = TextResources.GetText0()
-        Dim PDff = New Document
-        Dim sec = PDff.AddSection()
+        Dim document1 = New Document
+        Dim sec = document1.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.PageFormat = PageFormat.A4
         sec.PageSetup.Orientation = Orientation.Portrait
@@ -1969,8 +1960,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -2083,7 +2073,7 @@ Public Class Report
         ' The filter comes from os. Above 80 characters the top margin grows to 160.
         filtro = os
 
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
@@ -2096,7 +2086,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = PDff
+        renderer.Document = document1
         renderer.RenderDocument()
 
 
@@ -2126,8 +2116,8 @@ Public Class Report
     Sub DocToPDF_Audit(filter, destination)
 
 
-        Dim PDff = New Document
-        Dim sec = PDff.AddSection()
+        Dim document1 = New Document
+        Dim sec = document1.AddSection()
         sec.PageSetup.LeftMargin = 35
         sec.PageSetup.Orientation = Orientation.Portrait
         sec.PageSetup.PageFormat = PageFormat.A4
@@ -2135,8 +2125,7 @@ Public Class Report
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
 
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -2275,7 +2264,7 @@ Public Class Report
 
         ' Create a renderer and prepare (=layout) the document
         Dim renderer = New PdfDocumentRenderer()
-        renderer.Document = PDff
+        renderer.Document = document1
         renderer.RenderDocument()
 
 
@@ -2325,8 +2314,7 @@ Public Class Report
         sec.PageSetup.HorizontalPageBreak = True
         sec.PageSetup.StartingNumber = 1
         sec.PageSetup.TopMargin = 125
-        Dim Table As New MigraDoc.DocumentObjectModel.Tables.Table
-        Table = sec.AddTable()
+        Dim Table = sec.AddTable()
         Table.BottomPadding = 0
         Table.LeftPadding = 0
         Table.RightPadding = 0
@@ -2491,7 +2479,7 @@ Public Class Report
 
         ' The filter comes from computer. Above 80 characters the top margin grows to 160.
         filtro = computer
-        If filtro.ToString.Length > 80 Then
+        If filtro.Length > 80 Then
             sec.PageSetup.TopMargin = 160
 
         End If
