@@ -1351,8 +1351,8 @@ Public Class Report
 
                         ' In user mode, each computer's last user is counted once per entry,
                         ' compared against every user stored so far.
-                        Dim resulp = db.GetResulSAM(TextResources.GetText144() & Software.Id_Software & TextResources.GetText145())
-                        For Each pc In resulp
+                        Dim samComputers = db.GetResulSAM(TextResources.GetText144() & Software.Id_Software & TextResources.GetText145())
+                        For Each pc In samComputers
                             Dim Stopped = False
                             Dim User = db.Get_Last_User_Used_a_Computer(pc.Id)
                             For Each storedUser In listauser
@@ -1406,9 +1406,9 @@ Public Class Report
                 ' Any multiplier other than GetText0 is converted to Integer, so a non-numeric
                 ' value throws here.
                 If Not sam.Multiplier = TextResources.GetText0() Then mult = sam.Multiplier
-                Dim providel = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
+                Dim references = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
                 newsft = 0
-                For Each provide In providel
+                For Each provide In references
                     ' A provision counts if it has not expired (Expry at or after now in epoch
                     ' time) or if it has a purchase cost, so paid perpetual licences always count.
                     If provide.Expry >= ManagementDate.DateTimeToEpoch(Now) Or provide.PurcahaseCost > 0 Then
@@ -1440,30 +1440,30 @@ Public Class Report
                     totali = TextResources.GetText150()
                     meno = TextResources.GetText150()
                 End If
-                Dim nomset = TextResources.GetText149() & sam.Name
-                Dim typett = TextResources.GetText149() & sam.Type
+                Dim samName = TextResources.GetText149() & sam.Name
+                Dim samType = TextResources.GetText149() & sam.Type
                 Dim price = TextResources.GetText149() & precount
                 ' The suffix GetText151 is added only when the amount's text has no comma. For
                 ' example, 12 gets it, but 12,5 in a comma-decimal culture does not.
                 If precount.ToString.Split(",").Length < 2 Then price = precount & TextResources.GetText151()
-                Dim mens As String = premount
+                Dim maintenanceText As String = premount
 
-                If premount.ToString.Split(",").Length < 2 Then mens = premount & TextResources.GetText151()
+                If premount.ToString.Split(",").Length < 2 Then maintenanceText = premount & TextResources.GetText151()
 
                 ' The two cost cells are right-aligned.
                 row.Cells(2).Format.Alignment = ParagraphAlignment.Right
                 row.Cells(3).Format.Alignment = ParagraphAlignment.Right
 
                 ' Names longer than 50 characters are cut to 50 and followed by GetText152.
-                If nomset.Length > 50 Then
+                If samName.Length > 50 Then
 
-                    row.Cells(0).AddParagraph().AddFormattedText(Microsoft.VisualBasic.Left(nomset, 50) & TextResources.GetText152(), TextFormat.NotBold) 'Name SAM
+                    row.Cells(0).AddParagraph().AddFormattedText(Microsoft.VisualBasic.Left(samName, 50) & TextResources.GetText152(), TextFormat.NotBold) 'Name SAM
                 Else
-                    row.Cells(0).AddParagraph().AddFormattedText(nomset, TextFormat.NotBold) 'Name SAM
+                    row.Cells(0).AddParagraph().AddFormattedText(samName, TextFormat.NotBold) 'Name SAM
                 End If
-                row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
+                row.Cells(1).AddParagraph().AddFormattedText(samType, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(mens, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(maintenanceText, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 ' A numeric negative remainder is shown in red; anything else, including the
@@ -1504,12 +1504,12 @@ Public Class Report
                     Next
 
                 End If
-                Dim providel = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
+                Dim references = db.GetReference(TextResources.GetText148() & sam.Id & TextResources.GetText145())
                 newsft = 0
                 newin = 0
                 precount = 0
                 premount = 0
-                For Each provide In providel
+                For Each provide In references
                     If provide.Expry >= ManagementDate.DateTimeToEpoch(Now) Or provide.PurcahaseCost > 0 Then
                         If provide.NotCount = False Then newsft += provide.Qty
                         precount += provide.PurcahaseCost
@@ -1536,13 +1536,13 @@ Public Class Report
                     totali = TextResources.GetText150()
                     meno = TextResources.GetText150()
                 End If
-                Dim nomset = TextResources.GetText149() & sam.Name
-                Dim typett = TextResources.GetText149() & sam.Type
+                Dim samName = TextResources.GetText149() & sam.Name
+                Dim samType = TextResources.GetText149() & sam.Type
                 Dim price = TextResources.GetText149() & precount
                 If precount.ToString.Split(",").Length < 2 Then price = precount & TextResources.GetText151()
-                Dim mens As String = premount
+                Dim maintenanceText As String = premount
 
-                If premount.ToString.Split(",").Length < 2 Then mens = premount & TextResources.GetText151()
+                If premount.ToString.Split(",").Length < 2 Then maintenanceText = premount & TextResources.GetText151()
 
 
                 ' totali is recomputed after the branch. The total cell therefore always shows
@@ -1552,10 +1552,10 @@ Public Class Report
                 row.Cells(3).Format.Alignment = ParagraphAlignment.Right
 
                 ' Unlike the software branch, the name is written without the 50-character cut.
-                row.Cells(0).AddParagraph().AddFormattedText(nomset, TextFormat.NotBold) 'Name SAM
-                row.Cells(1).AddParagraph().AddFormattedText(typett, TextFormat.NotBold) 'TYPE human
+                row.Cells(0).AddParagraph().AddFormattedText(samName, TextFormat.NotBold) 'Name SAM
+                row.Cells(1).AddParagraph().AddFormattedText(samType, TextFormat.NotBold) 'TYPE human
                 row.Cells(2).AddParagraph().AddFormattedText(price, TextFormat.NotBold) 'price in use
-                row.Cells(3).AddParagraph().AddFormattedText(mens, TextFormat.NotBold) ' manutentione
+                row.Cells(3).AddParagraph().AddFormattedText(maintenanceText, TextFormat.NotBold) ' manutentione
                 row.Cells(4).AddParagraph().AddFormattedText(piu, TextFormat.NotBold) 'En use
                 row.Cells(5).AddParagraph().AddFormattedText(totali, TextFormat.NotBold) 'total
                 If IsNumeric(meno) Then
