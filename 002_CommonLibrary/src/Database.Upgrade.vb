@@ -204,7 +204,7 @@ Partial Public Class Database
                                 Using reader7 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
                                     Try
                                         While reader7.Read()
-                                            ' A failing row (a null column, a value that does not decrypt) is skipped
+                                            ' A failing row (a null column, a value that does not decrypt, a refused batch write) is skipped
                                             ' alone; the loop goes on and the final flush below still runs.
                                             Try
 
@@ -236,28 +236,24 @@ Partial Public Class Database
                                                 ' not added to updateQuery and so is never written by
                                                 ' FastUpdate.
                                                 If enc_Password.Length > 0 Then
-                                                    Try
-                                                        c += 1
-                                                        ' Each kept row appends one statement fragment that
-                                                        ' carries all eleven new values; nothing is sent
-                                                        ' until the batch is flushed.
-                                                        updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
+                                                    c += 1
+                                                    ' Each kept row appends one statement fragment that
+                                                    ' carries all eleven new values; nothing is sent
+                                                    ' until the batch is flushed.
+                                                    updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
 
 
-                                                        ' Flushing every 500 rows bounds the size of each
-                                                        ' FastUpdate call. With 1,234 kept rows the flushes
-                                                        ' carry 500 and 500 rows, and the final call after
-                                                        ' the loop carries the last 234.
-                                                        If c = 500 Then
-                                                            FastUpdate(updateQuery)
-                                                            ' After a flush the batch restarts from a single
-                                                            ' space and the counter goes back to zero.
-                                                            updateQuery = " "
-                                                            c = 0
-                                                        End If
-                                                    Catch ex As Exception
-
-                                                    End Try
+                                                    ' Flushing every 500 rows bounds the size of each
+                                                    ' FastUpdate call. With 1,234 kept rows the flushes
+                                                    ' carry 500 and 500 rows, and the final call after
+                                                    ' the loop carries the last 234.
+                                                    If c = 500 Then
+                                                        FastUpdate(updateQuery)
+                                                        ' After a flush the batch restarts from a single
+                                                        ' space and the counter goes back to zero.
+                                                        updateQuery = " "
+                                                        c = 0
+                                                    End If
                                                 End If
                                             Catch ex As Exception
 
@@ -282,7 +278,7 @@ Partial Public Class Database
                                 Using reader6 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
                                     Try
                                         While reader6.Read()
-                                            ' A failing row (a null column) is skipped
+                                            ' A failing row (a null column, a refused batch write) is skipped
                                             ' alone; the loop goes on and the final flush below still runs.
                                             Try
 
@@ -301,19 +297,15 @@ Partial Public Class Database
                                                 ' Same rule as the first pass: an empty password skips
                                                 ' the row, and the batch is flushed every 500 rows.
                                                 If enc_Password.Length > 0 Then
-                                                    Try
-                                                        c += 1
-                                                        updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
+                                                    c += 1
+                                                    updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " " + CStr(date_modified) + " "
 
 
-                                                        If c = 500 Then
-                                                            FastUpdate(updateQuery)
-                                                            updateQuery = " "
-                                                            c = 0
-                                                        End If
-                                                    Catch ex As Exception
-
-                                                    End Try
+                                                    If c = 500 Then
+                                                        FastUpdate(updateQuery)
+                                                        updateQuery = " "
+                                                        c = 0
+                                                    End If
                                                 End If
                                             Catch ex As Exception
 
@@ -559,7 +551,7 @@ Partial Public Class Database
                                     Using reader7 As Data.Common.DbDataReader = QueryReaderStart(query2, Nothing)
                                         Try
                                             While reader7.Read()
-                                                ' A failing row (a null column, a value that does not decrypt) is skipped
+                                                ' A failing row (a null column, a value that does not decrypt, a refused batch write) is skipped
                                                 ' alone; the loop goes on and the final flush below still runs.
                                                 Try
 
@@ -591,19 +583,15 @@ Partial Public Class Database
                                                     ' with 250 and 250 rows, and the final call after
                                                     ' the loop sends the last 100.
                                                     If enc_Password.Length > 0 Then
-                                                        Try
-                                                            c += 1
-                                                            updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " "
+                                                        c += 1
+                                                        updateQuery += " " + enc_Username + " " + enc_Password + " " + enc_Secret + " " + enc_Name + " " + enc_Address + " " + enc_Email_Contact + " " + enc_Phone + " " + enc_Email_Primary + " " + enc_Email_Secondary + " " + enc_GSM + " "
 
 
-                                                            If c = 250 Then
-                                                                FastUpdate(updateQuery)
-                                                                updateQuery = " "
-                                                                c = 0
-                                                            End If
-                                                        Catch ex As Exception
-
-                                                        End Try
+                                                        If c = 250 Then
+                                                            FastUpdate(updateQuery)
+                                                            updateQuery = " "
+                                                            c = 0
+                                                        End If
                                                     End If
                                                 Catch ex As Exception
 
